@@ -1,0 +1,10 @@
+Imports System.Web.Services.Protocols
+
+Module modService
+''' <summary>
+''' Returns a new proxy on each call; Thread_GetUpdate uses the localhost proxy instead.
+''' </summary>
+Function GetActiveService() As  SoapHttpClientProtocol
+Return New RegVerLib.com.brabevik.www.Service
+End Function
+End Module

@@ -1,0 +1,7 @@
+''' <summary>
+''' Values are implicit: SortSublist = 0, ClearSublist = 1, so order matters.
+''' </summary>
+Friend Enum ECmds_NodeActions
+       SortSublist
+       ClearSublist
+   End Enum

@@ -1,0 +1,16 @@
+Imports WaspPad.NoteTree
+Imports System.Windows.Forms
+Imports WaspPad.Activation
+Imports WaspPad.NoteTree.Export
+
+Namespace NodeView
+Partial Class CDrawingTreeHandler
+
+	''' <summary>
+	''' Character codes: 13 is carriage return, 32 is space.
+	''' </summary>
+	Private Const RETURNED As Integer = 13
+	Private Const SPACE As Integer = 32
+
+End Class
+End Namespace
