@@ -4,6 +4,10 @@ Module Subable
 
     Friend Const k_iNumOfIntsInABlock As Long = 1024
 
+    Friend Sub gstop()
+        System.Diagnostics.Debugger.Break()
+    End Sub
+
 
 End Module
 

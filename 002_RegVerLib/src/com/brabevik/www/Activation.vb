@@ -1,4 +1,4 @@
-Namespace Activation
+Namespace com.brabevik.www
 '''<remarks/>
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")> _
 Public Delegate Sub CalculateOrderCostCompletedEventHandler(ByVal sender As Object, ByVal e As CalculateOrderCostCompletedEventArgs)
