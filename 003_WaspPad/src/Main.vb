@@ -7,7 +7,6 @@ Imports System.ComponentModel
 Imports WaspPad.NoteTree
 Imports WaspPad.NodeView
 Imports WaspPad.general
-Imports WaspPad.history
 Imports WaspPad.central
 Imports WaspPad.management
 Imports WaspPad.Cmds
@@ -484,7 +483,7 @@ Partial Friend Class Main
                 notebook = MakeNewMinimumNotebook()
                 ' A failed save turns default-file mode off, and the property setter stores
                 ' that in the registry.
-                p_bDefaultFileMode = SaveNoteBookToFile(notebook, p_sDefaultFilePath, EVolume.Normal)
+                p_bDefaultFileMode = SaveNoteBookToFile(notebook, p_sDefaultFilePath, EVolume.Load)
                 m_registry.WriteSetting(ERegValues.SystemFileCreated, True)
             End If
             ' The system document loads only if its file exists; otherwise default-file mode
@@ -647,7 +646,7 @@ Partial Friend Class Main
 
         Dim cCm_FileMenu As CCmdManager = Me.p_cmFile
         If Not cCm_FileMenu Is Nothing Then
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.FileNew), True)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[New]), True)
             ' Save and Abandon need a disk-backed document with changes; an Unsaved document
             ' has to go through Save As.
             Dim bEdittedAndLoaded As Boolean = Not (Me.m_NoteBook Is Nothing) And _
@@ -658,7 +657,7 @@ Partial Friend Class Main
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.AbandonChanges), bEdittedAndLoaded)
             ' Close is withheld for the system document and when nothing is loaded.
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Close), (Me.p_LoadStatus = EMainLoadStatus.Unsaved) Or (Me.p_LoadStatus = EMainLoadStatus.NameDocument))
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.FileLoad), True)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[Open]), True)
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Quit), True)
             Dim sText As String = ""
             ' Recent-file entries use command ids 1 to 10, the blank items registered in the
@@ -676,15 +675,15 @@ Partial Friend Class Main
             ' below.
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Print), bDocIsLoaded)
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.PrintPreview), bDocIsLoaded)
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.PrintPageSetup), bDocIsLoaded)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.PrintOption_PageSetup), bDocIsLoaded)
 
         End If
 
 
         Dim cCm_Records As CCmdManager = Me.p_cmRecordings
         If Not cCm_Records Is Nothing Then
-            cCm_Records.SetCmdEnableState(CInt(ECmdsEdit.Undo), m_RecordCenter.p_bUndoAvailable)
-            cCm_Records.SetCmdEnableState(CInt(ECmdsEdit.Redo), m_RecordCenter.p_bRedoAvailable)
+            cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Undo), m_RecordCenter.p_bUndoAvailable)
+            cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Redo), m_RecordCenter.p_bRedoAvailable)
         End If
 
         Dim cCm_View As CCmdManager = Me.p_cmView
@@ -741,7 +740,7 @@ Partial Friend Class Main
     Public Shared Function SaveNoteBookToFile(ByVal notebook As CNoteBook, ByVal sFilePath As String, ByVal Volume As EVolume) As Boolean
         ' Node files go through the notebook's own writer; everything else is written as plain
         ' text from GetTextVersion. Returns False on any failure, including a null notebook,
-        ' and shows message boxes only at EVolume.Normal.
+        ' and shows message boxes only at EVolume.Load.
         Dim bResult As Boolean = False
         If Not notebook Is Nothing Then
             If Not notebook Is Nothing Then
@@ -755,7 +754,7 @@ Partial Friend Class Main
                     Try
                         fileW = My.Computer.FileSystem.OpenTextFileWriter(sFilePath, False)
                     Catch ex As Exception
-                        If Volume = EVolume.Normal Then
+                        If Volume = EVolume.Load Then
                             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Error saving '" & sFilePath & "'")
                         End If
                         fileW = Nothing
@@ -767,7 +766,7 @@ Partial Friend Class Main
                             fileW.Close()
                             bResult = True
                         Catch ex As Exception
-                            If Volume = EVolume.Normal Then
+                            If Volume = EVolume.Load Then
                                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Error saving '" & sFilePath & "'")
                             End If
                             fileW = Nothing
@@ -775,7 +774,7 @@ Partial Friend Class Main
                     End If
                 End If
             Else
-                If Volume = EVolume.Normal Then
+                If Volume = EVolume.Load Then
                     MsgBox("No document loaded.", MsgBoxStyle.OkOnly, "Error saving '" & sFilePath & "'")
                 End If
             End If
@@ -838,7 +837,7 @@ Partial Friend Class Main
 
                     ' Saving happens before any state changes, so a failed write leaves the
                     ' loaded id, the title and the change flag as they were.
-                    If Not SaveToFile(sFilePath, EVolume.Normal) Then
+                    If Not SaveToFile(sFilePath, EVolume.Load) Then
                         Return EResult.NotOk
                     End If
 
@@ -886,7 +885,7 @@ Partial Friend Class Main
     End Sub
     Public Sub Cmd_Save()
         If Me.p_bLoadedWithDocFromDisk Then
-            If SaveToFile(p_sLoadedFilePath, EVolume.Normal) Then
+            If SaveToFile(p_sLoadedFilePath, EVolume.Load) Then
                 m_RecordCenter.ResetChangeFlag()
             End If
         End If
@@ -933,7 +932,7 @@ Partial Friend Class Main
 
             If bSaveNow Then
                 If p_bLoadedWithDocFromDisk Then
-                    bUnloadNow = SaveToFile(Me.p_sLoadedFilePath(), EVolume.Normal)
+                    bUnloadNow = SaveToFile(Me.p_sLoadedFilePath(), EVolume.Load)
                 Else
                     ' An unsaved document goes through Save As, and cancelling that dialog
                     ' returns False, so the document stays.
@@ -994,7 +993,7 @@ Partial Friend Class Main
         Select Case eFileType
             Case EFiletype.NodeFile
                 Dim MultiFile As SubStreams.CMultiStream
-                MultiFile = CMultiStream.OpenMultiStreamFile(sFilePath, FileMode.Open, EFileShare.ReadWrite, sError)
+                MultiFile = CMultiStream.OpenMultiStreamFile(sFilePath, FileMode.Open, EFileShare.ReadWrite_NoShare, sError)
                 If sError = "" Then
                     ' The notebook content lives in the substream named "Main" of the
                     ' multistream file.
@@ -1396,7 +1395,7 @@ Partial Friend Class Main
                 bOk = False
                 If (MsgBox("Do you want to create it?", MsgBoxStyle.YesNo, "'" & ShortenFilePath(sFilePath) & "' does not exist.") = MsgBoxResult.Yes) Then
                     Dim notebook As CNoteBook = Me.MakeNewMinimumNotebook()
-                    bOk = SaveNoteBookToFile(notebook, sFilePath, EVolume.Normal)
+                    bOk = SaveNoteBookToFile(notebook, sFilePath, EVolume.Load)
                 End If
             End If
             If bOk Then
@@ -1506,27 +1505,27 @@ Partial Friend Class Main
                         Me.Cmd_SaveAs()
                     Case CInt(ECmdsFile.Save)
                         Me.Cmd_Save()
-                    Case CInt(ECmdsFile.FileLoad)
+                    Case CInt(ECmdsFile.[Open])
                         Me.Cmd_Load()
                     Case CInt(ECmdsFile.Close)
                         Me.Cmd_Close()
-                    Case CInt(ECmdsFile.FileNew)
+                    Case CInt(ECmdsFile.[New])
                         Me.Cmd_New()
                     Case CInt(ECmdsFile.AbandonChanges)
                         Me.Cmd_Abandon()
                     Case CInt(ECmdsFile.Quit)
                         Me.Cmd_Quit()
-                    Case CInt(ECmdsFile.PrintPageSetup)
+                    Case CInt(ECmdsFile.PrintOption_PageSetup)
                         Me.Cmd_PageSetup()
                     Case CInt(ECmdsFile.PrintPreview)
                         Me.Cmd_PrintPreview()
                     Case CInt(ECmdsFile.Print)
                         Me.Cmd_Print()
-                    Case CInt(ECmdsFile.PreviousConnection1) To CInt(ECmdsFile.PreviousConnection10)
+                    Case CInt(ECmdsFile.PrevCon_1) To CInt(ECmdsFile.PrevCon_10)
                         ' Recent-file commands map to one-based slots in m_aPrevCons; the
                         ' first of them opens slot 1.
-                        Me.Cmd_PreviousConnection(CmdId - CInt(ECmdsFile.PreviousConnection1) + 1)
-                    Case CInt(ECmdsFile.HelpIndex)
+                        Me.Cmd_PreviousConnection(CmdId - CInt(ECmdsFile.PrevCon_1) + 1)
+                    Case CInt(ECmdsFile.Help)
                 End Select
                 '----------------------------------------------------------------------------------------------------------------------
 #End Region
@@ -1535,10 +1534,10 @@ Partial Friend Class Main
                 '----------------------------------------------------------------------------------------------------------------------
             Case "Records"
                 Select Case CmdId
-                    Case CInt(ECmdsEdit.Undo)
+                    Case CInt(ECmdsRecords.Undo)
                         g_FeatureFlags = g_FeatureFlags Or FWaspPadFeatureFlags.Undo
                         Me.m_RecordCenter.Undo()
-                    Case CInt(ECmdsEdit.Redo)
+                    Case CInt(ECmdsRecords.Redo)
                         g_FeatureFlags = g_FeatureFlags Or FWaspPadFeatureFlags.Undo
                         Me.m_RecordCenter.Redo()
                 End Select
@@ -1600,13 +1599,13 @@ Partial Friend Class Main
                 '----------------------------------------------------------------------------------------------------------------------
             Case "Significant"
                 Select Case CmdId
-                    Case ECmdsSponsor.BrabeVik
+                    Case ECmdsSponsor.LordadorHomePage
                         OpenUrl("http://www.datatool.example")
-                    Case ECmdsSponsor.TorriTia
+                    Case ECmdsSponsor.SponsorHome
                         OpenUrl("http://www.bluefield.example")
-                    Case ECmdsSponsor.ProductsPage
+                    Case ECmdsSponsor.SponsorsProductsPage
                         OpenUrl("http://www.bluefield.example/Products.html")
-                    Case ECmdsSponsor.WaspPad
+                    Case ECmdsSponsor.WaspPadHomePage
                         OpenUrl("http://www.bluefield.example/WaspPad.html")
                 End Select
 #End Region

@@ -184,7 +184,7 @@ Namespace NodeView
             End Get
         End Property
 
-        Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As System.Drawing.Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor
+        Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As System.Drawing.Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor Implements IBlock.p_MouseOverCursor
             Get
                 Return Cursors.Hand
             End Get

@@ -104,7 +104,7 @@ Namespace NodeView
         ''' <summary>
         ''' The cursor shape comes from the bound content, not from this run.
         ''' </summary>
-        Public Overridable ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As System.Windows.Forms.Cursor
+        Public Overridable ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As System.Windows.Forms.Cursor Implements IBlock.p_MouseOverCursor
             Get
                 Return m_Text.p_MouseOverCursor
             End Get

@@ -22,7 +22,7 @@ Friend Class CContentChange_zoom
 #End Region
 
 #Region " ICC "
-    Public Sub Apply(ByVal NoteSource As INodelistContainer, ByVal iScale As Integer, ByVal notebook As NoteTree.CNoteBook) Implements IContentChange.Apply
+    Public Sub Apply(ByVal NoteSource As INodelistContainer, ByVal iScale As Integer, ByVal notebook As NoteTree.CNoteBook)
         Dim rack As NoteTree.CRackOfNotes = NoteSource.p_zNotes
         ' An empty key means the top-level rack; a key that is not found falls back to that rack
         ' too.

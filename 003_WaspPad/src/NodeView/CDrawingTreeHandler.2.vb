@@ -1,8 +1,6 @@
 Imports System.Math
-Imports WaspPad.Math
 Imports WaspPad.NoteTree
 Imports System.Windows.Forms
-Imports WaspPad.Editing
 Imports WaspPad.NodeView
 Namespace NodeView
 Partial Class CDrawingTreeHandler
@@ -18,10 +16,10 @@ Partial Class CDrawingTreeHandler
 	''' <summary>
 	''' Only Text is built; any other type fails an assert in debug and returns Nothing.
 	''' </summary>
-	Friend Function CreateNewContent(ByVal eContent As Contents.EContentType) As IContent
+	Friend Function CreateNewContent(ByVal eContent As NoteTree.EContentType) As IContent
 		Try
 			Select Case eContent
-				Case Contents.EContentType.Text : Return New NoteTree.CContentText
+				Case NoteTree.EContentType.Text : Return New NoteTree.CContent_Text
 				Case Else : Throw New System.ArgumentOutOfRangeException
 			End Select
 		Catch ex As System.ArgumentOutOfRangeException

@@ -1,7 +1,5 @@
 Imports WaspPad.NoteTree
 Imports System.Windows.Forms
-Imports WaspPad.Activation
-Imports WaspPad.NoteTree.Export
 
 Namespace NodeView
 Partial Class CDrawingTreeHandler

@@ -6,7 +6,7 @@ Friend Class CHashtable_Nodes
     ''' Keyed by the node's p_sKey.
     ''' </summary>
     Public Overloads Sub Add(ByVal tn As CNode)
-        MyBase.Add(tn.p_sKey, tn)
+        MyBase.Add(tn, tn.p_sKey)
 
     End Sub 'Add
     ''' <summary>

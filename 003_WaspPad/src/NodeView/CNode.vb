@@ -107,7 +107,7 @@ Friend Class CNode
   '##
   '##  Block list cache stuff
   '##
-  Default Public Property m_zBlocks(Optional ByVal iCol As Integer = 0) As Collection(Of IBlock)
+  Default Public Property m_zBlocks(ByVal iCol As Integer) As Collection(Of IBlock)
     Get
       ' Only column 0 is read in this class. An out-of-range column returns Nothing instead of
       ' throwing.
@@ -214,7 +214,7 @@ Friend Class CNode
     Dim old As Rectangle = p_scdRectHeaderLine
     ' The old header rectangle is read before reformatting so a change can be detected. The stream
     ' is opened read-only on the tree's bound file for the layout and closed at the end.
-    Dim msd1 As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read)
+    Dim msd1 As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
 
     'change the value
     EnsureHeadInterfaceSizePrecalcs(GetFaceWidthFromCachedValues, _
@@ -746,7 +746,7 @@ Friend Class CNode
   '//////////////////////////// setup and instance management
 
   '//////////////// Content
-  Friend ReadOnly Property p_notesBoundSublist() As WaspPad.NoteTree.CRackOfNotes
+  Friend ReadOnly Property p_notesBoundSublist() As WaspPad.NoteTree.CRackOfNotes Implements INodelistContainer.p_notesBoundSublist
     Get
       Return m_noteBoundTo.Notes
     End Get
@@ -1036,7 +1036,7 @@ Friend Class CNode
 #Region "  scaling"
 
   '////////////// Note (note must be same as for contetn)
-  Friend ReadOnly Property p_iNetRelScale() As Integer
+  Friend ReadOnly Property p_iNetRelScale() As Integer Implements INodelistContainer.p_iNetRelScale
     Get
       ' Needs a parent rack; DtoR, RtoD and RptToDpt convert with this scale.
       Return p_rnParent.p_iNetRelScale

@@ -42,7 +42,7 @@ Friend Class CRecord_Expansion
         End If
     End Sub
 
-    Sub ApplySelRecAfter()
+    Sub ApplySelRecAfter() Implements WaspPad.central.IRecord.ApplySelRecAfter
         If Me.m_selrecAfter IsNot Nothing Then _
               Me.m_selrecAfter.Apply(m_tree)
     End Sub

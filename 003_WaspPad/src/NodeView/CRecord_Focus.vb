@@ -38,7 +38,7 @@ Friend Class CRecord_Focus
         End If
     End Sub
 
-    Public Sub ApplySelRecAfter()
+    Public Sub ApplySelRecAfter() Implements WaspPad.central.IRecord.ApplySelRecAfter
         If m_selrecAfter IsNot Nothing Then m_selrecAfter.Apply(m_tree)
     End Sub
 

@@ -3,8 +3,6 @@ Option Strict On
 
 Imports WaspPad.NoteTree.ModNotes
 Imports WaspPad.Cmds
-Imports WaspPad.Commander
-Imports WaspPad.Definitions
 Imports System.Drawing.Drawing2D
 
 Namespace NodeView
@@ -66,8 +64,8 @@ Partial Friend Class CTree
                 ' The surviving text is the top note up to the top end plus the bottom note after
                 ' the bottom end. It is merged into the top note, keeping at least one block even
                 ' when both parts are empty.
-                Dim znDel As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocTop.CopyContentBeforeCe(ceSocBeTop)
-                Dim znDelAfter As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocBottom.CopyContentAfterCe(ceSocBeBottom)
+                Dim znDel As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocTop.CopyContentBeforeCe(ceSocBeTop, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
+                Dim znDelAfter As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocBottom.CopyContentAfterCe(ceSocBeBottom, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
 
                 Dim zNew As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = MergeContentLists(znDel, znDelAfter, EEnsureAlleastOneBlock.Yes)
 
@@ -81,7 +79,7 @@ Partial Friend Class CTree
                 ' When both ends are in one note, the content change alone covers the deletion, so
                 ' no notes are deleted or moved.
                 If SameNode = False Then
-                    rnt.CreatDelSel(WaspPad.NoteTree.EDelTraverseMode.Pre, rntSocTop, rntSocBottom, zmover, zdReinsert)
+                    rnt.CreatDelSel(WaspPad.NoteTree.EDelTraverseMode.Pre, rntSocTop, rntSocBottom, zmover, zdReinsert, WaspPad.NoteTree.eBase.Normal, 0, False)
                 End If
 
                 Dim skey = ""
@@ -438,7 +436,7 @@ Partial Friend Class CTree
         End Get
     End Property
 
-    ReadOnly Property p_iNetRelScale() As Integer
+    ReadOnly Property p_iNetRelScale() As Integer Implements INodelistContainer.p_iNetRelScale
         Get
             Return m_iScale
         End Get

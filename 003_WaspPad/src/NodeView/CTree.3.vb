@@ -1,12 +1,9 @@
 Imports System.Collections.ObjectModel
 
-Imports WaspPad.CAtExtensions
 Imports WaspPad.NoteTree
-Imports WaspPad.NoteTree.NoteTreeExtensions
 Imports WaspPad.central
 
 Imports SubStreams
-Imports SystemServices
 
 Namespace NodeView
 Partial Friend Class CTree
@@ -861,7 +858,7 @@ Partial Friend Class CTree
             ' The bound file is opened read-only for the recache and closed right after it.
             Dim ms As CMultiStream_Delaid = New CMultiStream_Delaid(Me.p_sBoundFile _
                                 , IO.FileMode.Open _
-                                , EFileShare.ReadOnly)
+                                , EFileShare.Read_Shared)
             nodeTarget.EnsureInterfacePrecalcs(New CRecacheInfo(nodeTarget, Me, ms, Me.m_RenderDest), nodeTarget.p_scdTop, iiLevel, iNodeIndent)
             ms.Close()
 
@@ -892,7 +889,7 @@ Partial Friend Class CTree
 
         Dim ms As CMultiStream_Delaid = New CMultiStream_Delaid(Me.p_sBoundFile _
                     , IO.FileMode.Open _
-                    , EFileShare.ReadOnly)
+                    , EFileShare.Read_Shared)
         nodesTarget.EnsureInterfacePrecalcs(New CRecacheInfo(nodesTarget, Me, ms, Me.m_RenderDest), nodesTarget.p_dTop, iiLevel, iNodeIndent)
         ms.Close()
 

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports WaspPad.central.ModNotes
 
 
 Namespace NodeView
@@ -38,7 +37,7 @@ Partial Friend Class CTree
             With contentChange
                 .m_keyNoteTarget = noteAbove.p_sKey
                 .m_zOldContent = noteAbove.CopyContent()
-                .m_zNewContent = MergeContentLists(noteAbove.m_content, noteAt.m_content, EEnsureAlleastOneBlock.Yes)
+                .m_zNewContent = MergeContentLists(noteAbove.m_zContentItems(0), noteAt.m_zContentItems(0), EEnsureAlleastOneBlock.Yes)
             End With 'contentchange
 
             'record deletion component
@@ -87,7 +86,7 @@ Partial Friend Class CTree
         With contentChange
             .m_keyNoteTarget = note1st.p_sKey
             .m_zOldContent = note1st.CopyContent()
-            .m_zNewContent = MergeContentLists(note1st.m_content, note2nd.m_content, EEnsureAlleastOneBlock.Yes)
+            .m_zNewContent = MergeContentLists(note1st.m_zContentItems(0), note2nd.m_zContentItems(0), EEnsureAlleastOneBlock.Yes)
         End With 'contentchange
 
         'record deletion component
@@ -216,7 +215,7 @@ Partial Friend Class CTree
         Dim contentChange As CContentChange, selrecBefore As ISelectionRecord, selrecAfter As ISelectionRecord
 
         'get copies of content before deleting
-        Dim contentOld As Collections.ObjectModel.Collection(Of NoteTree.IContent) = NoteTree.ModNotes.CopyContentList(noteAt.m_content)
+        Dim contentOld As Collections.ObjectModel.Collection(Of NoteTree.IContent) = NoteTree.ModNotes.CopyContentList(noteAt.m_zContentItems(0))
 
         'record deletion component
         Dim zdeletions As New Collections.ObjectModel.Collection(Of CDeletion)
@@ -241,7 +240,7 @@ Partial Friend Class CTree
         noteAt.DeleteObject(ceToDelete)
 
         'get copy of content after deleting
-        Dim contentNew As Collections.ObjectModel.Collection(Of NoteTree.IContent) = NoteTree.ModNotes.CopyContentList(noteAt.m_content)
+        Dim contentNew As Collections.ObjectModel.Collection(Of NoteTree.IContent) = NoteTree.ModNotes.CopyContentList(noteAt.m_zContentItems(0))
 
         contentChange = New CContentChange
         With contentChange
@@ -325,7 +324,7 @@ Partial Friend Class CTree
 
 #Region "Keyboard Navigation Methods"
 
-    Delegate Sub deligateOnNavigate(ByVal e As Navigate.Navigation)
+    Delegate Sub deligateOnNavigate(ByVal e As Navigate.CEventArgs_Navigate)
     Friend Function StandardCmdKeyNavigation(nav As Navigate.Navigation, OnNavigate As deligateOnNavigate) As Boolean
 
         If nav.m_NavType <> Navigate.ENavType.None Then
@@ -811,7 +810,7 @@ Partial Friend Class CTree
 
         Me.m_CmdManager_Repository = cmr
 
-        Me.p_ContextMenuStrip = Cmds.modToolStripManagement.g_contextmenustripTreeView()
+        Me.p_ContextMenuStrip = Cmds.modToolStripManagement.g_contextmenustripTreeView
         Me.m_RecordCenter = RecordCenter
 
         Me.BackColor = Color.White
@@ -957,7 +956,7 @@ Partial Friend Class CTree
         If Not m_Selection Is Nothing Then
             ClearSelection()
         End If
-        Dim st As CAt
+        Dim st As CSelection
         st = m_Selection
 
     End Sub
@@ -1062,21 +1061,11 @@ Partial Friend Class CTree
 #End Region
 
 #Region "Sweep Selection State Machine"
-    Public Enum ESweepMode
-        None
-        ContentSweep
-        BlockSweep
-    End Enum
     Private m_SweepMode As ESweepMode = ESweepMode.None
 
 #End Region
 
 #Region "Drag and Drop Selection State Machine"
-    Public Enum EDragType
-        None
-        Content
-        [Static]
-    End Enum
     Private m_DragType As EDragType = EDragType.None
 #End Region
 

@@ -916,7 +916,7 @@ Namespace NodeView
 
                     ' The bound file stays open for reading while nodes recache their layout. It
                     ' is closed after the root format.
-                    Dim ms As New CMultiStream_Delaid(p_sBoundFile, IO.FileMode.Open, EFileShare.Read)
+                    Dim ms As New CMultiStream_Delaid(p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
                     Dim rcharinfo As New CRecacheInfo(g, Nodes.p_iNetRelScale, 0, m_scPageWidth, m_RenderDest, ms, m_TempStore)
                     Dim iIndent As Int32
 
@@ -1335,7 +1335,7 @@ Namespace NodeView
             m_nodeDownOn = Nothing
         End Sub
 
-        Public ReadOnly Property p_treeParent() As CTree
+        Public ReadOnly Property p_treeParent() As CTree Implements INodelistContainer.p_treeParent
             Get
                 Return Me
             End Get
@@ -1353,7 +1353,7 @@ Namespace NodeView
             End Get
         End Property
 
-        Public ReadOnly Property p_notesBoundSublist() As CRackOfNotes
+        Public ReadOnly Property p_notesBoundSublist() As CRackOfNotes Implements INodelistContainer.p_notesBoundSublist
             Get
                 Return m_rackofnotesBoundTo
             End Get

@@ -1,5 +1,4 @@
 Imports WaspPad.NoteTree
-Imports WaspPad.WordProcessing
 Imports WaspPad.central
 Imports WaspPad.Cmds
 Imports WaspPad.Window
@@ -108,7 +107,7 @@ Partial Friend Class CTree
             m_bFind_CaseSensitive = frm.p_bCaseSensitive
             m_bFind_WholeWord = frm.p_bWholeWord
             ' A new search always starts at the first top-level note, offset 0.
-            FindFrom(m_NoteSource.Notes(0), 0)
+            FindFrom(m_NoteSource.Notes.Note(0), 0)
         End If
     End Sub
 
@@ -300,17 +299,6 @@ Partial Friend Class CTree
     End Class
 
 
-    Public Enum EEnd
-        None
-        Top
-        Bottom
-    End Enum
-
-    Friend Class CAtInitial
-        Friend m_End As EEnd = CTree.EEnd.None
-        Friend m_ep As CAt = Nothing
-
-    End Class
 #End Region
 
     Public Class CTimerScroll
@@ -326,24 +314,12 @@ Partial Friend Class CTree
         BckSpace = 1
     End Enum
 
-    Public Enum EDragType
-        None = 0
-        Text = 1
-        NoteListImg = 2
-        URL = 3
-    End Enum
-
     Public Enum EEnsureAlleastOneBlock
         Yes = 0
         no = 1
     End Enum
 
     Public Enum EMoveChildrenToNew
-        Yes = 0
-        No = 1
-    End Enum
-
-    Public Enum ESameList
         Yes = 0
         No = 1
     End Enum
@@ -382,7 +358,6 @@ Partial Friend Class CTree
     Public Delegate Sub Event_RequestFocusEventHandler(ByVal sender As Object, ByVal e As CEventArgs_RequestFocus)
     Public Delegate Sub Event_UnusedNodeNavigationEventHandler(ByVal sender As Object, ByVal e As WaspPad.Navigate.CEventArgs_Navigate)
     Public Delegate Sub MyInvlaidateDelegateType(ByVal r As Rectangle)
-    Public Delegate Sub deligateOnNavigate(ByVal e As WaspPad.Navigate.CEventArgs_Navigate)
 
 End Class
 End Namespace

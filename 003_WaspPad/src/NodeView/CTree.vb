@@ -295,11 +295,11 @@ Partial Friend Class CTree
                     End If
                 End If
 
-                .SetCmdEnableState(CTree.ECmd_Edit.Cut, be)
-                .SetCmdEnableState(CTree.ECmd_Edit.Copy, be)
+                .SetCmdEnableState(ECmdsEdit.Cut, be)
+                .SetCmdEnableState(ECmdsEdit.Copy, be)
                 ' Paste needs both a caret or selection and clipboard data in one of the three
                 ' accepted formats.
-                .SetCmdEnableState(CTree.ECmd_Edit.Paste, selType <> ESelType.None And bPastable)
+                .SetCmdEnableState(ECmdsEdit.Paste, selType <> ESelType.None And bPastable)
 
                 Dim bFormatting As Boolean = False
 
@@ -312,11 +312,11 @@ Partial Friend Class CTree
                     End If
                 End If
 
-                .SetCmdEnableState(CTree.ECmd_Edit.Properties, bFormatting)
+                .SetCmdEnableState(ECmdsEdit.Properties, bFormatting)
 
-                .SetCmdEnableState(CTree.ECmd_Edit.SelectAll, True)
+                .SetCmdEnableState(ECmdsEdit.Find, True)
                 ' Find next also needs a caret node to search from.
-                .SetCmdEnableState(CTree.ECmd_Edit.FindNext, p_bFindNextAvailable And Not p_nodeCaretAt Is Nothing)
+                .SetCmdEnableState(ECmdsEdit.FindNext, p_bFindNextAvailable And Not p_nodeCaretAt Is Nothing)
             End If
         End With
 
@@ -329,10 +329,10 @@ Partial Friend Class CTree
                 Dim b As Boolean = (Me.GetSelectionType() = ESelType.Insertion Or _
                                     Me.GetSelectionType() = ESelType.Content)
 
-                .SetCmdEnableState(CTree.ECmd_Insert.Text, b)
-                .SetCmdEnableState(CTree.ECmd_Insert.Hyperlink, b)
-                .SetCmdEnableState(CTree.ECmd_Insert.Picture, b)
-                .SetCmdEnableState(CTree.ECmd_Insert.HorizontalRule, b)
+                .SetCmdEnableState(ECmdsInsert.Chckbox, b)
+                .SetCmdEnableState(ECmdsInsert.URL, b)
+                .SetCmdEnableState(ECmdsInsert.Picture, b)
+                .SetCmdEnableState(ECmdsInsert.Clip, b)
             End If
         End With
         Dim cmSelection As WaspPad.Cmds.CCmdManager = p_cmSelection
@@ -349,18 +349,18 @@ Partial Friend Class CTree
                     bSoloExpandable = GetSoloIndicatedNode().m_noteBoundTo.Notes.Count > 0
 
                 End If
-                .SetCmdEnableState(CTree.ECmd_Selection.Raise, bSelectedNodes Or bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.Lower, bSelectedNodes Or bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.AddTruck, bSelectedNodes)
-                .SetCmdEnableState(CTree.ECmd_Selection.Delete, bSelectedNodes Or bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.Detach, bSelectedNodes Or bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.Focus, bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.Coalasce, bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.Split, bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.CoalasceToRoot, bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.SplitToTree, bSoloIndicated)
-                .SetCmdEnableState(CTree.ECmd_Selection.SoloBind, p_bIsSoloBound)
-                .SetCmdEnableState(CTree.ECmd_Selection.UnBind, bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.MoveNodeUp, bSelectedNodes Or bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.MoveNodeDown, bSelectedNodes Or bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.AddColumn, bSelectedNodes)
+                .SetCmdEnableState(ECmdsSelection.DeleteNodes, bSelectedNodes Or bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.Indent, bSelectedNodes Or bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.Outdent, bSelectedNodes Or bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.EnlargeList, bSelectionPresent)
+                .SetCmdEnableState(ECmdsSelection.ShrinkList, bSelectionPresent)
+                .SetCmdEnableState(ECmdsSelection.Focus, bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.SortSublistUp, bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.SortSublistDown, bSoloIndicated)
+                .SetCmdEnableState(ECmdsSelection.FocusOnRoot, p_bIsSoloBound)
             End If
         End With
     End Sub
@@ -469,7 +469,7 @@ Partial Friend Class CTree
         If nlist.m_zSubNotes.Count > 0 Then
             Dim sStream As New IO.MemoryStream
             Dim write As New IO.BinaryWriter(sStream)
-            Dim w As New CWriter(write, Nothing, EImgDest.Stream, New SubStreams.CMultiStream_Delaid(m_NoteSource.p_sMultiFile, IO.FileMode.Open, SubStreams.EFileShare.SharedRead), p_treeParent.m_NoteSource.p_TempStore)
+            Dim w As New CWriter(write, Nothing, EImgDest.Stream, New SubStreams.CMultiStream_Delaid(m_NoteSource.p_sMultiFile, IO.FileMode.Open, SubStreams.EFileShare.Read_Shared), p_treeParent.m_NoteSource.p_TempStore)
 
             nlist.ClearKeys()
             nlist.WriteToBw_io(w)

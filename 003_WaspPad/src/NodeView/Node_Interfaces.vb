@@ -21,6 +21,9 @@ Namespace NodeView
 #Region "Access to Neighbor Objects"
     ReadOnly Property p_zNotes() As CRackOfNotes
     ReadOnly Property p_Nodes() As CRackOfNodes
+    ReadOnly Property p_treeParent() As CTree
+    ReadOnly Property p_notesBoundSublist() As CRackOfNotes
+    ReadOnly Property p_iNetRelScale() As Integer
 #End Region
 #Region "Notes Interface"
     ''' <summary>

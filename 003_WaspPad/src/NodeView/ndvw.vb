@@ -544,7 +544,7 @@ Friend Class CSelection
 
                     For index1 = ep1.m_indexAt To ep2.m_indexAt
                         ngSib.m_znOn.Add( _
-                                    noteSib.p_notesParent(index1) _
+                                    noteSib.p_notesParent.Note(index1) _
                                 )
                     Next
 
@@ -556,7 +556,7 @@ Friend Class CSelection
                                 To noteSib.p_notesParent.Count - 1
 
                         ngSib.m_znAfter.Add( _
-                                    noteSib.p_notesParent(index1) _
+                                    noteSib.p_notesParent.Note(index1) _
                                 )
                     Next
 
@@ -634,6 +634,13 @@ Friend Class CRenderInfo
 
     Public Sub NullInit()
 
+    End Sub
+
+    Public Sub New(ByVal g As System.Drawing.Graphics, ByVal SelectionTraverse As CSelectionTraverse, ByVal RenderDest As ERenderDest)
+        m_graphics = g
+        m_scsClip = System.Drawing.Rectangle.Round(g.ClipBounds)
+        m_SelectionTraverse = SelectionTraverse
+        m_RenderDest = RenderDest
     End Sub
 
     'This is for when a cell is coming into being, and has inherited this 

@@ -79,7 +79,7 @@ Friend Class CContent_CheckBox
         w.m_bw.Write(m_bState)
     End Sub
 
-    ReadOnly Property p_ContentType() As EContentType
+    ReadOnly Property p_ContentType() As EContentType Implements IContent.p_ContentType
         Get
             Return EContentType.Check
         End Get

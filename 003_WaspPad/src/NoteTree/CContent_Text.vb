@@ -133,7 +133,7 @@ Friend Class CContent_Text
         w.m_bw.Write(m_sText)
     End Sub
 
-    Friend Overridable ReadOnly Property p_ContentType() As EContentType
+    Friend Overridable ReadOnly Property p_ContentType() As EContentType Implements IContent.p_ContentType
         Get
             Return EContentType.Text
         End Get

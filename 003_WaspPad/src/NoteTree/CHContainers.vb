@@ -9,7 +9,7 @@ Friend Class CHashtable_Notes
     Inherits general.CHashtable
 
     Public Overloads Sub Add(ByVal tn As CNote)
-        MyBase.Add(tn.p_sKey, tn)
+        MyBase.Add(tn, tn.p_sKey)
     End Sub
     Public Overloads Function Item(ByVal sNodeId As String) As CNote
         Return DirectCast(MyBase.Item(sNodeId), CNote)

@@ -38,7 +38,7 @@ Friend Class CNote
     ''' Reading any column of zero or more creates cells up to it, so this getter can grow m_zCells.
     ''' A negative column reads Nothing and ignores a set.
     ''' </summary>
-    Default Public Property m_zContentItems(Optional ByVal iCol As Integer = 0) As ObjectModel.Collection(Of IContent)
+    Default Public Property m_zContentItems(ByVal iCol As Integer) As ObjectModel.Collection(Of IContent)
         Get
             Dim cell As CCell = p_cell(iCol)
             If cell IsNot Nothing Then
@@ -915,7 +915,7 @@ Friend Class CNote
         Dim bw As BinaryWriter
         Dim ms As New MemoryStream
         bw = New BinaryWriter(ms)
-        Dim w As New CWriter(bw, Nothing, EImgDest.Stream, New SubStreams.CMultiStream_Delaid(m_bookParent.p_sMultiFile, FileMode.Open, SubStreams.EFileShare.Read), m_bookParent.p_TempStore)
+        Dim w As New CWriter(bw, Nothing, EImgDest.Stream, New SubStreams.CMultiStream_Delaid(m_bookParent.p_sMultiFile, FileMode.Open, SubStreams.EFileShare.Read_Shared), m_bookParent.p_TempStore)
         WriteToBw_io(w)
         abData = ms.GetBuffer()
         info.AddValue("binary", abData)

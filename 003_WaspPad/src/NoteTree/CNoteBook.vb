@@ -282,7 +282,7 @@ Friend Class CNoteBook
 
 
             If sErr2 = "" Then
-                mstream = SubStreams.CMultiStream.OpenMultiStreamFile(sFilePath, IO.FileMode.OpenOrCreate, SubStreams.EFileShare.Read, sErr2)
+                mstream = SubStreams.CMultiStream.OpenMultiStreamFile(sFilePath, IO.FileMode.OpenOrCreate, SubStreams.EFileShare.ReadWrite_NoShare, sErr2)
                 If mstream Is Nothing And sErr2 = "" Then
                     sErr2 = "File Error."
                 End If
@@ -293,7 +293,7 @@ Friend Class CNoteBook
             End If
 
             If sErr2 = "" Then
-                Dim s As SubStreams.CSubStream = mstream.OpenSubStream("Main", SubStreams.CMultiStream.ECreateIfDoesNotExist.enDoCreate, sErr2)
+                Dim s As SubStreams.CSubStream = mstream.OpenSubStream("Main", SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, sErr2)
 
                 If sErr2 = "" Then
                     Dim bw As New IO.BinaryWriter(s)

@@ -35,6 +35,7 @@ Namespace NoteTree
 #Region "Carret"
     ReadOnly Property p_exactLen() As Integer
 #End Region
+    ReadOnly Property p_ContentType() As EContentType
 #Region "Linear"
     'Linear access to content atoms
     Sub InsertObject(ByVal exactAt As Integer, ByVal value As Object)

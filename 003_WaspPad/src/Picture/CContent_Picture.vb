@@ -78,6 +78,29 @@ Partial Friend Class CContent_Picture
         m_size = size
     End Sub
 
+    Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Reads the layout WriteToBw_io writes. An embedded image goes into the temp store under a new
+    ''' negative id.
+    ''' </summary>
+    Public Sub ReadFromBr(ByVal r As general.CReader) Implements NoteTree.IContent.ReadFromBr
+        If r.m_br.ReadInt16 = 23403 Then
+            m_size.Width = r.m_br.ReadInt32
+            m_size.Height = r.m_br.ReadInt32
+            If r.m_br.ReadBoolean Then
+                Dim img As Image = general.ReadImgFromBr(r.m_br)
+                m_id = 0
+                If img IsNot Nothing And r.m_temp IsNot Nothing Then m_id = r.m_temp.WriteImg(img)
+            Else
+                m_id = r.m_br.ReadInt32
+            End If
+        Else
+            general.gStop()
+        End If
+    End Sub
+
     Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As NodeView.CTree) Implements NoteTree.IContent.ServiceUserPropertyEditRequest
     End Sub
 
@@ -127,7 +150,7 @@ Partial Friend Class CContent_Picture
         Return NoteTree.EDeleteContent.Yes
     End Function
 
-    Public ReadOnly Property p_ContentType() As NoteTree.EContentType
+    Public ReadOnly Property p_ContentType() As NoteTree.EContentType Implements NoteTree.IContent.p_ContentType
         Get
             Return NoteTree.EContentType.Picture
         End Get
@@ -439,7 +462,7 @@ Friend Class CBlock_Picture
         End If
         Return EPicHndlBit.Body
     End Function
-    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As Cursor
+    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As Cursor Implements NodeView.IBlock.p_MouseOverCursor
         Get
             Select Case GetHandleBit(scsBlockRect, scAt)
                 Case EPicHndlBit.Right

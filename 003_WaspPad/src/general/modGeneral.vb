@@ -79,8 +79,8 @@ Module modGeneral
         ' Positive ids come from the multistream under their decimal name and negative ids from
         ' the temp store. Zero or a missing store returns Nothing.
         If id > 0 And Not msStore Is Nothing Then
-            If msStore.Open(EVolume.RW) Then
-                sImg = msStore.OpenSubStream(id.ToString, CMultiStream.ECreateIfDoesNotExist.[True], "")
+            If msStore.Open(EVolume.Quiet) Then
+                sImg = msStore.OpenSubStream(id.ToString, CMultiStream.ECreateIfDoesNotExist.No, "")
             End If
         ElseIf id < 0 And Not t Is Nothing Then
             sImg = t.OpenExisting(id, System.IO.FileAccess.Read)

@@ -39,6 +39,19 @@ Friend Module modScale
     End Function
 
     ''' <summary>
+    ''' The square box of an expander or check box, centred in the first font-height column; m_scM is
+    ''' half its side.
+    ''' </summary>
+    Public Function MakeExp(ByVal iNetScale As Integer, ByVal sKey As String) As CFontRect
+        Dim scFontHeight As Integer = GetFont(iNetScale).m_iscFontHeight
+        Dim zFR As New CFontRect
+        zFR.m_scM = scFontHeight \ 3
+        Dim scInset As Integer = (scFontHeight - 2 * zFR.m_scM) \ 2
+        zFR.m_rectangle = New Rectangle(scInset, scInset, 2 * zFR.m_scM, 2 * zFR.m_scM)
+        Return zFR
+    End Function
+
+    ''' <summary>
     ''' Zooming in multiplies by 1.1 per step and zooming out by 0.9 per step, so opposite steps do
     ''' not cancel: +2 gives 1.21 but -2 gives 0.81, not 1/1.21.
     ''' </summary>
