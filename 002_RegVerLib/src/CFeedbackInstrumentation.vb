@@ -22,10 +22,10 @@ Dim reqUpdate As New CUpdateRequest
 reqUpdate.m_iCurrentNewsVersion = g_RegVerLibReg.ReadSetting_int32(ERegVerLib.IdOfLastNewsRecieved, 0)
 reqUpdate.m_idProduct = m_idProduct
 reqUpdate.m_iNewsId = m_idNewsChannel
-Dim sKnownVersion As String = g_RegVerLibReg.ReadSetting_str(ERegVerLib.NewstVersionKnown, "")
-' With no stored version, m_version keeps its default, so the service is told of no known version.
+Dim sKnownVersion As String = g_RegVerLibReg.ReadSetting_str(ERegVerLib.NewstVersionKnown, m_sVersion)
+' With no stored version, the running version is sent.
 If sKnownVersion <> "" Then
-reqUpdate.m_version.ReadFrom_sr(New CStringReader(sKnownVersion))
+reqUpdate.m_version.InitFromVersionString(sKnownVersion)
 End If
 reqUpdate.WriteTo_sw(siRequest)
 Dim sReply As String = ""
