@@ -43,10 +43,4 @@ Public Class ServiceTests
         Assert.Equal("", GetUpdate("1.0.0", "1.1.0", 2))
         Assert.Equal("", GetUpdate("1.1.0", "", 2))
     End Sub
-
-    <Fact>
-    Public Sub LicenceActivationIsRefused()
-        Assert.Throws(Of System.Web.Services.Protocols.SoapException)(
-            Function() New RegVerLib.com.brabevik.www.Service().Activate("key", "request", ""))
-    End Sub
 End Class

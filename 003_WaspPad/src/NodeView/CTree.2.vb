@@ -240,10 +240,9 @@ Partial Friend Class CTree
 
         'Not running on rem = 1,3,5
         If [rem] = 0 And p_IsActive Then
-            ' DestinationInvert flips the pixels under the caret rectangle, so drawing it twice in
-            ' one paint would cancel it out. The caret is drawn only while this view's form is the
-            ' active form.
-            g.CopyFromScreen(m_caret.m_scsRect.Location, m_caret.m_scsRect.Location, m_caret.m_scsRect.Size, CopyPixelOperation.DestinationInvert)
+            ' The caret is a filled rectangle (inverting the screen is not implemented under X11).
+            ' It is drawn only while this view's form is the active form.
+            g.FillRectangle(Brushes.Black, m_caret.m_scsRect)
         End If
 
 

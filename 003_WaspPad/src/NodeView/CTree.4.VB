@@ -803,6 +803,25 @@ Partial Friend Class CTree
 
 
         Me.m_registry = registry
+        Me.c_vscroll = New VScrollBar
+        Me.c_hscroll = New HScrollBar
+        Me.m_suspender = New CSuspender
+        Me.m_zFonts = New Collection
+        m_brushFore_UnSelected = New SolidBrush(Color.Black)
+        m_brushFore_Selected = New SolidBrush(Color.White)
+        m_brushFore_SelectedOff = New SolidBrush(Color.Black)
+        m_brushLabel_UnSelected = New SolidBrush(Color.DimGray)
+        m_brushLabel_Selected = New SolidBrush(Color.White)
+        m_brushLabel_SelectedOff = New SolidBrush(Color.Black)
+        m_brushBack_UnSelected = New SolidBrush(Color.White)
+        m_brushBack_Selected = New SolidBrush(Color.RoyalBlue)
+        m_brushBack_SelectedOff = New SolidBrush(Color.LightBlue)
+        m_penFore_UnSelectedOccupied = New Pen(Color.RoyalBlue)
+        m_penFore_UnSelected = New Pen(Color.Gray)
+        m_penFore_Selected = New Pen(Color.White)
+        m_penFore_SelectedOff = New Pen(Color.Black)
+        m_penDarkFore_UnSelected = New Pen(Color.Black)
+        m_penDashed = New Pen(Color.Gray)
         m_MyInvlaidateDelegate = AddressOf MyInvalidate
         Me.m_TempStore = Tempstore
         Me.AllowDrop = True
@@ -885,7 +904,7 @@ Partial Friend Class CTree
         ApplyCaret(g)
 
         If Not Me.m_scsDragIndicator.IsEmpty() Then
-            g.CopyFromScreen(Me.m_scsDragIndicator.Location, Me.m_scsDragIndicator.Location, Me.m_scsDragIndicator.Size, CopyPixelOperation.DestinationInvert)
+            g.FillRectangle(Brushes.Black, Me.m_scsDragIndicator)
         End If
 
 
