@@ -1441,12 +1441,12 @@ Partial Friend Class Main
 
     ''' <summary>
     ''' MyBase.OnLoad raises the Load event, so Main_Load has already run by the time the lines
-    ''' below execute.
+    ''' below execute; a new document is made only when it loaded none.
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
         MakeTempFileName()
-        Cmd_New()
+        If m_NoteBook Is Nothing Then Cmd_New()
 
 
     End Sub

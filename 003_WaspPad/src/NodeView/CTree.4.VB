@@ -696,7 +696,7 @@ Partial Friend Class CTree
     Public Sub Cmd_Zoom(ByVal iDelta As Integer)
 
 
-        m_FeatureFlags = m_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.Zoom
+        RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.Zoom
         m_iScale += iDelta
 
         If m_iScale < -10 Then m_iScale = -10

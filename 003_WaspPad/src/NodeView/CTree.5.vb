@@ -1431,7 +1431,7 @@ Namespace NodeView
         End Sub
 
         Public Sub Cmd_Resize(ByVal iDelta As Int32)
-            m_FeatureFlags = m_FeatureFlags Or FWaspPadFeatureFlags.Resize
+            modQuestionaire.g_FeatureFlags = modQuestionaire.g_FeatureFlags Or FWaspPadFeatureFlags.Resize
 
             Dim note As CNote = Nothing
 

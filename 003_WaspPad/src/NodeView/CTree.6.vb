@@ -746,7 +746,7 @@ Partial Friend Class CTree
     Public Sub Cmd_Sort(ByVal SortDirection As ESortDirection)
         Dim nodeSolo As CNode = GetSoloIndicatedNode()
         If (nodeSolo IsNot Nothing) Then
-            m_FeatureFlags = m_FeatureFlags Or FWaspPadFeatureFlags.Sort
+            modQuestionaire.g_FeatureFlags = modQuestionaire.g_FeatureFlags Or FWaspPadFeatureFlags.Sort
 
             '///////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////
             ' Make selection record
@@ -808,7 +808,7 @@ Partial Friend Class CTree
     '/// </summary>
     '/// <param name="iDelta"></param>
     Public Sub Cmd_MoveNode(ByVal iDelta As Integer)
-        m_FeatureFlags = m_FeatureFlags Or FWaspPadFeatureFlags.Move_node
+        modQuestionaire.g_FeatureFlags = modQuestionaire.g_FeatureFlags Or FWaspPadFeatureFlags.Move_node
         Dim ssel As ESoloBindingState = GetSelectionSoloCharacterization()
         If (ssel <> ESoloBindingState.Nodes_SoloNode) And (ssel <> ESoloBindingState.PseudoInsertionAtSoloNode) Then ' dont move a child node
             Dim nodeSolo As CNode = GetSoloIndicatedNode()

@@ -565,7 +565,6 @@ Partial Friend Class CTree
 
 #End Region 'DragType
 #Region "Features"
-    Public m_FeatureFlags As Questionaire.FWaspPadFeatureFlags
 
 #End Region 'features
 
