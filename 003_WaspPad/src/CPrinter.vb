@@ -18,7 +18,7 @@ Partial Friend Class CPrinter
         ' Every later change here (printer target, expansion, expanders) is made on m_tree, never
         ' on the tree passed in.
         m_tree = tree.CopyEverythingButNodeTreeBinding
-        ' Copies is read once here; p_iCopies reads the live setting each time.
+        ' Copies is read here and again at BeginPrint; p_iCopies reads the live setting each time.
         m_iCopiesToGo = pd.DefaultPageSettings.PrinterSettings.Copies
 
         m_tree.SetTargetAsPrinter()
@@ -34,9 +34,9 @@ Partial Friend Class CPrinter
 
         m_PrintOptions = PrintOptions
 
-        ' Measurement graphics come from the printer, so layout is measured for the printed page
-        ' rather than the screen.
-        m_graphicsPrintMeasurement = pd.PrinterSettings.CreateMeasurementGraphics()
+        ' Mono's PrinterSettings.CreateMeasurementGraphics throws NotImplementedException; a bitmap's
+        ' graphics measures in the same units as Mono's printed and previewed pages.
+        m_graphicsPrintMeasurement = Graphics.FromImage(New Bitmap(1, 1))
     End Sub
 
 #Region " Printing events "
@@ -45,6 +45,10 @@ Partial Friend Class CPrinter
         ' Page, node and line positions are reset at the start of every print run, so a second run
         ' starts from the top again.
         SetTo1stPage()
+        ' The copies are printed page by page here, so the printer is asked for one (through new
+        ' settings: p_iCopies reads the old, and Mono's PrinterSettings.Clone loses the printer).
+        m_iCopiesToGo = p_iCopies
+        m_PrintDocument.PrinterSettings = New System.Drawing.Printing.PrinterSettings With {.PrinterName = m_PrintDocument.PrinterSettings.PrinterName, .Copies = 1}
     End Sub
 
     Private Sub m_PrintDocument_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles m_PrintDocument.EndPrint
