@@ -20,7 +20,7 @@ Partial Friend Class CTree
 
 #Region "initialization"
 
-    Friend m_bShowExpanders As Boolean
+    Friend m_bShowExpanders As Boolean = True
     Friend m_RecordCenter As WaspPad.central.CRecordCenter
     Private m_rackofnotesBoundTo As WaspPad.NoteTree.CRackOfNotes
     Friend m_NoteSource As WaspPad.NoteTree.CNoteBook
