@@ -518,6 +518,7 @@ Public Class CMultiStream
         fsFileStream = CMultiStream.OpenFileStream(sFile, FileMode, access, sError)
         If (Not fsFileStream Is Nothing) And sError = "" Then
             msMultiStream = CMultiStream.CreateMultiStream(fsFileStream, sError)
+            If msMultiStream Is Nothing Then fsFileStream.Close()
         End If
 
 

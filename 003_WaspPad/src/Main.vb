@@ -875,9 +875,9 @@ Partial Friend Class Main
     Private Sub Cmd_PreviousConnection(ByVal iPrevCon As Integer)
         Dim prevcon As CPreviousConnection = Me.m_aPrevCons(iPrevCon)
         If Not prevcon Is Nothing Then
-            ' The current document is released only with the user's consent, before the recent
-            ' file is read.
-            If UnloadWithUserConsultation() Then
+            ' The user settles unsaved changes first; the current document is replaced only when
+            ' the recent file loads.
+            If EnsureSavedtoUsersSatisfaction() Then
                 Dim fp As String = prevcon.m_sPath
                 LoadFileAsDocument(fp)
             End If
@@ -998,6 +998,7 @@ Partial Friend Class Main
                     ' The notebook content lives in the substream named "Main" of the
                     ' multistream file.
                     Dim SubFile As CSubStream = MultiFile.OpenSubStream("Main", CMultiStream.ECreateIfDoesNotExist.No, sError)
+                    If sError = "" And SubFile Is Nothing Then sError = "File format not recognized."
                     If sError = "" Then
                         Dim br As System.IO.BinaryReader = New System.IO.BinaryReader(SubFile)
                         notebook = New CNoteBook()
@@ -1114,7 +1115,7 @@ Partial Friend Class Main
     Public Sub Cmd_Abandon()
         If Me.p_bLoadedWithDocFromDisk() And Not Me.m_NoteBook Is Nothing Then
             If MsgBox("Do you wish to continue?", MsgBoxStyle.YesNo, "Unsaved changes will be lost.") = MsgBoxResult.Yes Then
-                Dim sTitle As String = Me.Text
+                Dim sTitle As String = Me.GetTitleOfLoadedFile()
                 Dim sFilePath As String = p_sLoadedFilePath
                 ' Unload clears the record center but keeps m_sLoadedFileId, and LoadFile does
                 ' not change it either. The reloaded document therefore keeps its default or
@@ -1269,7 +1270,7 @@ Partial Friend Class Main
         Dlg.Filter = k_sNfeTxtAll_Filter
         Dim eDlgResult As DialogResult = Dlg.ShowDialog(Me)
         If eDlgResult = Windows.Forms.DialogResult.OK Then
-            If Me.UnloadWithUserConsultation() Then
+            If Me.EnsureSavedtoUsersSatisfaction() Then
                 LoadFileAsDocument(Dlg.FileName)
             End If
         End If

@@ -354,6 +354,7 @@ Friend Class CNoteBook
 
             If sErr2 <> "" Then
                 MsgBox(sErr2, MsgBoxStyle.OkOnly, "Error saving '" + sFilePath + "'")
+                bSuccess = False
             Else
                 ' Later saves then write in place to this file.
                 m_sMultiFileSource = sFilePath
