@@ -99,6 +99,7 @@ Friend Class CContent_Clip : Inherits CContent_Text
             m_sText = prop.p_sText
             m_sClip = prop.p_sClip
         End If
+        prop.Dispose()
     End Sub
 End Class
 End Namespace

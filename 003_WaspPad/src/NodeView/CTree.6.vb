@@ -639,6 +639,7 @@ Partial Friend Class CTree
         If (res = System.Windows.Forms.DialogResult.OK) Then
             InsertContentAtSelectionWithRecord(New CContent_URL(WLinkProperties.p_sText, WLinkProperties.p_sURL))
         End If
+        WLinkProperties.Dispose()
     End Sub
 
 
@@ -656,6 +657,7 @@ Partial Friend Class CTree
         If (res = System.Windows.Forms.DialogResult.OK) Then
             InsertContentAtSelectionWithRecord(New CContent_Clip(WClipProperties.p_sText, WClipProperties.p_sClip))
         End If
+        WClipProperties.Dispose()
     End Sub
 
     '/// add a pic to the current selection

@@ -79,6 +79,7 @@ Friend Class CContent_URL
             m_sText = zd.p_sText
             m_sURL = zd.p_sURL
         End If
+        zd.Dispose()
     End Sub
 
 
