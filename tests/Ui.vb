@@ -113,3 +113,24 @@ Friend Module Ui
         Return z
     End Function
 End Module
+
+''' <summary>
+''' Mono's Application.DoEvents (Ui.Pump) dispatches key messages without the pre-processing
+''' Application.Run's loop gives them (ProcessCmdKey, ProcessDialogKey); this filter gives it.
+''' </summary>
+Friend Class CMessageLoopKeys
+    Implements IMessageFilter
+    Private Shared s_bAdded As Boolean
+
+    Shared Sub Ensure()
+        If Not s_bAdded Then Application.AddMessageFilter(New CMessageLoopKeys())
+        s_bAdded = True
+    End Sub
+
+    Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+        Const WM_KEYDOWN As Integer = &H100, WM_SYSKEYDOWN As Integer = &H104
+        Dim c As Control = Control.FromHandle(m.HWnd)
+        Return (m.Msg = WM_KEYDOWN Or m.Msg = WM_SYSKEYDOWN) AndAlso c IsNot Nothing _
+            AndAlso c.PreProcessControlMessage(m) = PreProcessControlState.MessageProcessed
+    End Function
+End Class

@@ -1515,6 +1515,119 @@ Namespace NodeView
 
         'Mouse Captor sort of hack
 
+        ''' <summary>
+        ''' The left button on an expander opens or closes the branch; on a node handle it selects
+        ''' the node (Shift extends from the prime start, Ctrl adds or removes nodes); on content it
+        ''' goes first to the block (a captor takes the moves and the up), then to the content (a
+        ''' check box, link or clip acts), and otherwise places the caret and starts a text sweep.
+        ''' </summary>
+        Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            m_scMouseLastAt = e.Location
+            m_scsLastMouseAt = e.Location
+            Dim w As CWindow = GetMouseWindow(e)
+            If w IsNot Nothing Then
+                w.OnMouseDown(e)
+                Exit Sub
+            End If
+            Dim scdMouseAt As Point = SubtractPt(e.Location, m_ptDataOffset)
+            Dim hit As CHitResult = GetNodeHeaderHitAtDataPt(scdMouseAt)
+            m_hitresultSweepStart = hit
+            m_nodeDownOn = Nothing
+            If e.Button <> MouseButtons.Left Then
+                Focus()
+            ElseIf hit Is Nothing Then
+                DoClickOnNothing()
+            Else
+                Focus()
+                m_nodeDownOn = hit.m_node
+                Select Case hit.m_NodeHitBit
+                    Case ENodeHitBit.Expander
+                        If hit.m_node.p_bIsExpanded Then
+                            Cmd_Expand(hit.m_node, EExpansionType.Close)
+                        Else
+                            Cmd_Expand(hit.m_node, EExpansionType.Open)
+                        End If
+                    Case ENodeHitBit.Handle
+                        If (ModifierKeys And Keys.Control) = Keys.Control AndAlso GetSelectionType() = ESelType.Nodes _
+                                AndAlso m_Selection.m_rnSelectParent Is hit.m_node.p_nodesParent Then
+                            m_znsbOriginal = m_Selection.m_zNodeSelectiongBits
+                            m_SweepMode = ESweepMode.AltNodeHandles
+                            UpdateNodeHandleSelection(hit, scdMouseAt)
+                        ElseIf (ModifierKeys And Keys.Shift) = Keys.Shift AndAlso m_ndPrimeStart IsNot Nothing _
+                                AndAlso m_ndPrimeStart.p_nodesParent Is hit.m_node.p_nodesParent Then
+                            m_ndNodeHandleSelectionStart = m_ndPrimeStart
+                            TryToSetNodesSelectionBetweenSoloAndPrimeWithInvallidation(hit.m_node)
+                            m_SweepMode = ESweepMode.SelectingNodeHandles
+                        Else
+                            ClearSelectionAndCaret()
+                            SetPrimeSoloNodesSelection(hit.m_node)
+                            m_ndNodeHandleSelectionStart = hit.m_node
+                            InvalidateSelection()
+                            m_SweepMode = ESweepMode.SelectingNodeHandles
+                        End If
+                    Case Else
+                        Dim bTaken As Boolean = False
+                        If hit.m_ActualBlockHit = EActualBlockHit.Yes And hit.m_blkHit IsNot Nothing Then
+                            Dim args As New CMouseArgs(Me, e.Button, hit.m_scsrBlock, e.Location, hit.m_node)
+                            m_MouseCaptor = hit.m_blkHit.OnMouseDown(e, args)
+                            If m_MouseCaptor IsNot Nothing Then
+                                m_SweepMode = ESweepMode.Captor
+                                bTaken = True
+                            Else
+                                bTaken = hit.m_cHit.ProcessMouseDown(hit.m_node.m_noteBoundTo, args)
+                            End If
+                        End If
+                        If Not bTaken Then
+                            ' A zero length content selection at the caret is the anchor the sweep
+                            ' grows from; the up drops it again if the mouse did not move.
+                            ClearSelection()
+                            SetCharacterEntryLocationFromNodeAndBe(hit.m_node, hit.m_beHit)
+                            m_epSweepContentDownAt = hit.m_node.GetEndPoint(hit.m_beHit)
+                            SetContentSelection(m_epSweepContentDownAt, m_epSweepContentDownAt)
+                            m_SweepMode = ESweepMode.SelectingContent
+                        End If
+                End Select
+            End If
+            ReviewCmdEnablings()
+        End Sub
+
+        Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+            MyBase.OnMouseMove(e)
+            m_scMouseLastAt = e.Location
+            m_scsLastMouseAt = e.Location
+            Dim w As CWindow = GetMouseWindow(e)
+            If w IsNot Nothing Then
+                w.OnMouseMove(e)
+            Else
+                DoOnMouseMove(e.Location, e.Button)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Ends the sweep: a captor gets the up (a picture takes its new size), a sweep that
+        ''' selected no text leaves only the caret, and swept node bits are merged.
+        ''' </summary>
+        Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            m_scMouseLastAt = e.Location
+            m_scsLastMouseAt = e.Location
+            Dim w As CWindow = GetMouseWindow(e)
+            If w IsNot Nothing Then
+                w.OnMouseUp(e)
+                Exit Sub
+            End If
+            EndAutoScroll()
+            If m_MouseCaptor IsNot Nothing Then
+                m_MouseCaptor.OnMouseUp(e, New CMouseArgs(Me, e.Button, m_hitresultSweepStart.m_scsrBlock, e.Location, m_nodeDownOn))
+                m_MouseCaptor = Nothing
+                Invalidate()
+            End If
+            ClearZeroLengthSelection()
+            If GetSelectionType() = ESelType.Nodes Then m_Selection.RationalizeNodeSelectionBits()
+            m_SweepMode = ESweepMode.None
+            ReviewCmdEnablings()
+        End Sub
 
 #End Region
         'Allows selection of content or more then one node

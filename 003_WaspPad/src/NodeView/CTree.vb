@@ -473,6 +473,7 @@ Partial Friend Class CTree
 
             nlist.ClearKeys()
             nlist.WriteToBw_io(w)
+            w.m_msSource.Close()
 
             ser = New CSerializableBuffer("NodeImgList", sStream.GetBuffer)
             Dim zsPara As New Collections.ObjectModel.Collection(Of String)

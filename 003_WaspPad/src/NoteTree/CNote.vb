@@ -837,6 +837,10 @@ Friend Class CNote
                     Dim cPicture As New CContent_Picture
                     cPicture.ReadFromBr(r)
                     Return cPicture
+                Case 5
+                    Dim cClip As New CContent_Clip
+                    cClip.ReadFromBr(r)
+                    Return cClip
                 Case Else
                     Throw New IOException("File corruption.")
             End Select
