@@ -452,6 +452,23 @@ Public Class EditingTests
                    Assert.Equal("http://example.com/", Contents(tree.Nodes(0)).OfType(Of CContent_URL).Single().m_sURL)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ASelectedNoteDraggedElsewhereMovesWithItsSubNotes()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("one", vbTab & "sub", "two")
+                   Mouse(tree, HandleOf(tree.Nodes(0)))
+                   ' One xdotool run holds the button through the drag, which runs its own loop.
+                   Dim ptFrom As Point = tree.PointToScreen(HandleOf(tree.Nodes(0)))
+                   Dim ptTo As Point = tree.PointToScreen(AtBe(tree.Nodes(1), 3))
+                   Process.Start("xdotool", String.Format("mousemove {0} {1} mousedown 1 sleep 0.3 mousemove {2} {3} sleep 0.3 mousemove {4} {5} sleep 0.3 mouseup 1",
+                                                          ptFrom.X, ptFrom.Y, (ptFrom.X + ptTo.X) \ 2, (ptFrom.Y + ptTo.Y) \ 2, ptTo.X, ptTo.Y))
+                   Ui.Pump(3000)
+                   Assert.StartsWith("two|one|   sub|", Doc(tree))
+                   Keys("ctrl+z", "ctrl+z")
+                   Assert.Equal("one|   sub|two", Doc(tree))
+               End Sub)
+    End Sub
 #End Region
 
 #Region "Undo and redo"

@@ -838,6 +838,15 @@ Namespace NodeView
                                     End If
                                 End If
 
+                            Case EDragType.NoteListImg
+                                ' Notes dragged in the tree are pasted where they are dropped;
+                                ' on a move the drag deletes them where they were.
+                                Dim serbuf As CSerializableBuffer = CType(drgevent.Data.GetData("NoteListImg"), CSerializableBuffer)
+                                Dim nli As New CNoteListImg
+                                nli.ReadFromBr_io(New CReader(New BinaryReader(New MemoryStream(serbuf.m_buffer)), Nothing, m_TempStore))
+                                m_RecordCenter.AddAction(PasteNodeListImgAt(nli, result.m_node.m_noteBoundTo, result.m_ceHit))
+                                drgevent.Effect = DragDropEffects.Move And RequestedDropEffect()
+                                If drgevent.Effect = DragDropEffects.None Then drgevent.Effect = DragDropEffects.Copy And RequestedDropEffect()
                         End Select
 
                     End If
@@ -1549,7 +1558,10 @@ Namespace NodeView
                             Cmd_Expand(hit.m_node, EExpansionType.Open)
                         End If
                     Case ENodeHitBit.Handle
-                        If (ModifierKeys And Keys.Control) = Keys.Control AndAlso GetSelectionType() = ESelType.Nodes _
+                        If ModifierKeys = Keys.None AndAlso GetSelectionType() = ESelType.Nodes AndAlso m_Selection.IsNodeSelected(hit.m_node) Then
+                            ' A press on a selected note drags the selection once the mouse moves.
+                            m_bDragNotes = True
+                        ElseIf (ModifierKeys And Keys.Control) = Keys.Control AndAlso GetSelectionType() = ESelType.Nodes _
                                 AndAlso m_Selection.m_rnSelectParent Is hit.m_node.p_nodesParent Then
                             m_znsbOriginal = m_Selection.m_zNodeSelectiongBits
                             m_SweepMode = ESweepMode.AltNodeHandles
@@ -1597,10 +1609,28 @@ Namespace NodeView
             m_scMouseLastAt = e.Location
             m_scsLastMouseAt = e.Location
             Dim w As CWindow = GetMouseWindow(e)
-            If w IsNot Nothing Then
+            If m_bDragNotes And e.Button = MouseButtons.Left Then
+                m_bDragNotes = False
+                DragSelectedNotes()
+            ElseIf w IsNot Nothing Then
                 w.OnMouseMove(e)
             Else
                 DoOnMouseMove(e.Location, e.Button)
+            End If
+        End Sub
+
+        Private m_bDragNotes As Boolean = False
+
+        ''' <summary>
+        ''' Drags the selected notes (OnDragDrop pastes them); when they are moved, not copied, they
+        ''' are deleted here.
+        ''' </summary>
+        Private Sub DragSelectedNotes()
+            Dim recDelete As CRecord_Complex = MakeDeletionRecordWithCurrentSelection()
+            Dim ser As CSerializableBuffer = CopySelectionToSerializableObject("")
+            If ser IsNot Nothing AndAlso DoDragDrop(New DataObject("NoteListImg", ser), DragDropEffects.Move Or DragDropEffects.Copy) = DragDropEffects.Move Then
+                recDelete.Redo(ERecActions.UpdateAndSelect)
+                m_RecordCenter.AddAction(recDelete)
             End If
         End Sub
 
@@ -1618,6 +1648,7 @@ Namespace NodeView
                 Exit Sub
             End If
             EndAutoScroll()
+            m_bDragNotes = False
             If m_MouseCaptor IsNot Nothing Then
                 m_MouseCaptor.OnMouseUp(e, New CMouseArgs(Me, e.Button, m_hitresultSweepStart.m_scsrBlock, e.Location, m_nodeDownOn))
                 m_MouseCaptor = Nothing
