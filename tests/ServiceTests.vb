@@ -17,9 +17,7 @@ Public Class ServiceTests
 
     Private Function GetUpdate(ByVal sRunningVersion As String, ByVal sKnownVersion As String, ByVal iLastNewsId As Integer) As String
         g_RegVerLibReg.SetAppName("WaspPadTest" & Guid.NewGuid().ToString("N"))
-        If sKnownVersion <> "" Then
-            g_RegVerLibReg.WriteSetting(ERegVerLib.NewstVersionKnown, sKnownVersion)
-        End If
+        g_RegVerLibReg.WriteSetting(ERegVerLib.NewstVersionKnown, sKnownVersion)
         g_RegVerLibReg.WriteSetting(ERegVerLib.IdOfLastNewsRecieved, iLastNewsId)
         Dim fi As New CFeedbackInstrumentation(2, 1, sRunningVersion)
         fi.Thread_GetUpdate()

@@ -7,7 +7,7 @@ Public Class StartTests
         Ui.Run(Sub()
                    Dim main As Main = Ui.StartMain()
                    Dim menu As MenuStrip = main.Controls.OfType(Of MenuStrip)().First()
-                   Assert.Equal({"File", "Edit", "View", "Insert", "Node", "Help", "Significant"},
+                   Assert.Equal({"File", "Edit", "View", "Insert", "Node", "Help", "Debug", "Significant"},
                                 menu.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray())
                    Dim fileItems = CType(menu.Items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text)
                    Assert.Contains("New", fileItems)

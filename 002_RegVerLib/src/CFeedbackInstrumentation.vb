@@ -22,11 +22,10 @@ Dim reqUpdate As New CUpdateRequest
 reqUpdate.m_iCurrentNewsVersion = g_RegVerLibReg.ReadSetting_int32(ERegVerLib.IdOfLastNewsRecieved, 0)
 reqUpdate.m_idProduct = m_idProduct
 reqUpdate.m_iNewsId = m_idNewsChannel
-Dim sKnownVersion As String = g_RegVerLibReg.ReadSetting_str(ERegVerLib.NewstVersionKnown, m_sVersion)
-' With no stored version, the running version is sent.
-If sKnownVersion <> "" Then
+Dim sKnownVersion As String = g_RegVerLibReg.ReadSetting_str(ERegVerLib.NewstVersionKnown, "")
+' With no stored version (or one cleared by the Debug menu), the running version is sent.
+If sKnownVersion = "" Then sKnownVersion = m_sVersion
 reqUpdate.m_version.InitFromVersionString(sKnownVersion)
-End If
 reqUpdate.WriteTo_sw(siRequest)
 Dim sReply As String = ""
 'If does not maniges an update... 

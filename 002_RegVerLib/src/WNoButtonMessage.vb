@@ -19,4 +19,12 @@ Public Class WNoButtonMessage
         c_lblMsg.Text = sMsg
         Me.Controls.Add(c_lblMsg)
     End Sub
+
+    ''' <summary>
+    ''' Mono ignores Close on a modeless form while another form is modal and active, as the
+    ''' callers' dialogs are, which left the message on screen; disposing it closes it.
+    ''' </summary>
+    Public Shadows Sub Close()
+        Me.Dispose()
+    End Sub
 End Class

@@ -192,6 +192,8 @@ Partial Friend Class Main
         mnuSponsor.DropDown = New CMenuStrip(ECmdItemVibility.AllwaysVisible)
         mnuSponsor.Alignment = ToolStripItemAlignment.Right
         mnuSponsor.Image = My.Resources.SignificantBird
+        Dim mnuDebug As New CTSMenuItem(k_sMenuId_Debug, k_sMenuId_Debug, EEmptyPolicy.Visible)
+        mnuDebug.DropDown = New CMenuStrip(ECmdItemVibility.AllwaysVisible)
 
         MainMenu1.Items.Add(mnuFile)
         MainMenu1.Items.Add(mnuEdit)
@@ -199,6 +201,7 @@ Partial Friend Class Main
         MainMenu1.Items.Add(mnuInsert)
         MainMenu1.Items.Add(mnuNode)
         MainMenu1.Items.Add(mnuHelp)
+        MainMenu1.Items.Add(mnuDebug)
         MainMenu1.Items.Add(mnuSponsor)
 
         ' Managers have to be registered before InitToolStrip can fill menus from them.
@@ -216,6 +219,7 @@ Partial Friend Class Main
         m_CmdManager_Reposatory.InitToolStrip("Edit", modToolStripManagement.g_contextmenustripTreeView, Me)
         m_CmdManager_Reposatory.InitToolStrip("Selection", modToolStripManagement.g_contextmenustripTreeView, Me)
         m_CmdManager_Reposatory.InitToolStrip("Significant", mnuSponsor.DropDown, Me)
+        m_CmdManager_Reposatory.InitToolStrip(k_sCmdMngrId_Debug, mnuDebug.DropDown, Me)
 
         m_TempStore = New CTempStore(MakeUniqueTemporaryFolder())
         ' c_tree is built after the menus are filled, so it receives the complete command
@@ -228,9 +232,11 @@ Partial Friend Class Main
         m_CmdManager_Reposatory.EnableCmdManager("View", Me)
         m_CmdManager_Reposatory.EnableCmdManager("Help", Me)
         m_CmdManager_Reposatory.EnableCmdManager("Significant", Me)
+        m_CmdManager_Reposatory.EnableCmdManager(k_sCmdMngrId_Debug, Me)
         ' Help and sponsor items are always available, so all of them are enabled once.
         p_cmHelp.SetAllCmdEnableStates(True)
         p_cmSponsor.SetAllCmdEnableStates(True)
+        p_cmDebug.SetAllCmdEnableStates(True)
 
         Me.Controls.Add(c_tree)
         c_tree.Dock = DockStyle.Fill
@@ -362,6 +368,16 @@ Partial Friend Class Main
         cmSponsor.AddCommand("WaspPad", 2, -1, ECmdType.Click, Keys.None, "")
         cmSponsor.AddCommand("BrabeVik", 3, -1, ECmdType.Click, Keys.None, "")
         m_CmdManager_Reposatory.RegisterCmdManager(cmSponsor, "OneWasp")
+
+        Dim cmDebug As New CCmdManager(Nothing, k_sCmdMngrId_Debug, k_sCmdMngrId_Debug, GetType(ECmdsDebug))
+        cmDebug.AddCommand("Reset registration", 0, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Reset new check", 1, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Test uninstall", 2, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Test start", 3, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Clear news check date", 4, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Open temp folder", 5, -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Open in old format", 6, -1, ECmdType.Click, Keys.None, "")
+        m_CmdManager_Reposatory.RegisterCmdManager(cmDebug, "DEBUG")
     End Sub
 
     Friend Function GetGenericSettingRegistryKey() As RegistryKey
@@ -1473,8 +1489,8 @@ Partial Friend Class Main
             g_RegVerLibReg.IncrementSetting(ERegVerLib.NumDocsCreated, m_iNumDocsCreated)
             ' m_timeStarted is set by the startup instrumentation in OnActivated, which has to
             ' have run before this point.
-            g_RegVerLibReg.IncrementSetting(ERegVerLib.ActiveSeconds, CInt(Now.Subtract(m_FeedbakcInstrumentation.m_timeStarted).TotalSeconds))
-            g_RegVerLibReg.IncrementSetting(ERegVerLib.NumDaysUsed, 1)
+            g_RegVerLibReg.IncrementSetting(ERegVerLib.TotalSessionTime, CInt(Now.Subtract(m_FeedbakcInstrumentation.m_timeStarted).TotalSeconds))
+            g_RegVerLibReg.IncrementSetting(ERegVerLib.NumRun, 1)
         End If
     End Sub
 
@@ -1633,7 +1649,7 @@ Partial Friend Class Main
 #Region "Commands for dealing with uninstall condition"
     '----------------------------------------------------------------------------------------------------------------
     Public Sub Cmd_dubug_ClearNewsCheckDate()
-        RegVerLib.g_RegVerLibReg.WriteSetting(ERegVerLib.LastCheckDt, #1/1/1900#)
+        RegVerLib.g_RegVerLibReg.WriteSetting(ERegVerLib.DateLastUpdated, #1/1/1900#)
     End Sub
 
     Public Sub OpenUrl(ByVal sURL As String)
@@ -1646,16 +1662,15 @@ Partial Friend Class Main
     End Sub
 
     Public Sub Cmd_Debug_ResetResistration()
-        g_RegVerLibReg.WriteSetting(ERegVerLib.Registered, False)
-        g_RegVerLibReg.WriteSetting(ERegVerLib.RegCount, 0)
+        g_RegVerLibReg.WriteSetting(ERegVerLib.RegistrationDealtwith, False)
     End Sub
 
     Public Sub Cmd_Debug_ResetNewCheck()
-        g_RegVerLibReg.WriteSetting(ERegVerLib.CheckNews, False)
-        g_RegVerLibReg.WriteSetting(ERegVerLib.LastCheckDt, #1/1/1900#)
-        g_RegVerLibReg.WriteSetting(ERegVerLib.LastNewsCookie, 0)
-        g_RegVerLibReg.WriteSetting(ERegVerLib.LastNewsRetrieved, "")
-        g_RegVerLibReg.WriteSetting(ERegVerLib.PromptForNewCheck, "")
+        g_RegVerLibReg.WriteSetting(ERegVerLib.AutoNewsCheck, False)
+        g_RegVerLibReg.WriteSetting(ERegVerLib.DateLastUpdated, #1/1/1900#)
+        g_RegVerLibReg.WriteSetting(ERegVerLib.IdOfLastNewsRecieved, 0)
+        g_RegVerLibReg.WriteSetting(ERegVerLib.UnDealtwithUpdate, "")
+        g_RegVerLibReg.WriteSetting(ERegVerLib.NewstVersionKnown, "")
     End Sub
 
     Public Sub Cmd_dubug_TestStart()
