@@ -110,15 +110,12 @@ Public Class RegistrationTests
     End Function
 
     ''' <summary>
-    ''' The stand-in keeps its files in the folder it was started with: beside its exe (as .ci/run
-    ''' starts it) or the shared temp folder "stubdata".
+    ''' What the stand-in kept in sFile beside its exe, where it keeps it when started as the README says.
     ''' </summary>
     Private Shared Function KeptByStandIn(ByVal sFile As String) As String
-        Dim sText As String = ""
-        For Each sFolder As String In {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin/Debug/net48"), Path.Combine(Path.GetTempPath(), "stubdata")}
-            If File.Exists(Path.Combine(sFolder, sFile)) Then sText &= File.ReadAllText(Path.Combine(sFolder, sFile))
-        Next
-        Return sText
+        Dim sPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin/Debug/net48", sFile)
+        If File.Exists(sPath) Then Return File.ReadAllText(sPath)
+        Return ""
     End Function
 
     Private Shared Function RegisterWith(ByVal sEmail As String) As Action(Of Form)

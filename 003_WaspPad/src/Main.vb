@@ -1605,8 +1605,8 @@ Partial Friend Class Main
                     Case 4
                         Me.Cmd_dubug_ClearNewsCheckDate()
                     Case 5
-                        ' Process.Start on a folder path opens the folder in the shell.
-                        System.Diagnostics.Process.Start(Me.m_TempStore.m_sFolder)
+                        ' OpenUrl starts the shell on the folder path, which opens the folder.
+                        OpenUrl(Me.m_TempStore.m_sFolder)
                     Case 6
                         Me.Cmd_Debug_OpenInOldFormat()
 
