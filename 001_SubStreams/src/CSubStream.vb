@@ -11,6 +11,8 @@ Public Class CSubStream
 
     Private m_ssd As CSubStreamDesc
     Private m_iPosition As Long
+    Private m_iCacheIndex As Long
+    Private m_iCacheBlock As Long
 
     Public Sub New()
     End Sub
@@ -18,6 +20,8 @@ Public Class CSubStream
     Friend Function Initialize(ByVal ssd As CSubStreamDesc) As Boolean
         m_ssd = ssd
         m_iPosition = 0
+        m_iCacheIndex = 0
+        m_iCacheBlock = ssd.m_iFirstBlock
         Return Not (ssd.m_msParent Is Nothing OrElse ssd.m_msParent.p_stream Is Nothing) And ssd.m_iFirstBlock > 0
     End Function
 
@@ -27,35 +31,47 @@ Public Class CSubStream
     End Function
 
     ''' <summary>
-    ''' Follows the chain to the block holding iPos, appending blocks when bGrow is set.
+    ''' Follows the chain to the block holding iPos, appending blocks when bGrow is set. The block
+    ''' last reached is kept, so reading or writing on walks on from there.
     ''' </summary>
     Private Function GetBlockAt(ByVal iPos As Long, ByVal bGrow As Boolean) As Long
-        Dim iBlock As Long = m_ssd.m_iFirstBlock
-        Dim iNext As Long
-        For iIndex As Long = 1 To iPos \ k_iBlockDataLen
-            iNext = m_ssd.m_msParent.GetStreamBlockAfter(iBlock)
+        Dim iIndexAt As Long = iPos \ k_iBlockDataLen
+        If iIndexAt < m_iCacheIndex Then
+            m_iCacheIndex = 0
+            m_iCacheBlock = m_ssd.m_iFirstBlock
+        End If
+        While m_iCacheIndex < iIndexAt
+            Dim iNext As Long = m_ssd.m_msParent.GetStreamBlockAfter(m_iCacheBlock)
             If iNext <= 0 Then
                 If Not bGrow Then Return 0
-                Dim zNew As System.Collections.ObjectModel.Collection(Of Long) = m_ssd.m_msParent.AppendBlocksAfter(iBlock, 1)
+                Dim zNew As System.Collections.ObjectModel.Collection(Of Long) = m_ssd.m_msParent.AppendBlocksAfter(m_iCacheBlock, 1)
                 If zNew.Count = 0 Then Return 0
                 iNext = zNew(0)
             End If
-            iBlock = iNext
-        Next
-        Return iBlock
+            m_iCacheBlock = iNext
+            m_iCacheIndex += 1
+        End While
+        Return m_iCacheBlock
+    End Function
+
+    ''' <summary>
+    ''' Points the parent stream at m_iPosition and returns how many of iLeft bytes fit in that
+    ''' block; 0 past the end of the chain.
+    ''' </summary>
+    Private Function SeekParent(ByVal iLeft As Integer, ByVal bGrow As Boolean) As Integer
+        Dim iBlock As Long = GetBlockAt(m_iPosition, bGrow)
+        If iBlock <= 0 Then Return 0
+        Dim iInBlock As Long = m_iPosition Mod k_iBlockDataLen
+        m_ssd.m_msParent.p_stream.Position = iBlock * 4096L + iInBlock
+        Return CInt(Math.Min(iLeft, k_iBlockDataLen - iInBlock))
     End Function
 
     Public Overrides Function Read(ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer) As Integer
         Dim iRead As Integer = 0
         count = CInt(Math.Min(count, Math.Max(0, Length - m_iPosition)))
         While iRead < count
-            Dim iBlock As Long = GetBlockAt(m_iPosition, False)
-            If iBlock <= 0 Then Exit While
-            Dim iInBlock As Long = m_iPosition Mod k_iBlockDataLen
-            Dim iChunk As Integer = CInt(Math.Min(count - iRead, k_iBlockDataLen - iInBlock))
-            Dim stream As Stream = m_ssd.m_msParent.p_stream
-            stream.Position = iBlock * 4096L + iInBlock
-            iChunk = stream.Read(buffer, offset + iRead, iChunk)
+            Dim iChunk As Integer = SeekParent(count - iRead, False)
+            If iChunk > 0 Then iChunk = m_ssd.m_msParent.p_stream.Read(buffer, offset + iRead, iChunk)
             If iChunk <= 0 Then Exit While
             iRead += iChunk
             m_iPosition += iChunk
@@ -66,13 +82,9 @@ Public Class CSubStream
     Public Overrides Sub Write(ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer)
         Dim iWritten As Integer = 0
         While iWritten < count
-            Dim iBlock As Long = GetBlockAt(m_iPosition, True)
-            If iBlock <= 0 Then Throw New IOException("Can not extend substream '" & m_ssd.m_sName & "'")
-            Dim iInBlock As Long = m_iPosition Mod k_iBlockDataLen
-            Dim iChunk As Integer = CInt(Math.Min(count - iWritten, k_iBlockDataLen - iInBlock))
-            Dim stream As Stream = m_ssd.m_msParent.p_stream
-            stream.Position = iBlock * 4096L + iInBlock
-            stream.Write(buffer, offset + iWritten, iChunk)
+            Dim iChunk As Integer = SeekParent(count - iWritten, True)
+            If iChunk <= 0 Then Throw New IOException("Can not extend substream '" & m_ssd.m_sName & "'")
+            m_ssd.m_msParent.p_stream.Write(buffer, offset + iWritten, iChunk)
             iWritten += iChunk
             m_iPosition += iChunk
             If m_iPosition > m_ssd.m_isLen Then m_ssd.m_isLen = m_iPosition
