@@ -453,19 +453,38 @@ Public Class EditingTests
                End Sub)
     End Sub
 
+    ''' <summary>Selects the note of ndFrom by its handle and drags it by the handle to ptTo.</summary>
+    Private Shared Sub DragNote(ByVal tree As CTree, ByVal ndFrom As CNode, ByVal ptTo As Point)
+        Mouse(tree, HandleOf(ndFrom))
+        ' One xdotool run holds the button through the drag, which runs its own loop.
+        Dim ptFrom As Point = tree.PointToScreen(HandleOf(ndFrom))
+        ptTo = tree.PointToScreen(ptTo)
+        Process.Start("xdotool", String.Format("mousemove {0} {1} mousedown 1 sleep 0.3 mousemove {2} {3} sleep 0.3 mousemove {4} {5} sleep 0.3 mouseup 1",
+                                               ptFrom.X, ptFrom.Y, (ptFrom.X + ptTo.X) \ 2, (ptFrom.Y + ptTo.Y) \ 2, ptTo.X, ptTo.Y))
+        Ui.Pump(3000)
+    End Sub
+
     <Fact>
-    Public Sub ASelectedNoteDraggedElsewhereMovesWithItsSubNotes()
+    Public Sub ASelectedNoteDraggedElsewhereMovesWithItsSubNotesInOneUndoStep()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("zero", "one", "two", vbTab & "sub")
+                   DragNote(tree, tree.Nodes(2), AtBe(tree.Nodes(0), 4))
+                   Dim sMoved As String = Doc(tree)
+                   Assert.Equal("zero|two|   sub||one", sMoved)
+                   Keys("ctrl+z")
+                   Assert.Equal("zero|one|two|   sub", Doc(tree))
+                   Keys("ctrl+y")
+                   Assert.Equal(sMoved, Doc(tree))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANoteDroppedOnItsOwnSubNoteStaysAsItWas()
         Ui.Run(Sub()
                    Dim tree As CTree = StartWith("one", vbTab & "sub", "two")
-                   Mouse(tree, HandleOf(tree.Nodes(0)))
-                   ' One xdotool run holds the button through the drag, which runs its own loop.
-                   Dim ptFrom As Point = tree.PointToScreen(HandleOf(tree.Nodes(0)))
-                   Dim ptTo As Point = tree.PointToScreen(AtBe(tree.Nodes(1), 3))
-                   Process.Start("xdotool", String.Format("mousemove {0} {1} mousedown 1 sleep 0.3 mousemove {2} {3} sleep 0.3 mousemove {4} {5} sleep 0.3 mouseup 1",
-                                                          ptFrom.X, ptFrom.Y, (ptFrom.X + ptTo.X) \ 2, (ptFrom.Y + ptTo.Y) \ 2, ptTo.X, ptTo.Y))
-                   Ui.Pump(3000)
-                   Assert.StartsWith("two|one|   sub|", Doc(tree))
-                   Keys("ctrl+z", "ctrl+z")
+                   Dim r As Rectangle = tree.Nodes(0).GetScsRectSmallExpander(0)
+                   Mouse(tree, New Point(r.X + r.Width \ 2, r.Y + r.Height \ 2))
+                   DragNote(tree, tree.Nodes(0), AtBe(tree.Nodes(0).Nodes(0), 2))
                    Assert.Equal("one|   sub|two", Doc(tree))
                End Sub)
     End Sub

@@ -724,7 +724,7 @@ Namespace NodeView
 
 
                 If result IsNot Nothing Then
-                    If result.m_node IsNot Nothing Then
+                    If result.m_node IsNot Nothing AndAlso Not IsInDraggedNotes(result.m_node) Then
 
                         drgevent.Effect = DragDropEffects.None
 
@@ -773,7 +773,7 @@ Namespace NodeView
 
                 drgevent.Effect = DragDropEffects.None
                 If result IsNot Nothing Then
-                    If result.m_node IsNot Nothing Then
+                    If result.m_node IsNot Nothing AndAlso Not IsInDraggedNotes(result.m_node) Then
 
                         Select Case m_DragType
                             Case EDragType.Text
@@ -839,14 +839,21 @@ Namespace NodeView
                                 End If
 
                             Case EDragType.NoteListImg
-                                ' Notes dragged in the tree are pasted where they are dropped;
-                                ' on a move the drag deletes them where they were.
+                                ' Notes dragged in the tree are pasted where they are dropped; a
+                                ' move first deletes them where they were, and the deletion and
+                                ' the paste are one record.
                                 Dim serbuf As CSerializableBuffer = CType(drgevent.Data.GetData("NoteListImg"), CSerializableBuffer)
                                 Dim nli As New CNoteListImg
                                 nli.ReadFromBr_io(New CReader(New BinaryReader(New MemoryStream(serbuf.m_buffer)), Nothing, m_TempStore))
-                                m_RecordCenter.AddAction(PasteNodeListImgAt(nli, result.m_node.m_noteBoundTo, result.m_ceHit))
                                 drgevent.Effect = DragDropEffects.Move And RequestedDropEffect()
                                 If drgevent.Effect = DragDropEffects.None Then drgevent.Effect = DragDropEffects.Copy And RequestedDropEffect()
+                                If drgevent.Effect = DragDropEffects.Move Then
+                                    m_recDragDeletion.Redo(ERecActions.None)
+                                    m_recDragDeletion.SetSecondaryRecord(PasteNodeListImgAt(nli, result.m_node.m_noteBoundTo, result.m_ceHit))
+                                    m_RecordCenter.AddAction(m_recDragDeletion)
+                                Else
+                                    m_RecordCenter.AddAction(PasteNodeListImgAt(nli, result.m_node.m_noteBoundTo, result.m_ceHit))
+                                End If
                         End Select
 
                     End If
@@ -1620,19 +1627,26 @@ Namespace NodeView
         End Sub
 
         Private m_bDragNotes As Boolean = False
+        Private m_recDragDeletion As CRecord_Complex
 
         ''' <summary>
-        ''' Drags the selected notes (OnDragDrop pastes them); when they are moved, not copied, they
-        ''' are deleted here.
+        ''' Drags the selected notes; OnDragDrop pastes them and, when they are moved, not copied,
+        ''' deletes them where they were with the deletion record made here.
         ''' </summary>
         Private Sub DragSelectedNotes()
-            Dim recDelete As CRecord_Complex = MakeDeletionRecordWithCurrentSelection()
+            m_recDragDeletion = MakeDeletionRecordWithCurrentSelection()
             Dim ser As CSerializableBuffer = CopySelectionToSerializableObject("")
-            If ser IsNot Nothing AndAlso DoDragDrop(New DataObject("NoteListImg", ser), DragDropEffects.Move Or DragDropEffects.Copy) = DragDropEffects.Move Then
-                recDelete.Redo(ERecActions.UpdateAndSelect)
-                m_RecordCenter.AddAction(recDelete)
-            End If
+            If ser IsNot Nothing Then DoDragDrop(New DataObject("NoteListImg", ser), DragDropEffects.Move Or DragDropEffects.Copy)
         End Sub
+
+        ''' <summary>True when notes are dragged and nd is one of the selected notes or below one.</summary>
+        Private Function IsInDraggedNotes(ByVal nd As CNode) As Boolean
+            Do While m_DragType = EDragType.NoteListImg And nd IsNot Nothing
+                If m_Selection IsNot Nothing AndAlso m_Selection.IsNodeSelected(nd) Then Return True
+                nd = nd.p_nodeParent
+            Loop
+            Return False
+        End Function
 
         ''' <summary>
         ''' Ends the sweep: a captor gets the up (a picture takes its new size), a sweep that
