@@ -13,9 +13,11 @@ Public Class PrintTests
     Private Shared ReadOnly s_zLines As String() = Enumerable.Range(1, 50).SelectMany(
         Function(i) If(i Mod 10 = 0, {"note " & i, "   sub " & i & ".1", "   sub " & i & ".2"}, {"note " & i.ToString("00")})).ToArray()
 
-    Private Function StartWithLongDocument() As Main
+    ''' <summary>Starts Main on the long document, or on sText, with the default page settings.</summary>
+    Private Function StartWithLongDocument(Optional ByVal sText As String = Nothing) As Main
         Dim sDoc As String = Path.GetTempFileName() & ".txt"
-        File.WriteAllText(sDoc, String.Join(vbCrLf, s_zLines) & vbCrLf)
+        File.WriteAllText(sDoc, If(sText, String.Join(vbCrLf, s_zLines) & vbCrLf))
+        SaveSetting("Promopad", "General", "Print_Margin_Top", "")
         Return Ui.StartMain(sDoc)
     End Function
 
@@ -206,6 +208,63 @@ Public Class PrintTests
                    File.Delete(sPdf)
                    Assert.Equal({"80", "60", "90", "70", "true", main.m_PageSetings.PaperSize.RawKind.ToString(), main.m_PageSetings.PaperSource.RawKind.ToString()},
                                 {"Margin_Top", "Margin_Left", "Margin_Bottom", "Margin_Right", "Landscape", "PaperKind", "PaperSource"}.Select(Function(s) GetSetting("Promopad", "General", "Print_" & s)))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANoteTallerThanAPageGoesOnOnTheNextPagesNothingPastTheMargin()
+        Ui.Run(Sub()
+                   Dim zWords As String() = Enumerable.Range(1, 1200).Select(Function(i) "w" & i.ToString("0000")).ToArray()
+                   Dim main As Main = StartWithLongDocument(String.Join(" ", zWords))
+                   Dim zPreview = Preview(main, False, True)
+                   Dim sPdf As String = Print(main, 1, True)
+                   Dim zPdf = PdfRows(sPdf)
+                   Dim zTexts As String() = PdfTexts(sPdf)
+                   File.Delete(sPdf)
+                   Assert.True(zPreview.Count >= 2)
+                   Assert.Equal(zPreview.Count, zPdf.Count)
+                   Dim scBottom As Integer = main.m_PageSetings.PaperSize.Height - main.m_PageSetings.Margins.Bottom
+                   Assert.All(zPreview.Concat(zPdf), Sub(z) Assert.InRange(z.Last().Bottom, 0, scBottom))
+                   Assert.Equal(zWords, String.Join(" ", zTexts).Split({" "c, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PageSetupsMarginsComeBackAtTheNextStartAndServeTheNextPrint()
+        Ui.Run(Sub()
+                   Dim zMm As String() = {"30", "40", "20", "35"}
+                   Dim zBoxes As String() = {"textbox_left", "textbox_right", "textbox_top", "textbox_bottom"}
+                   Dim PageSetup = Sub(mainAt As Main, answer As Action(Of Form))
+                                       Ui.Answer(Sub(f)
+                                                     Ui.Answer(answer)
+                                                     Ui.FindControls(Of Button)(f).Single(Function(b) b.Text = "Page Settings").PerformClick()
+                                                     Ui.FindControls(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick()
+                                                 End Sub)
+                                       mainAt.DoCommand_Val("File", CInt(ECmdsFile.PrintOption_PageSetup), Nothing)
+                                   End Sub
+                   Dim mainBefore As Main = StartWithLongDocument()
+                   PageSetup(mainBefore, Sub(fPage)
+                                             For i As Integer = 0 To 3
+                                                 Ui.FindControls(Of TextBox)(fPage).Single(Function(t) t.Name = zBoxes(i)).Text = zMm(i)
+                                             Next
+                                             Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()
+                                         End Sub)
+                   Dim margins As Margins = mainBefore.m_PageSetings.Margins
+                   mainBefore.Close()
+
+                   Dim main As Main = Ui.StartMain()
+                   Assert.Equal(margins, main.m_PageSetings.Margins)
+                   PageSetup(main, Sub(fPage)
+                                       Assert.Equal(zMm, zBoxes.Select(Function(s) Ui.FindControls(Of TextBox)(fPage).Single(Function(t) t.Name = s).Text))
+                                       Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()
+                                   End Sub)
+                   Dim sPdf As String = Print(main, 1, True)
+                   Dim rowFirst As Rectangle = PdfRows(sPdf)(0)(0)
+                   File.Delete(sPdf)
+                   ' The first ink is the empty note's handle, set in a little from the page's corner.
+                   Assert.InRange(rowFirst.Y - margins.Top, 0, 8)
+                   Assert.InRange(rowFirst.X - margins.Left, 0, 25)
+                   Assert.Equal(margins.Top.ToString(), GetSetting("Promopad", "General", "Print_Margin_Top"))
                End Sub)
     End Sub
 

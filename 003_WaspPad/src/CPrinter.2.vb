@@ -2,8 +2,9 @@ Partial Friend Class CPrinter
 
 #Region " Pages "
     ''' <summary>
-    ''' Draws the header rows that fit whole on the page from m_ndAt down (at least one), then
-    ''' moves m_ndAt past them. Uncollated copies repeat each page; collated ones the whole run.
+    ''' Draws the lines that fit whole on the page from line m_iLineAt of m_ndAt down (at least
+    ''' one), then moves m_ndAt and m_iLineAt past them, so a note taller than the page goes on
+    ''' on the next. Uncollated copies repeat each page; collated ones the whole run.
     ''' </summary>
     Private Sub m_PrintDocument_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles m_PrintDocument.PrintPage
         ' The tree is laid out once, for the page inside the margins, measured for the printer.
@@ -15,12 +16,14 @@ Partial Friend Class CPrinter
             m_tree.LoadAdHocGraphics()
             m_tree.Reformat(m_graphicsPrintMeasurement)
         End If
-        Dim ndNext As NodeView.CNode = m_ndAt.p_nodeBelow
-        While ndNext IsNot Nothing AndAlso ndNext.p_scdTop + ndNext.p_scHeadeHeght - m_ndAt.p_scdTop <= e.MarginBounds.Height
-            ndNext = ndNext.p_nodeBelow
-        End While
+        Dim scdTop As Integer = m_ndAt.GetScdLineTop(m_iLineAt)
+        Dim ndNext As NodeView.CNode = m_ndAt
+        Dim iLineNext As Integer = m_iLineAt
+        Do
+            ndNext.GetNextNodeLine(iLineNext, ndNext, iLineNext)
+        Loop While ndNext IsNot Nothing AndAlso ndNext.GetScdLineBot(iLineNext) - scdTop <= e.MarginBounds.Height
         Dim scdBottom As Integer = m_tree.Nodes.p_dBottom
-        If ndNext IsNot Nothing Then scdBottom = ndNext.p_scdTop
+        If ndNext IsNot Nothing Then scdBottom = ndNext.GetScdLineTop(iLineNext)
 
         ' On a printer's page Mono draws text in points but lines in hundredths of an inch; in
         ' points scaled to hundredths (as Display is on a printer) both come out right.
@@ -28,8 +31,10 @@ Partial Friend Class CPrinter
             e.Graphics.PageUnit = GraphicsUnit.Point
             e.Graphics.Transform = New Drawing2D.Matrix(0.72F, 0, 0, 0.72F, 0, 0)
         End If
-        m_tree.m_ptDataOffset = New Point(e.MarginBounds.Left, e.MarginBounds.Top - m_ndAt.p_scdTop)
-        e.Graphics.SetClip(New Rectangle(e.MarginBounds.Left, e.MarginBounds.Top, e.MarginBounds.Width, scdBottom - m_ndAt.p_scdTop))
+        m_tree.m_ptDataOffset = New Point(e.MarginBounds.Left, e.MarginBounds.Top - scdTop)
+        ' The clip ends one short of the next page's first line: the printer keeps text whose top
+        ' touches the clip's bottom (invisible, but in the page's text).
+        e.Graphics.SetClip(New Rectangle(e.MarginBounds.Left, e.MarginBounds.Top, e.MarginBounds.Width, scdBottom - scdTop - 1))
         m_tree.Draw(e.Graphics)
 
         If Not p_bColate AndAlso m_iCopiesToGo > 1 Then
@@ -38,6 +43,7 @@ Partial Friend Class CPrinter
         ElseIf ndNext IsNot Nothing Then
             If Not p_bColate Then m_iCopiesToGo = p_iCopies
             m_ndAt = ndNext
+            m_iLineAt = iLineNext
             m_iPageAt += 1
             e.HasMorePages = True
         ElseIf m_iCopiesToGo > 1 Then

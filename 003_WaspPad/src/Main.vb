@@ -61,6 +61,24 @@ Partial Friend Class Main
         End If
         SaveSetting("Promopad", "General", "Print_Landscape", sLandScape)
     End Sub
+    ''' <summary>
+    ''' Reads back what SavePageAndPrintSettingsToRegistry stored, once it stored anything. Paper
+    ''' size and source are the printer's of the stored RawKind, and stay as they are when none is.
+    ''' </summary>
+    Private Sub ReadPageSettingsFromRegistry()
+        If GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top) = "" Then Exit Sub
+        Me.m_PageSetings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
+            CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Right)), _
+            CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)), _
+            CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Bottom)))
+        For Each size As Printing.PaperSize In Me.m_PageSetings.PrinterSettings.PaperSizes
+            If size.RawKind.ToString = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind) Then Me.m_PageSetings.PaperSize = size
+        Next
+        For Each source As Printing.PaperSource In Me.m_PageSetings.PrinterSettings.PaperSources
+            If source.RawKind.ToString = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource) Then Me.m_PageSetings.PaperSource = source
+        Next
+        Me.m_PageSetings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
+    End Sub
 
     Public Function GetPrintOptions() As CPrintOptions
         Dim options As New CPrintOptions
@@ -168,6 +186,7 @@ Partial Friend Class Main
         m_registry.SetAppName("WaspPad")
         m_CmdManager_Reposatory = New CCmdManager_Repository(c_toolbar)
         m_PageSetings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
+        ReadPageSettingsFromRegistry()
 
         MainMenu1.Location = New System.Drawing.Point(0, 0)
         MainMenu1.Name = "MainMenu1"
