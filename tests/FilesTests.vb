@@ -125,7 +125,7 @@ Public Class FilesTests
                    FileCommand(main, ECmdsFile.SaveAs, FileName(sFile))
                    Assert.EndsWith("a.ntp", main.Text)
                    Keys(tree, "^{LEFT}")
-                   ' A click on the check box, as its content handles it (the tree routes no clicks yet).
+                   ' A click on the check box, as its content handles it.
                    Dim noteBeta As CNote = tree.m_NoteSource.Notes.Note(0).Notes.Note(0)
                    noteBeta(0).OfType(Of CContent_CheckBox).First().ProcessMouseDown(noteBeta, New CMouseArgs(tree, MouseButtons.Left, Rectangle.Empty, Point.Empty, Nothing))
                    FileCommand(main, ECmdsFile.Save)

@@ -16,15 +16,6 @@ Public Enum ERegVerLib
     NumDocsCreated
     NumRun
     TotalSessionTime
-    ActiveSeconds
-    NumDaysUsed
-    LastCheckDt
-    Registered
-    RegCount
-    CheckNews
-    LastNewsCookie
-    LastNewsRetrieved
-    PromptForNewCheck
 End Enum
 
 ''' <summary>

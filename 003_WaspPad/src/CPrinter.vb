@@ -18,7 +18,6 @@ Partial Friend Class CPrinter
         ' Every later change here (printer target, expansion, expanders) is made on m_tree, never
         ' on the tree passed in.
         m_tree = tree.CopyEverythingButNodeTreeBinding
-        ' Copies is read here and again at BeginPrint; p_iCopies reads the live setting each time.
         m_iCopiesToGo = pd.DefaultPageSettings.PrinterSettings.Copies
 
         m_tree.SetTargetAsPrinter()
@@ -48,7 +47,10 @@ Partial Friend Class CPrinter
         ' The copies are printed page by page here, so the printer is asked for one (through new
         ' settings: p_iCopies reads the old, and Mono's PrinterSettings.Clone loses the printer).
         m_iCopiesToGo = p_iCopies
-        m_PrintDocument.PrinterSettings = New System.Drawing.Printing.PrinterSettings With {.PrinterName = m_PrintDocument.PrinterSettings.PrinterName, .Copies = 1}
+        Dim settings As New System.Drawing.Printing.PrinterSettings
+        settings.PrinterName = m_PrintDocument.PrinterSettings.PrinterName
+        settings.Copies = 1
+        m_PrintDocument.PrinterSettings = settings
     End Sub
 
     Private Sub m_PrintDocument_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles m_PrintDocument.EndPrint
