@@ -218,6 +218,25 @@ Public Class FilesTests
     End Sub
 
     <Fact>
+    Public Sub AFileWithoutNotesOpensAsAnEmptyDocumentThatSaveWritesInto()
+        Dim sDir As String = NewDir()
+        Dim sDoc As String = Path.Combine(sDir, "doc1.txt")
+        Dim sBlank As String = Path.Combine(sDir, "blank.txt")
+        File.WriteAllText(sDoc, "kept")
+        File.WriteAllText(sBlank, "")
+        Ui.Run(Sub()
+                   Dim main As Main = Ui.StartMain(sDoc)
+                   FileCommand(main, ECmdsFile.Open, FileName(sBlank))
+                   Assert.EndsWith("blank.txt", main.Text)
+                   Assert.Equal("", TextOf(main))
+                   Keys(Ui.TreeOf(main), "x")
+                   FileCommand(main, ECmdsFile.Save)
+                   Assert.Equal("x", File.ReadAllText(sBlank))
+                   Assert.Equal("kept", File.ReadAllText(sDoc))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub RecentFilesListTheLastTenOpenedNewestFirst()
         Dim sDir As String = NewDir()
         Dim aFiles As String() = Enumerable.Range(1, 11).Select(Function(i) Path.Combine(sDir, "f" & i & ".txt")).ToArray()

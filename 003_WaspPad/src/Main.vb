@@ -1074,6 +1074,8 @@ Partial Friend Class Main
         End Select
 
         If sError = "" And Not notebook Is Nothing Then
+            ' A file that gives no notes opens as an empty document, bound to that file.
+            If notebook.Notes.Count = 0 Then MakeNewMinimumNotebook(notebook)
             SetNoteBook(notebook, sWindowTitle)
         End If
 
@@ -1336,10 +1338,9 @@ Partial Friend Class Main
 
 #Region "            New document files"
     '------------------------------------------------------------------------------------------------------------
-    Public Function MakeNewMinimumNotebook() As CNoteBook
-        Dim notebook As CNoteBook
+    Public Function MakeNewMinimumNotebook(Optional ByVal notebook As CNoteBook = Nothing) As CNoteBook
         Dim nfe As CNote
-        notebook = New CNoteBook()
+        If notebook Is Nothing Then notebook = New CNoteBook()
         nfe = New CNote(notebook)
         ' The single note with empty text makes the notebook non-empty, which SetNoteBook
         ' requires before it will bind.
