@@ -66,16 +66,19 @@ Partial Friend Class Main
     ''' size and source are the printer's of the stored RawKind, and stay as they are when none is.
     ''' </summary>
     Private Sub ReadPageSettingsFromRegistry()
-        If GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top) = "" Then Exit Sub
+        Dim sMarginTop As String = GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)
+        If sMarginTop = "" Then Exit Sub
         Me.m_PageSetings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Right)), _
-            CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)), _
+            CInt(sMarginTop), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Bottom)))
+        Dim sPaperKind As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind)
         For Each size As Printing.PaperSize In Me.m_PageSetings.PrinterSettings.PaperSizes
-            If size.RawKind.ToString = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind) Then Me.m_PageSetings.PaperSize = size
+            If size.RawKind.ToString = sPaperKind Then Me.m_PageSetings.PaperSize = size
         Next
+        Dim sPaperSource As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource)
         For Each source As Printing.PaperSource In Me.m_PageSetings.PrinterSettings.PaperSources
-            If source.RawKind.ToString = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource) Then Me.m_PageSetings.PaperSource = source
+            If source.RawKind.ToString = sPaperSource Then Me.m_PageSetings.PaperSource = source
         Next
         Me.m_PageSetings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
     End Sub
