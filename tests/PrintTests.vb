@@ -250,10 +250,14 @@ Public Class PrintTests
                                              Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()
                                          End Sub)
                    Dim margins As Margins = mainBefore.m_PageSetings.Margins
+                   Dim paper As PaperSize = mainBefore.m_PageSetings.PaperSize
                    mainBefore.Close()
 
                    Dim main As Main = Ui.StartMain()
                    Assert.Equal(margins, main.m_PageSetings.Margins)
+                   ' The same paper in whole mm: Mono gives its A4 as 826 or 827 hundredths of an inch wide.
+                   Dim Mm = Function(p As PaperSize) {Math.Round(p.Width * 0.254), Math.Round(p.Height * 0.254)}
+                   Assert.Equal(Mm(paper), Mm(main.m_PageSetings.PaperSize))
                    PageSetup(main, Sub(fPage)
                                        Assert.Equal(zMm, zBoxes.Select(Function(s) Ui.FindControls(Of TextBox)(fPage).Single(Function(t) t.Name = s).Text))
                                        Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()

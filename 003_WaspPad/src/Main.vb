@@ -63,7 +63,8 @@ Partial Friend Class Main
     End Sub
     ''' <summary>
     ''' Reads back what SavePageAndPrintSettingsToRegistry stored, once it stored anything. Paper
-    ''' size and source are the printer's of the stored RawKind, and stay as they are when none is.
+    ''' size and source are the printer's of the stored RawKind, and stay as they are when none is
+    ''' or when the kind is Custom, which many of a printer's sizes (or sources) share.
     ''' </summary>
     Private Sub ReadPageSettingsFromRegistry()
         Dim sMarginTop As String = GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)
@@ -74,11 +75,11 @@ Partial Friend Class Main
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Bottom)))
         Dim sPaperKind As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind)
         For Each size As Printing.PaperSize In Me.m_PageSetings.PrinterSettings.PaperSizes
-            If size.RawKind.ToString = sPaperKind Then Me.m_PageSetings.PaperSize = size
+            If size.RawKind.ToString = sPaperKind AndAlso size.RawKind <> Printing.PaperKind.Custom Then Me.m_PageSetings.PaperSize = size
         Next
         Dim sPaperSource As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource)
         For Each source As Printing.PaperSource In Me.m_PageSetings.PrinterSettings.PaperSources
-            If source.RawKind.ToString = sPaperSource Then Me.m_PageSetings.PaperSource = source
+            If source.RawKind.ToString = sPaperSource AndAlso source.RawKind <> Printing.PaperSourceKind.Custom Then Me.m_PageSetings.PaperSource = source
         Next
         Me.m_PageSetings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
     End Sub
