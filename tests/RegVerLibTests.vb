@@ -38,7 +38,8 @@ Public Class RegVerLibTests
             reg.WriteSetting(ERegVerLib.dateInstalationDate, d8t)
             Assert.Equal(d8t, reg.ReadSetting_date(ERegVerLib.dateInstalationDate))
             Assert.Equal(DateTimeKind.Utc, reg.ReadSetting_date(ERegVerLib.dateInstalationDate).Kind)
-            Assert.Equal(Date.MinValue, reg.ReadSetting_date(ERegVerLib.DateLastUpdated))
+            Assert.Equal(#1/1/1900#, reg.ReadSetting_date(ERegVerLib.DateLastUpdated))
+            Assert.Equal(d8t, reg.ReadSetting_date(ERegVerLib.DateLastUpdated, d8t))
         Finally
             DeleteSetting(reg.m_sAppName)
         End Try
@@ -87,6 +88,10 @@ Public Class RegVerLibTests
 
         ' Parsing stops at a length that is not a number.
         sr = New CStringReader("1:ax:b1:c")
+        Assert.Equal("a", sr.GetNextString())
+        Assert.Equal("", sr.GetNextString())
+        ' A last field shorter than its length is dropped.
+        sr = New CStringReader("1:a5:bcde")
         Assert.Equal("a", sr.GetNextString())
         Assert.Equal("", sr.GetNextString())
     End Sub

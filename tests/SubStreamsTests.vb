@@ -55,6 +55,8 @@ Public Class SubStreamsTests
         File.WriteAllBytes(sFile, New Byte(8191) {})
         Assert.Null(CMultiStream.OpenMultiStreamFile(sFile, FileMode.Open, EFileShare.Read_Shared, sError))
         Assert.Equal("Underlying stream is not a multi stream.", sError)
+        ' and its file is not left open.
+        CMultiStream.OpenFileStream(sFile, FileMode.Open, EFileShare.ReadWrite_NoShare, sError).Close()
         File.Delete(sFile)
     End Sub
 

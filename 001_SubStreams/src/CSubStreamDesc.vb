@@ -35,6 +35,7 @@ Friend Class CSubStreamDesc
             End If
         Else
             sError = "Can not open a substeam that is already open - " + m_sName
+            Return Nothing
 
         End If
         Return m_ssOpen

@@ -16,7 +16,7 @@ End Sub
 ''' for the next startup to show.
 ''' </summary>
 Public Sub Thread_GetUpdate()
-Dim dlsService As New RegVerLib.localhost.Service
+Dim dlsService As New RegVerLib.com.brabevik.www.Service
 Dim siRequest As New CStringWriter
 Dim reqUpdate As New CUpdateRequest
 reqUpdate.m_iCurrentNewsVersion = g_RegVerLibReg.ReadSetting_int32(ERegVerLib.IdOfLastNewsRecieved, 0)

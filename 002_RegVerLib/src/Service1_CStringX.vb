@@ -90,7 +90,7 @@ Public Class CStringReader
 			' Zero-length fields still take a slot, so later fields keep their positions.
 			If len = 0 Then
 				m_aStrings.Add("")
-			ElseIf index + len <= cLen Then
+			ElseIf indexColon + 1 + len <= cLen Then
 				m_aStrings.Add(sStream.Substring(indexColon + 1, len))
 			End If
 			' Skips past the colon and the payload to the next length prefix.

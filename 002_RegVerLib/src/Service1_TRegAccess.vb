@@ -111,10 +111,11 @@ Public Class TRegAccess(Of t)
 	End Function
 
 	''' <summary>
-	''' A missing or unparsable value reads as 0, which FromBinary turns into DateTime.MinValue.
+	''' A missing value reads as dateDefault; an unparsable one as 0, which FromBinary turns into
+	''' DateTime.MinValue.
 	''' </summary>
 	Public Function ReadSetting_date(ByVal RegValues As t, Optional ByVal dateDefault As Date = #1/1/1900#) As Date
-		Dim				i64 As Long = ReadSetting_int64(RegValues)
+		Dim				i64 As Long = ReadSetting_int64(RegValues, dateDefault.ToBinary)
 		Return System.DateTime.FromBinary(i64)
 	End Function
 End Class

@@ -2,7 +2,7 @@ Imports System.Web.Services.Protocols
 
 Module modService
 ''' <summary>
-''' Returns a new proxy on each call; Thread_GetUpdate uses the localhost proxy instead.
+''' Returns a new proxy on each call.
 ''' </summary>
 Function GetActiveService() As  SoapHttpClientProtocol
 Return New RegVerLib.com.brabevik.www.Service
