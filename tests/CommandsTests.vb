@@ -214,6 +214,15 @@ Public Class CommandsTests
                    Dim url As CContent_URL = tree.m_NoteSource.Notes.Note(0)(0).OfType(Of CContent_URL).First()
                    Assert.Equal("Home", url.GetPlainTextVersion())
                    Assert.Equal("http://example.org", url.m_sURL)
+                   ' A click starts a web link only, never a local program that a file's link names.
+                   Dim sMark As String = Path.GetTempFileName()
+                   File.Delete(sMark)
+                   File.WriteAllText(sMark & ".sh", "#!/bin/sh" & vbLf & "touch " & sMark & vbLf)
+                   Process.Start("chmod", "+x " & sMark & ".sh").WaitForExit()
+                   url.m_sURL = sMark & ".sh"
+                   url.ProcessMouseDown(Nothing, New CMouseArgs(tree, MouseButtons.Left, Rectangle.Empty, Point.Empty, Nothing))
+                   Threading.Thread.Sleep(500)
+                   Assert.False(File.Exists(sMark))
                End Sub)
     End Sub
 
@@ -345,6 +354,8 @@ Public Class CommandsTests
                    Click(main, "View", "Zoom Out")
                    Assert.Equal(-1, tree.p_iNetRelScale)
                    Assert.True(tree.p_iBaseFontHeight < iHeight)
+                   ' Scaled values convert back at any zoom.
+                   Assert.Equal(100, WaspPad.general.RtoD(WaspPad.general.DtoR(100, -3), -3))
                End Sub)
     End Sub
 #End Region
@@ -418,4 +429,28 @@ Public Class CommandsTests
                End Sub)
     End Sub
 #End Region
+    <Fact>
+    Public Sub ToolbarsFlowInRowsAsHighAsTheirTallestBarAndHiddenOnesTakeNoPlace()
+        Dim wnd As New WaspPad.Cmds.WToolBarWindow With {.Width = 300}
+        Dim Bar = Function(sId As String, w As Integer, h As Integer, sGroup As String) As WaspPad.Cmds.CToolBar
+                      Dim tb As New WaspPad.Cmds.CToolBar(Nothing, ToolBarAppearance.Flat, Nothing, sId) With {.AutoSize = False, .Size = New Size(w, h)}
+                      wnd.RegisterToolBar(tb, sGroup)
+                      wnd.ShowToolBar(sId)
+                      Return tb
+                  End Function
+        ' Only a group: the window is as high as the group's tallest member.
+        Dim g As WaspPad.Cmds.CToolBar = Bar("g", 100, 25, "grp")
+        wnd.ReformatToolbars()
+        Assert.Equal(25, wnd.Height)
+        Dim a As WaspPad.Cmds.CToolBar = Bar("a", 200, 40, "")
+        Dim b As WaspPad.Cmds.CToolBar = Bar("b", 150, 20, "")
+        Dim c As WaspPad.Cmds.CToolBar = Bar("c", 150, 30, "")
+        wnd.ReformatToolbars()
+        ' b wraps below a; c goes beside b; the group wraps below the taller of b and c.
+        Assert.Equal({0, 40, 40, 70}, {a.Top, b.Top, c.Top, g.Top})
+        Assert.Equal(95, wnd.Height)
+        wnd.HideToolBar("b")
+        wnd.ReformatToolbars()
+        Assert.Equal({0, 40}, {c.Left, c.Top})
+    End Sub
 End Class

@@ -198,7 +198,7 @@ Namespace Cmds
 		
 		
 		Friend Overrides Function InherentlyEnabled() As Boolean
-			Return m_cmd.p_bEnabled
+			Return m_cmd.p_bEnabled Or m_cmd.p_bAllwaysEnabled
 		End Function
 		
 		
@@ -249,10 +249,7 @@ Namespace Cmds
 		
 		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
 			m_CmdManager = Nothing
-			If disposing Then
-			Else
-				MyBase.Dispose(disposing)
-			End If
+			MyBase.Dispose(disposing)
 		End Sub
 		
 		

@@ -9,6 +9,7 @@ Friend Class WToolBarWindow : Inherits UserControl
     Private Class CGroup
         Friend m_sID As String
         Friend m_iWidth As Integer = 0
+        Friend m_iHeight As Integer = 0
         Friend m_iLeft As Integer = 0
         Friend m_iTop As Integer = 0
     End Class
@@ -86,10 +87,13 @@ Friend Class WToolBarWindow : Inherits UserControl
                 m_zGroups.Add(group, sGroup)
             End If
 
-            ' The group keeps the width of its widest member. All members share the one slot and
-            ' are placed at the same left/top.
+            ' The group keeps the width of its widest member and the height of its tallest. All
+            ' members share the one slot and are placed at the same left/top.
             If group.m_iWidth < tb.p_Control.Width Then
                 group.m_iWidth = tb.p_Control.Width
+            End If
+            If group.m_iHeight < tb.p_Control.Height Then
+                group.m_iHeight = tb.p_Control.Height
             End If
             tbLoc.m_Group = group
         End If
@@ -155,19 +159,21 @@ Friend Class WToolBarWindow : Inherits UserControl
         i = 0
         iHeight = 0
 
-        ' Ungrouped toolbars flow left to right and wrap to a new row. Example: Width 300 with
-        ' bars 200 and 150 wide gives the second bar Left 0 and Top equal to the first bar's
-        ' height.
+        ' Ungrouped toolbars flow left to right and wrap to a new row, which starts below the
+        ' tallest bar (iHeight) of the row before. Example: Width 300 with bars 200 and 150 wide
+        ' gives the second bar Left 0 and Top equal to the first bar's height. Hidden bars take
+        ' no place.
         For Each tbLoc In m_zTBlocs
-            If tbLoc.m_tb IsNot Nothing And tbLoc.m_bTurnedOn And tbLoc.m_Group Is Nothing Then
+            If tbLoc.m_tb IsNot Nothing And tbLoc.m_bTurnedOn And tbLoc.m_bVisible And tbLoc.m_Group Is Nothing Then
                 ctl = tbLoc.m_tb.p_Control
-                iHeight = ctl.Height
                 ' iLeft > 0 keeps a bar wider than the window at the start of its row instead of
                 ' wrapping it before anything is placed.
                 If iLeft > 0 And iLeft + ctl.Width > Me.Width Then
                     iLeft = 0
                     iTop += iHeight
+                    iHeight = 0
                 End If
+                iHeight = Math.Max(iHeight, ctl.Height)
                 ctl.Left = iLeft
                 ctl.Top = iTop
                 ' Tracks the bottom of the last placed item; it becomes this control's Height.
@@ -176,17 +182,20 @@ Friend Class WToolBarWindow : Inherits UserControl
                 If iLeft > Me.Width Then
                     iLeft = 0
                     iTop += iHeight
+                    iHeight = 0
                 End If
             End If
         Next
 
-        ' Group slots continue the same flow after the ungrouped bars. They wrap by the height of
-        ' the last ungrouped bar.
+        ' Group slots continue the same flow after the ungrouped bars, each as high as its
+        ' tallest member.
         For Each group As CGroup In m_zGroups
             If iLeft > 0 And iLeft + group.m_iWidth > Me.Width Then
                 iLeft = 0
                 iTop += iHeight
+                iHeight = 0
             End If
+            iHeight = Math.Max(iHeight, group.m_iHeight)
             group.m_iLeft = iLeft
             group.m_iTop = iTop
             i = iTop + iHeight
@@ -194,6 +203,7 @@ Friend Class WToolBarWindow : Inherits UserControl
             If iLeft > Me.Width Then
                 iLeft = 0
                 iTop += iHeight
+                iHeight = 0
             End If
         Next
 

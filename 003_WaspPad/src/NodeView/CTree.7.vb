@@ -109,6 +109,7 @@ Partial Friend Class CTree
             ' A new search always starts at the first top-level note, offset 0.
             FindFrom(m_NoteSource.Notes.Note(0), 0)
         End If
+        frm.Dispose()
     End Sub
 
     ''' <summary>

@@ -32,12 +32,17 @@ Friend Class CContent_URL
 
     Friend Overrides Function ProcessMouseDown(noteContainer As CNote, MouseArgs As CMouseArgs) As Boolean
         MouseArgs.m_treeEdit.Cursor = Cursors.WaitCursor
-        Dim proc As Process
+        Dim proc As Process = Nothing
+        Dim uriLink As Uri = Nothing
         Try
-            proc = Process.Start(m_sURL)
+            ' Only a web link goes to the shell, so a stored path or command is never started.
+            If Uri.TryCreate(m_sURL, UriKind.Absolute, uriLink) AndAlso (uriLink.Scheme = Uri.UriSchemeHttp Or uriLink.Scheme = Uri.UriSchemeHttps) Then
+                proc = Process.Start(uriLink.AbsoluteUri)
+            End If
         Catch ex As Exception
             proc = Nothing
         End Try
+        If proc IsNot Nothing Then proc.Dispose()
         MouseArgs.m_treeEdit.Cursor = Cursors.Default
         Return TRUE
     End Function

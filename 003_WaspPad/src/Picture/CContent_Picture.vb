@@ -350,6 +350,7 @@ Friend Class CBlock_Picture
                 pic.Size = sz
                 pic.BackgroundImage = m_img
                 pic.ShowDialog()
+                pic.Dispose()
 
             End If
         End If

@@ -122,6 +122,7 @@ Namespace Window
                     'Render the image
                     dia = New Rectangle(m_scsArea.Location, m_imgBackground.Size)
                     g.DrawImage(m_imgBackground, dia, 0, 0, dia.Width, dia.Height, GraphicsUnit.Pixel, ia)
+                    ia.Dispose()
                 End If
 
                 'For windows and then sub windows (in that order)

@@ -23,7 +23,7 @@ Namespace Window
 
         Public Sub ResetFade()
             m_SponsorStatus = ESponsorStatus.None
-            m_nFade = 1
+            p_nFade = 1
             m_iLifeTick = 0
         End Sub
         ''' <summary>
@@ -91,6 +91,7 @@ Namespace Window
         Protected Overrides Sub Render(ByVal g As System.Drawing.Graphics)
             Dim clr As Color = Color.FromArgb(CInt(255 * m_nFade), Color.Wheat)
             Dim br As New SolidBrush(clr)
+            br.Dispose()
         End Sub
     End Class
 End Namespace

@@ -70,7 +70,7 @@ Friend Module modScale
     End Function
 
     Public Function RtoD(ByVal r As Double, ByVal iScale As Integer) As Integer
-        Return CInt(r * ScaleToMultiplier(iScale))
+        Return CInt(r / ScaleToMultiplier(iScale))
     End Function
     Public Function RptToDpt(ByVal rPt As PointF, ByVal iScale As Integer) As Point
         Dim pt As Point
