@@ -152,18 +152,11 @@ Friend Class CRecord_Complex
             m_SecondaryRecord.Undo(ERecActions.None)
         End If
 
-        'nodeOfContent: used as parameter for ReformatAndInvallidate
-        ' (which wants a node to start at)
-        Dim nodeOfContent As CNode = Nothing
-        If m_ContentChange IsNot Nothing Then
-            nodeOfContent = m_ContentChange.Undo(m_NoteSource, m_treeEdit)
-        End If
-
         If m_zDeletions IsNot Nothing Then
             Dim del As CDeletion
 
             For Each del In m_zDeletions
-                del.Undo(m_treeEdit, m_treeEdit.m_NoteSource)
+                del.Undo(Me.m_NoteSource, m_treeEdit.m_NoteSource)
             Next
         End If
 
@@ -196,6 +189,13 @@ Friend Class CRecord_Complex
             For Each del In m_zNew
                 del.Undo(Me.m_NoteSource, Me.m_treeEdit.m_NoteSource)
             Next
+        End If
+
+        'nodeOfContent: used as parameter for ReformatAndInvallidate
+        ' (which wants a node to start at)
+        Dim nodeOfContent As CNode = Nothing
+        If m_ContentChange IsNot Nothing Then
+            nodeOfContent = m_ContentChange.Undo(m_NoteSource, m_treeEdit)
         End If
 
 
