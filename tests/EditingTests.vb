@@ -368,8 +368,8 @@ Public Class EditingTests
                    Mouse(tree, HandleOf(tree.Nodes(1)))
                    Choose(tree, "Edit", "Paste")
                    Assert.Equal(3, tree.Nodes.Count)
-                   Dim zc = tree.Nodes(1).m_noteBoundTo.Notes.Note(0)(0).ToList()
-                   Assert.Equal("top", tree.Nodes(1).m_noteBoundTo.GetPlainTextCe())
+                   Dim zc = tree.Nodes(2).m_noteBoundTo.Notes.Note(0)(0).ToList()
+                   Assert.Equal("top", tree.Nodes(2).m_noteBoundTo.GetPlainTextCe())
                    Assert.Single(zc.OfType(Of CContent_CheckBox))
                    Assert.Equal("http://example.com/", zc.OfType(Of CContent_URL).Single().m_sURL)
                    Assert.Equal("hidden", zc.OfType(Of CContent_Clip).Single().m_sClip)
@@ -414,7 +414,7 @@ Public Class EditingTests
     <Fact>
     Public Sub ARightClickOpensTheContextMenuOfEditAndNodeCommandsWhichCopyAndPaste()
         Ui.Run(Sub()
-                   Dim tree As CTree = StartWith("one", "two")
+                   Dim tree As CTree = StartWith("one", "two", vbTab & "a", vbTab & "b")
                    Mouse(tree, HandleOf(tree.Nodes(0)))
                    Mouse(tree, AtBe(tree.Nodes(0), 1), "click 3")
                    Assert.True(WaspPad.Cmds.modToolStripManagement.g_contextmenustripTreeView.Visible)
@@ -423,7 +423,17 @@ Public Class EditingTests
                    Mouse(tree, HandleOf(tree.Nodes(1)))
                    Mouse(tree, AtBe(tree.Nodes(1), 1), "click 3")
                    ClickItem(ContextItem("Paste"))
-                   Assert.Equal("one|one|two", Doc(tree))
+                   Assert.Equal("one|two|   a|   b|one", Doc(tree))
+                   ' Pasted at a caret, the notes split "two"; its sub-notes go with the second part,
+                   ' come back in order on undo and go with it again on redo.
+                   Mouse(tree, AtBe(tree.Nodes(1), 1))
+                   Keys("ctrl+v")
+                   Dim sPasted As String = Doc(tree)
+                   Assert.Equal("one|t|one|wo|   a|   b|one", sPasted)
+                   Keys("ctrl+z")
+                   Assert.Equal("one|two|   a|   b|one", Doc(tree))
+                   Keys("ctrl+y")
+                   Assert.Equal(sPasted, Doc(tree))
                End Sub)
     End Sub
 #End Region

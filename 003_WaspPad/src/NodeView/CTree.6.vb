@@ -89,16 +89,16 @@ Partial Friend Class CTree
                     selrecTargetPasted = noder.p_nodeParent.p_sKey
                 End If
                 ' iIndexTarget starts at the target's node index and grows by one per inserted
-                ' note. It ends on the target's shifted position: a target at 2 with 3 pasted
-                ' notes is selected at 5.
+                ' note. It ends on the last pasted note: a target at 2 with 3 pasted notes (at 3,
+                ' 4 and 5) is selected at 5.
                 iIndexTarget = noder.p_index
             End If
 
             Dim zDeletions = New Collection(Of CDeletion)
 
-            ' Each image note is inserted at the target's own index in the same parent, one slot
+            ' Each image note is inserted just after the target in the same parent, one slot
             ' further on each time, so the pasted notes keep their order.
-            Dim iIndex = ntTarget.p_index
+            Dim iIndex = ntTarget.p_index + 1
             For Each noteinsert As CNoteImg In nli.m_zSubNotes
                 Debug.Assert(ntTarget.p_notesParent IsNot Nothing)
                 Dim noteNew As New CNote(noteinsert, Me.m_NoteSource)
@@ -206,19 +206,20 @@ Partial Friend Class CTree
             Dim zMovers As New Collection(Of CMover)
 
             ' The children are copied to a separate list first, because the loop below removes
-            ' them from ntTarget.Notes while moving them.
+            ' them from ntTarget.Notes while moving them. Their movers are made there too, before
+            ' any child is removed, so each keeps the child's original index for undo. The target's
+            ' children move under the second part, so they stay with the text that followed the
+            ' caret.
             Dim zCopy As Collection(Of CNote) = New Collection(Of CNote)
+            Dim iNewIndex As Integer = 0
             For Each noteSub As CNote In ntTarget.Notes
                 zCopy.Add(noteSub)
+                zMovers.Add(New CMover(noteSub, noteSecondPart, iNewIndex, CMover.EDelayFromIndex.No))
+                iNewIndex += 1
             Next
-            Dim iNewIndex As Integer = 0
-            ' The target's children move under the second part, so they stay with the text that
-            ' followed the caret.
             For Each noteSub As CNote In zCopy
-                zMovers.Add(New CMover(noteSub, ntTarget.p_noteParent, iNewIndex, CMover.EDelayFromIndex.No))
                 noteSub.p_notesParent.Remove(noteSub)
                 noteSecondPart.Notes.Add(noteSub)
-                iNewIndex += 1
             Next
 
             Dim selrecCur As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
