@@ -348,6 +348,12 @@ Public Class EditingTests
                    Assert.Equal("worldhello ", Doc(tree))
                    Keys("shift+Home", "ctrl+c", "End", "ctrl+v")
                    Assert.Equal("worldhello worldhello ", Doc(tree))
+                   ' A copy cut at both ends is open at both ends in the clipboard's note list.
+                   Keys("Home", "Right", "shift+Right Right", "ctrl+c")
+                   Dim nli As New CNoteListImg()
+                   Dim serbuf As CSerializableBuffer = Clipboard.GetDataObject().GetData(GetType(CSerializableBuffer))
+                   nli.ReadFromBr_io(New WaspPad.general.CReader(New BinaryReader(New MemoryStream(serbuf.m_buffer)), Nothing, tree.m_TempStore))
+                   Assert.Equal(EEndOpenness.Both, nli.m_zSubNotes.Single().m_EndOpenness)
                End Sub)
     End Sub
 

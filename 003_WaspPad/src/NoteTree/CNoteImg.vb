@@ -134,9 +134,6 @@ Namespace NoteTree
                     Else
                         m_EndOpenness = EEndOpenness.end
                     End If
-                    ' This unconditional assignment replaces the Both or end value chosen just
-                    ' above, so only end is kept here.
-                    m_EndOpenness = EEndOpenness.end
                 Else
                     If bContentIsCut Then
                         m_EndOpenness = EEndOpenness.Start
