@@ -56,9 +56,9 @@ Friend Class CRecord_InsertChar
         If content IsNot Nothing Then
 
             content.DeleteObject(m_ceInsertAt)
-            If (UpdateAndSel And ERecActions.Update) Then
-                ' The caret moves only when Update is also requested. Select alone does nothing
-                ' here.
+            If (UpdateAndSel And ERecActions.UpdateAndSelect) Then
+                ' Either flag enters here, and each is tested on its own below, so Select alone
+                ' moves the caret as in Redo.
                 If (UpdateAndSel And ERecActions.Update) Then
                     Me.UpdateDisplay()
                 End If

@@ -831,7 +831,7 @@ Namespace NodeView
                                         sUrl = ""
                                     End Try
 
-                                    If sUrl IsNot Nothing Then
+                                    If sUrl <> "" Then
 
                                         InsertContentWithRecord(New CContent_URL(sUrl, sUrl), result.m_node.m_noteBoundTo, result.m_ceHit)
 
@@ -911,7 +911,9 @@ Namespace NodeView
 
         Friend Sub Reformat()
 
-            Reformat(CreateGraphics)
+            Using g As Graphics = CreateGraphics()
+                Reformat(g)
+            End Using
         End Sub
         Friend Sub Reformat(ByVal g As Graphics)
             ' This guard stops a reformat from starting again while one is already running on this

@@ -701,6 +701,8 @@ Partial Friend Class CTree
                             ' remember last file opened
                             m_registry.WriteSetting(ERegValues.LastLoadPicturePath, szFileName)
                         End If
+                        ' The picture is kept in the temp store, so the loaded file is let go.
+                        img.Dispose()
                     End If
                 End If
             End If

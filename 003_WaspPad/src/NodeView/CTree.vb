@@ -475,7 +475,7 @@ Partial Friend Class CTree
             nlist.WriteToBw_io(w)
             w.m_msSource.Close()
 
-            ser = New CSerializableBuffer("NodeImgList", sStream.GetBuffer)
+            ser = New CSerializableBuffer("NodeImgList", sStream.ToArray)
             Dim zsPara As New Collections.ObjectModel.Collection(Of String)
             nlist.GetCollectionOfParagraphs(zsPara, 0)
 
