@@ -800,9 +800,13 @@ Partial Friend Class Main
                     End Try
                     If Not fileW Is Nothing Then
                         Dim sTxt As String = notebook.GetTextVersion()
-                        fileW.Write(sTxt)
                         Try
-                            fileW.Close()
+                            ' Close runs even when Write fails, so the file is released.
+                            Try
+                                fileW.Write(sTxt)
+                            Finally
+                                fileW.Close()
+                            End Try
                             bResult = True
                         Catch ex As Exception
                             If Volume = EVolume.Load Then
