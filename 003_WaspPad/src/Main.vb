@@ -1758,8 +1758,8 @@ Partial Friend Class Main
     Public Function CheckBackup(ByVal sPath As String) As CBackup
         ' Reads the header of a possible backup file. Returns Nothing when the file cannot be
         ' opened exclusively. It also returns Nothing when the file is shorter than the
-        ' four-byte marker, since the end-of-stream error is an IOException. A file with a
-        ' different marker returns a CBackup with an empty m_sPath.
+        ' four-byte marker or the stored path cannot be read. A file with a different marker
+        ' returns a CBackup with an empty m_sPath.
         Dim fileinfo As IO.FileInfo = Nothing
         Dim fileS As System.IO.FileStream = Nothing
         Try
@@ -1782,9 +1782,10 @@ Partial Friend Class Main
                 If iId = 1289001 Then
                     result.m_sPath = br.ReadString
                 End If
-                fileS.Close()
-            Catch ex As IO.IOException
+            Catch ex As Exception
                 result = Nothing
+            Finally
+                fileS.Close()
             End Try
             Return result
         End If
@@ -1807,7 +1808,7 @@ Partial Friend Class Main
         Dim colBackup As New Collection
         For Each sFileName As String In fileNames
             If sFileName.Length > 12 Then
-                If sFileName.Substring(sFileName.Length - 4) = k_sBackupFileExt Then
+                If sFileName.Substring(sFileName.Length - 4) = "." & k_sBackupFileExt Then
                     Dim backup As CBackup = CheckBackup(sFileName)
                     If Not backup Is Nothing Then
                         colBackup.Add(backup)
