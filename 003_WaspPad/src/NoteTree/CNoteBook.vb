@@ -338,17 +338,17 @@ Friend Class CNoteBook
                             sErr2 = ex2.Message
                         End Try
                     End If
-
-
-                    Try
-                        mstream.Close()
-                        bSuccess = True
-                    Catch ex As Exception
-                        sErr2 = ex.Message
-                    End Try
-
-                    mstream = Nothing
                 End If
+
+                ' Closed whether or not the main substream opened, so the file is released.
+                Try
+                    mstream.Close()
+                    bSuccess = True
+                Catch ex As Exception
+                    sErr2 = ex.Message
+                End Try
+
+                mstream = Nothing
             End If
 
 
