@@ -90,8 +90,11 @@ Module modGeneral
         Dim img As Drawing.Image = Nothing
         If Not sImg Is Nothing Then
             If Not sImg Is Nothing Then
-                img = ReadImgFromStream(sImg)
-                sImg.Close()
+                Try
+                    img = ReadImgFromStream(sImg)
+                Finally
+                    sImg.Close()
+                End Try
             End If
         End If
         ReadImage = img

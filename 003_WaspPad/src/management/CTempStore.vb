@@ -46,7 +46,7 @@ Friend Class CTempStore
 
     Function OpenExisting(ByVal id As Integer, ByVal FileAccess As System.IO.FileAccess) As System.IO.Stream
         Try
-            Return New System.IO.FileStream(m_sFolder + "\" + Math.Abs(id).ToString, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
+            Return New System.IO.FileStream(m_sFolder + "\" + Math.Abs(id).ToString, System.IO.FileMode.Open, FileAccess)
         Catch ex As System.Exception
             Return Nothing
         End Try
