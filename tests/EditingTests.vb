@@ -506,6 +506,29 @@ Public Class EditingTests
     End Sub
 #End Region
 
+#Region "Note and node lists"
+    <Fact>
+    Public Sub NotesAndNodesGiveTheirGlobalIndexFromTheFirstOn()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("a", "b", "c")
+                   Assert.Equal({0, 1, 2}, Enumerable.Range(0, 3).Select(Function(i) tree.m_NoteSource.Notes.Note(i).GetGlobalIndexSlowly()))
+                   Assert.Equal({0, 1, 2}, Enumerable.Range(0, 3).Select(Function(i) tree.Nodes(i).GetGlobalIndexSlowly()))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub InsertingANoteAtAValidIndexReportsSuccessAndPastTheEndRefusal()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("a", "b")
+                   Dim note As New CNote(tree.m_NoteSource)
+                   note.EnsureMinimumContent()
+                   Assert.True(tree.m_NoteSource.Notes.Insert(note, 1))
+                   Assert.False(tree.m_NoteSource.Notes.Insert(New CNote(tree.m_NoteSource), 4))
+                   Assert.Equal("a||b", Doc(tree))
+               End Sub)
+    End Sub
+#End Region
+
 #Region "Undo and redo"
     <Fact>
     Public Sub UndoAndRedoTakeBackAndRedoEachEditAndTheChangedFlagFollows()

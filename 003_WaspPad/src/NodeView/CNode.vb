@@ -1376,7 +1376,7 @@ Friend Class CNode
     ' Do we have a list to look here?
     If l IsNot Nothing Then
       iIndex = l.IndexOf(Me)
-      If iIndex > 0 Then
+      If iIndex >= 0 Then
         If m_nodeParent IsNot Nothing Then
           iIndex += m_nodeParent.GetIndentSlowly() + 1
         End If
@@ -1389,6 +1389,7 @@ Friend Class CNode
       Debugger.Break()
       Return -1
     End If
+    Return iIndex
   End Function
 
 #End Region

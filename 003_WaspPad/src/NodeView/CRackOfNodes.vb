@@ -483,6 +483,7 @@ Namespace NodeView
             End If
             m_Hashtable.Add(tn)
             m_Parent.Event_NodeAdded(tn)
+            Return True
         End Function
         Public Function Add(ByVal tn As CNode) As Integer
             m_ArrayList.Add(tn)
@@ -490,6 +491,7 @@ Namespace NodeView
             ' A new node takes this list's validity.
             tn.p_bIsVallid = Me.p_bIsVallid
             m_Parent.Event_NodeAdded(tn)
+            Return m_ArrayList.IndexOf(tn)
         End Function
         Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             Return m_ArrayList.GetEnumerator

@@ -370,11 +370,13 @@ Friend Class CRackOfNotes
         End If
         m_Hashtable.Add(tn)
         m_Parent.Event_NoteAdded(tn)
+        Return True
     End Function
     Public Overloads Function Add(ByVal tn As CNote) As Integer
         m_ArrayList.Add(tn)
         m_Hashtable.Add(tn)
         Me.m_Parent.Event_NoteAdded(tn)
+        Return m_ArrayList.IndexOf(tn)
     End Function
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
@@ -405,8 +407,9 @@ Friend Class CRackOfNotes
 
     Public Overloads Function Add(ByVal value As Object) As Integer Implements System.Collections.IList.Add
         ' Only an object whose exact type is CNote is accepted. Other objects, including
-        ' subclasses, are ignored.
-        If value.GetType Is GetType(CNote) Then Me.Add(DirectCast(value, CNote))
+        ' subclasses, are ignored and give -1.
+        If value.GetType Is GetType(CNote) Then Return Me.Add(DirectCast(value, CNote))
+        Return -1
     End Function
 
 

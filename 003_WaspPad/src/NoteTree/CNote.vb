@@ -644,10 +644,11 @@ Friend Class CNote
         Dim rn As CRackOfNotes = p_rnParent
         If rn IsNot Nothing Then
             Dim i As Integer = rn.IndexOf(Me)
-            If i > 0 Then
+            If i >= 0 Then
                 If m_noteParent IsNot Nothing Then
                     i += m_noteParent.GetIndentSlowly() + 1
                 End If
+                iGlobal = i
             Else
                 Debugger.Break()
                 Return -1
