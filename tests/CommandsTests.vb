@@ -167,6 +167,16 @@ Public Class CommandsTests
     End Sub
 
     <Fact>
+    Public Sub BindingTheListedTreeToOneOfItsNodesLeavesOnlyThatNode()
+        Ui.Run(Sub()
+                   Dim tree As CTree = Ui.TreeOf(StartWith("a", "b", "c"))
+                   tree.m_skeyFocussedNode = tree.Nodes(1).p_sKey
+                   tree.EnsureCache()
+                   Assert.Equal("b", String.Join("|", tree.Nodes.Cast(Of CNode).Select(Function(n) n.m_noteBoundTo.GetPlainText())))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub CtrlAAddsAColumnToTheListOfTheNode()
         Ui.Run(Sub()
                    Dim main As Main = StartWith("a", "b")

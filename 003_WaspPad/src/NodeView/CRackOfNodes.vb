@@ -224,9 +224,13 @@ Namespace NodeView
                 Dim nd As CNode = Nothing
                 nd = Me.Item(sReqKey)
                 ' A list that lacks the required node is emptied entirely. If the node is already
-                ' present, the list is left as it is.
+                ' present, every other node is removed and the required one kept as it is.
                 If nd Is Nothing AndAlso Me.Count > 0 Then
                     Me.Clear()
+                ElseIf nd IsNot Nothing AndAlso Me.Count > 1 Then
+                    For Each node As CNode In m_ArrayList.ToArray()
+                        If node IsNot nd Then Me.Remove(node)
+                    Next 'next 
                 End If
                 If nd Is Nothing Then
                     ' If no such note exists, the list stays empty.
