@@ -230,7 +230,7 @@ Namespace NodeView
                 ElseIf nd IsNot Nothing AndAlso Me.Count > 1 Then
                     For Each node As CNode In m_ArrayList.ToArray()
                         If node IsNot nd Then Me.Remove(node)
-                    Next 'next 
+                    Next
                 End If
                 If nd Is Nothing Then
                     ' If no such note exists, the list stays empty.
