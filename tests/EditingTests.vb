@@ -163,6 +163,14 @@ Public Class EditingTests
                    Keys("End", "Delete")
                    Assert.Equal("firstabsecond", Doc(tree))
                End Sub)
+        ' Deleting a selection across notes moves the bottom note's sub-notes up; undo puts them back in order.
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("ax", "by", "   b1", "   b2", "c")
+                   Keys("Right", "shift+Down", "Delete")
+                   Assert.Equal("ay|   b1|   b2|c", Doc(tree))
+                   Keys("ctrl+z")
+                   Assert.Equal("ax|by|   b1|   b2|c", Doc(tree))
+               End Sub)
     End Sub
 
     <Fact>

@@ -294,7 +294,7 @@ Friend Class CRackOfNotes
                     ' indexDescendantOfTopInsertion is ByRef and shared across the whole walk, so
                     ' they keep their order there.
                     If iDiffIndent >= 1 Then
-                        zMovers.Add(New NodeView.CMover(n, nTop, indexDescendantOfTopInsertion, NodeView.CMover.EDelayFromIndex.Yes))
+                        zMovers.Add(New NodeView.CMover(n, nTop, indexDescendantOfTopInsertion, NodeView.CMover.EDelayFromIndex.No))
                         indexDescendantOfTopInsertion += 1
                     Else
                         Dim indexNext As Integer
@@ -309,7 +309,7 @@ Friend Class CRackOfNotes
                         End While
 
                         indexNext = parentCurrent.p_index
-                        zMovers.Add(New NodeView.CMover(n, parentCurrent.p_noteParent, indexNext + 1 + i1forBots, NodeView.CMover.EDelayFromIndex.Yes))
+                        zMovers.Add(New NodeView.CMover(n, parentCurrent.p_noteParent, indexNext + 1 + i1forBots, NodeView.CMover.EDelayFromIndex.No))
                         i1forBots += 1
                     End If
             End Select
