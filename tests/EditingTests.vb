@@ -242,6 +242,29 @@ Public Class EditingTests
     End Sub
 
     <Fact>
+    Public Sub ACtrlPressOnTheHandleRightBelowTheSelectionJoinsItWhileTheButtonIsDown()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("a", "b", "c")
+                   Dim Bits = Function() String.Join(",", tree.p_zNodeSelectionBits.Select(Function(b) b.m_indexTop & "-" & b.m_indexBottom))
+                   Mouse(tree, HandleOf(tree.Nodes(0)))
+                   Mouse(tree, HandleOf(tree.Nodes(1)), "mousedown 1", "ctrl")
+                   Assert.Equal("0-1", Bits())
+                   Mouse(tree, HandleOf(tree.Nodes(1)), "mouseup 1")
+                   Assert.Equal("0-1", Bits())
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RationalizingMergesABitLyingInsideTheOneBefore()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("a", "b", "c", "d")
+                   tree.SetNodesSelection(tree.Nodes, New ObjectModel.Collection(Of CNodeSelectiongBit) From {New CNodeSelectiongBit(0, 3), New CNodeSelectiongBit(1, 1)})
+                   tree.m_Selection.RationalizeNodeSelectionBits()
+                   Assert.Equal("0-3", String.Join(",", tree.p_zNodeSelectionBits.Select(Function(b) b.m_indexTop & "-" & b.m_indexBottom)))
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AClickOnTheExpanderClosesAndOpensTheBranch()
         Ui.Run(Sub()
                    Dim tree As CTree = StartWith("parent", vbTab & "child")

@@ -238,10 +238,11 @@ Friend Class CSelection
 
                         If Not nsbMostRecent Is Nothing Then
                             ' A bit that overlaps or directly follows the last kept one is merged
-                            ' into it; for example, [2,4] followed by [5,7] becomes [2,7]. Only
-                            ' the last kept bit is compared, and that object is changed in place.
+                            ' into it; for example, [2,4] followed by [5,7] becomes [2,7], and
+                            ' [2,7] followed by [3,4] stays [2,7]. Only the last kept bit is
+                            ' compared, and that object is changed in place.
                             If nsb.m_indexTop <= nsbMostRecent.m_indexBottom + 1 Then
-                                nsbMostRecent.m_indexBottom = nsb.m_indexBottom
+                                nsbMostRecent.m_indexBottom = Math.Max(nsbMostRecent.m_indexBottom, nsb.m_indexBottom)
                             Else
                                 m_zNodeSelectiongBits.Add(nsb)
                                 nsbMostRecent = nsb
@@ -266,9 +267,9 @@ Friend Class CSelection
     End Enum
 
     ''' <summary>
-    ''' Closes nsbInProg at iBot and always adds it. When it starts right after nsbPrevNew,
-    ''' nsbPrevNew is stretched to iBot as well and stays the previous bit; otherwise nsbInProg
-    ''' becomes the previous bit. Called with nsbInProg Nothing, it sets nsbPrevNew to Nothing.
+    ''' Closes nsbInProg at iBot. When it starts right after nsbPrevNew, nsbPrevNew is stretched
+    ''' to iBot instead and stays the previous bit; otherwise nsbInProg is added and becomes the
+    ''' previous bit. Called with nsbInProg Nothing, it sets nsbPrevNew to Nothing.
     ''' Afterwards nsbInProg is always Nothing.
     ''' </summary>
     Public Sub EndNsb( _
@@ -286,7 +287,7 @@ Friend Class CSelection
                 bExtendedAbove = True
             End If
             nsbInProg.m_indexBottom = iBot
-            m_zNodeSelectiongBits.Add(nsbInProg)
+            If Not bExtendedAbove Then m_zNodeSelectiongBits.Add(nsbInProg)
         End If
         If Not bExtendedAbove Then _
                     nsbPrevNew = nsbInProg
