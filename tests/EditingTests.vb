@@ -583,6 +583,19 @@ Public Class EditingTests
                    Assert.True(tree.m_RecordCenter.p_bChanged)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub TextSelectedWithoutACaretIsRecordedAsACaretAtItsEnd()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("hello", "world")
+                   Dim nd As CNode = tree.Nodes(1)
+                   Call New CSelectionRecord_Content(nd.GetEndPoint(1), nd.GetEndPoint(3), "", 0).Apply(tree)
+                   Assert.Null(tree.p_nodeCaretAt)
+                   tree.MakeSelRecFromCurrentSelection_QualifyContentSelection().Apply(tree)
+                   Assert.Same(nd, tree.p_nodeCaretAt)
+                   Assert.Equal(3, tree.p_ceCaretOffset)
+               End Sub)
+    End Sub
 #End Region
 
 #Region "Command enabling"

@@ -437,8 +437,8 @@ Partial Friend Class CTree
                         selr = New CSelectionRecord_Nodes(Me.m_Selection.m_rnSelectParent, Me.m_Selection.m_zNodeSelectiongBits)
                         Exit Select
                     Case ESelectionType.Content 'if lost 'caret'
-                        Dim beOffset As Integer = Me.m_Selection.m_epBottom.p_epLast.m_beOffset
-                        selr = New CSelectionRecord_ExactAt(Me.p_nodeCaretAt.p_sKey, Me.p_nodeCaretAt.BeToCe(beOffset, Nothing, 0, 0))
+                        Dim ceBottom As Integer = 0
+                        selr = New CSelectionRecord_ExactAt(Me.m_Selection.m_epBottom.GetCeAndKey(Me, ceBottom), ceBottom)
                 End Select
             End If
         End If
