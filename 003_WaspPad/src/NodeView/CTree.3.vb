@@ -210,6 +210,7 @@ Partial Friend Class CTree
                     Else 'if not in character entry
                         Me.KeyUpDown_Nodes(e, EVDirection.Down, EVAmount.Line)
                     End If
+                    e.SuppressKeyPress = True
                 Case Keys.End
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
