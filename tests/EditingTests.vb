@@ -365,6 +365,19 @@ Public Class EditingTests
                End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AfterScrollingAPointOnAnOpenParentsRowFindsTheParent()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith({"parent", vbTab & "child"}.Concat(Enumerable.Range(1, 80).Select(Function(i) "line " & i)).ToArray())
+                   Keys("ctrl+Right")
+                   Mouse(tree, New Point(100, 100), "click 5")
+                   Dim nd As CNode = tree.Nodes(0)
+                   Assert.True(tree.m_ptDataOffset.Y < -3)
+                   Assert.Same(nd, nd.GetNodeFromDataPt(New Point(nd.p_dFaceLeft + 2, nd.p_scdTop + 2)))
+                   Assert.Same(nd.Nodes(0), nd.GetNodeFromDataPt(New Point(nd.p_dFaceLeft + 20, nd.Nodes(0).p_scdTop + 2)))
+               End Sub)
+    End Sub
+
 #End Region
 
 #Region "Clipboard"

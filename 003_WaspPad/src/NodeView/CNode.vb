@@ -2051,11 +2051,11 @@ Friend Class CNode
     End Get
   End Property
   ''' <summary>
-  ''' Returns the screen-space header rectangle, including the tree's data offset.
+  ''' Returns the header rectangle in data space, without the tree's data offset.
   ''' </summary>
   Friend ReadOnly Property p_scdRectHeaderLine() As Rectangle
     Get
-      Return GetScsRectHeaderLine()
+      Return New Rectangle(0, m_scdTop, m_treeParent.m_scPageWidth, m_scHeadHeight)
     End Get
   End Property
 
