@@ -205,6 +205,21 @@ Public Class EditingTests
                    Assert.Equal("de", sSelected)
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ReturnInAWindowTooNarrowForTheTextGivesTheNewNoteTheCaret()
+        Ui.Run(Sub()
+                   Dim tree As CTree = StartWith("one", "two")
+                   tree.FindForm().Width = 60
+                   Xdo("key " & String.Join(" ", Enumerable.Repeat("ctrl+equal", 14)))
+                   Assert.True(tree.Nodes(0).GetFaceWidthFromCachedValues() <= 0)
+                   Keys("End", "Return")
+                   Assert.Same(tree.Nodes(1), tree.p_nodeCaretAt)
+                   Assert.Equal(0, tree.Nodes(1).GetNumberOfLines())
+                   Keys("Down")
+                   Assert.Same(tree.Nodes(2), tree.p_nodeCaretAt)
+               End Sub)
+    End Sub
 #End Region
 
 #Region "Mouse"

@@ -48,8 +48,8 @@ Friend Class CNode
   ''' </summary>
   Friend m_noteBoundTo As WaspPad.NoteTree.CNote
 
-  'Line by line cache
-  Friend m_zCellBlocks As New Collection(Of CCellBlock)
+  'Line by line cache; column 0 holds no blocks until the node is laid out
+  Friend m_zCellBlocks As New Collection(Of CCellBlock) From {New CCellBlock}
 
   'Geometrical interval cache
   Private m_scHeadHeight As Integer = 0
@@ -246,7 +246,7 @@ Friend Class CNode
   ''' the second.
   ''' </summary>
   Public Function GetBlockFromBe(ByVal be As Integer) As IBlock
-    If Me(0) Is Nothing Then
+    If Me(0).Count = 0 Then
       Return Nothing
     End If
     Dim b As IBlock
