@@ -240,6 +240,7 @@ Namespace NodeView
                     End If
                     If clipOld IsNot Nothing Then
                         fri.m_graphics.Clip = clipOld
+                        clipOld.Dispose()
                     End If
             End Select
             ' Advance screen position

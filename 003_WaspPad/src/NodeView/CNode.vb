@@ -2245,6 +2245,7 @@ Friend Class CNode
               Dim rectSubList As Rectangle = GetScsRectSubListLines_Visible(m_treeParent.m_ptDataOffset)
               brushSubList = New LinearGradientBrush(rectSubList, Color.RoyalBlue, Color.LightBlue, LinearGradientMode.Vertical)
               gIn.FillRectangle(brushSubList, rectSubList)
+              brushSubList.Dispose()
               gIn.DrawLine(Pens.RoyalBlue, rectSubList.X, rectSubList.Y, rectSubList.Right, rectSubList.Top)
             End If
             riChild.m_BackgroundStatus = EBackgroundStatus.Highlighted
@@ -2265,6 +2266,7 @@ Friend Class CNode
         If bNewState = EBackgroundStatus.Empty Then
           Dim brushExpander As New LinearGradientBrush(rectBox, Color.White, Color.LightBlue, LinearGradientMode.BackwardDiagonal)
           gIn.FillRectangle(brushExpander, rectBox)
+          brushExpander.Dispose()
         End If
         gIn.DrawRectangle(penHandleFore, rectBox)
         ' The cross arms reach a quarter of the box width from the centre. The vertical arm is

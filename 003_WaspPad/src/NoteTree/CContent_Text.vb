@@ -191,7 +191,9 @@ Friend Class CContent_Text
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             g.TextContrast = 12
             Dim sf As StringFormat = StringFormat.GenericTypographic
-            g.DrawString(sText, f, New SolidBrush(colorText), ptAt.X, ptAt.Y, sf)
+            Using br As New SolidBrush(colorText)
+                g.DrawString(sText, f, br, ptAt.X, ptAt.Y, sf)
+            End Using
         Else
             TextRenderer.DrawText(g, sText, f, ptAt, colorText, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)
         End If
@@ -210,8 +212,9 @@ Friend Class CContent_Text
             ranges(0).First = iFirst
             ranges(0).Length = iLen
             sf.SetMeasurableCharacterRanges(ranges)
-            Dim rgs() As System.Drawing.Region = g.MeasureCharacterRanges(sText, f, New Rectangle(0, 0, 10000, 10000), sf)
-            Return rgs(0).GetBounds(g).Size
+            Using rg As System.Drawing.Region = g.MeasureCharacterRanges(sText, f, New Rectangle(0, 0, 10000, 10000), sf)(0)
+                Return rg.GetBounds(g).Size
+            End Using
         Else
             sText = sText.Substring(iFirst, iLen)
             Return TextRenderer.MeasureText(g, sText, f, Size.Empty, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)

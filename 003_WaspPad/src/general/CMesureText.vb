@@ -16,8 +16,9 @@ Module modMeasureText
         cr(0).First = iStart
         cr(0).Length = iLen
         m_sfMeasure.SetMeasurableCharacterRanges(cr)
-        Dim rgs() As Region = g.MeasureCharacterRanges(sText, f, New Rectangle(scAt, New Size(10000000, 10000000)), m_sfMeasure)
-        scRect = rgs(0).GetBounds(g)
+        Using rg As Region = g.MeasureCharacterRanges(sText, f, New Rectangle(scAt, New Size(10000000, 10000000)), m_sfMeasure)(0)
+            scRect = rg.GetBounds(g)
+        End Using
         ' This returns the distance from scAt.X to the range's right edge, converted to Integer.
         Return scRect.Right - scAt.X
     End Function
