@@ -495,7 +495,7 @@ Namespace NodeView
             ' A new node takes this list's validity.
             tn.p_bIsVallid = Me.p_bIsVallid
             m_Parent.Event_NodeAdded(tn)
-            Return m_ArrayList.IndexOf(tn)
+            Return m_ArrayList.Count - 1
         End Function
         Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             Return m_ArrayList.GetEnumerator

@@ -376,7 +376,7 @@ Friend Class CRackOfNotes
         m_ArrayList.Add(tn)
         m_Hashtable.Add(tn)
         Me.m_Parent.Event_NoteAdded(tn)
-        Return m_ArrayList.IndexOf(tn)
+        Return m_ArrayList.Count - 1
     End Function
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
