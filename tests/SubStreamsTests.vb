@@ -121,19 +121,19 @@ Public Class SubStreamsTests
     End Sub
 
     <Fact>
-    Public Sub GetNextAvailbaleStreamIdSkipsNamesInUse()
+    Public Sub GetNextAvailableStreamIdSkipsNamesInUse()
         Dim sFile As String = NewFile()
         Dim ms As CMultiStream = OpenFile(sFile, EFileShare.ReadWrite_NoShare)
         WriteStream(ms, "1", MakeData(1, 0))
         WriteStream(ms, "2", MakeData(1, 0))
-        Assert.Equal(3, ms.GetNextAvailbaleStreamId())
+        Assert.Equal(3, ms.GetNextAvailableStreamId())
         WriteStream(ms, "3", MakeData(1, 0))
-        Assert.Equal(2, ms.GetNextAvailbaleStreamId("img"))
+        Assert.Equal(2, ms.GetNextAvailableStreamId("img"))
         ms.Close()
 
         ' The counter is kept in the file.
         ms = OpenFile(sFile, EFileShare.ReadWrite_NoShare)
-        Assert.Equal(4, ms.GetNextAvailbaleStreamId())
+        Assert.Equal(4, ms.GetNextAvailableStreamId())
         ms.Close()
         File.Delete(sFile)
     End Sub

@@ -40,7 +40,7 @@ Public Class CMultiStream
     ''' </summary>
     ''' <param name="sPre">Prefix to add to substream name. Must be lowercase (named by sPre.tolower+number)</param>
     ''' <returns></returns>
-    Function GetNextAvailbaleStreamId(Optional ByVal sPre As String = "") As Integer
+    Function GetNextAvailableStreamId(Optional ByVal sPre As String = "") As Integer
         Dim iId As Integer = m_iNextPossibleSubStreamId
         m_iNextPossibleSubStreamId += 1
 

@@ -43,7 +43,7 @@ Partial Friend Class CContent_Picture
                         imgNew = general.ReadImage(m_id, w.m_temp, Nothing)
                         If imgNew IsNot Nothing Then
 
-                            m_id = w.m_msDest.GetNextAvailbaleStreamId("")
+                            m_id = w.m_msDest.GetNextAvailableStreamId("")
                             Dim sub1 As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, CType(0, SubStreams.CMultiStream.ECreateIfDoesNotExist), "")
                             If sub1 IsNot Nothing Then
                                 general.WriteImgToStream(imgNew, sub1)
