@@ -8,7 +8,7 @@ Public Class CMultiStream
 
     Private m_iFirstUnusedBlock As Long
     Private m_iLastUnusedBlock As Long
-    Private m_iNumUnsedBlocks As Long
+    Private m_iNumUnusedBlocks As Long
     Private m_iNumberOfBlocksInFile As Long
     Private m_iNextPossibleSubStreamId As Integer ' number to start looking in the m_stream list to find the streamID
     Private m_zStreamDescs As Collection
@@ -288,7 +288,7 @@ Public Class CMultiStream
 
                         If m_iFirstUnusedBlock <= 0 Then m_iFirstUnusedBlock = ssd.m_iFirstBlock
 
-                        m_iNumUnsedBlocks += iNumBlocks
+                        m_iNumUnusedBlocks += iNumBlocks
 
                         Me.RemoveSsd(ssd)
                     End If
@@ -333,7 +333,7 @@ Public Class CMultiStream
 
                 m_iFirstUnusedBlock = -1
                 m_iLastUnusedBlock = -1
-                m_iNumUnsedBlocks = 0
+                m_iNumUnusedBlocks = 0
                 m_iNumberOfBlocksInFile = 2
                 m_zStreamDescs = New Collection
 
@@ -378,7 +378,7 @@ Public Class CMultiStream
         m_bwStream.Write(448378001) ' 4 bytes
         m_bwStream.Write(m_iFirstUnusedBlock) '8
         m_bwStream.Write(m_iLastUnusedBlock)
-        m_bwStream.Write(m_iNumUnsedBlocks)
+        m_bwStream.Write(m_iNumUnusedBlocks)
         m_bwStream.Write(m_iNumberOfBlocksInFile)
         m_bwStream.Write(m_iNextPossibleSubStreamId)
 
@@ -401,7 +401,7 @@ Public Class CMultiStream
         If iVer = 448378001 Then
             m_iFirstUnusedBlock = m_brStream.ReadInt64
             m_iLastUnusedBlock = m_brStream.ReadInt64
-            m_iNumUnsedBlocks = m_brStream.ReadInt64
+            m_iNumUnusedBlocks = m_brStream.ReadInt64
             m_iNumberOfBlocksInFile = m_brStream.ReadInt64
             m_iNextPossibleSubStreamId = m_brStream.ReadInt32
 
@@ -551,7 +551,7 @@ Public Class CMultiStream
     Friend Sub New()
         m_iFirstUnusedBlock = -1
         m_iLastUnusedBlock = -1
-        m_iNumUnsedBlocks = -1
+        m_iNumUnusedBlocks = -1
         m_iNumberOfBlocksInFile = 0
         m_iNextPossibleSubStreamId = 1
     End Sub
@@ -571,7 +571,7 @@ Public Class CMultiStream
             iBlock = m_iNumberOfBlocksInFile
             iPrevBlock = -1
 
-            If m_iNumUnsedBlocks <= 0 Then
+            If m_iNumUnusedBlocks <= 0 Then
                 m_iFirstUnusedBlock = iBlock
                 m_iLastUnusedBlock = iBlock
             Else
@@ -580,7 +580,7 @@ Public Class CMultiStream
             Do
                 zRet.Add(iBlock)
                 m_iLastUnusedBlock = iBlock
-                m_iNumUnsedBlocks += 1
+                m_iNumUnusedBlocks += 1
                 If iPrevBlock > 0 Then
                     m_Stream.Position = iPrevBlock
                     m_bwStream.Write(CInt(iBlock))
@@ -606,11 +606,11 @@ Public Class CMultiStream
 
         zRet = New Collection(Of Long)
 
-        If iNumBlocks > m_iNumUnsedBlocks Then
-            Me.ExtendFile(m_iNumUnsedBlocks + iNumBlocks)
+        If iNumBlocks > m_iNumUnusedBlocks Then
+            Me.ExtendFile(m_iNumUnusedBlocks + iNumBlocks)
         End If
 
-        If m_iNumUnsedBlocks >= iNumBlocks Then
+        If m_iNumUnusedBlocks >= iNumBlocks Then
             Dim iBlock As Long
             iBlock = m_iFirstUnusedBlock
 
@@ -621,9 +621,9 @@ Public Class CMultiStream
                 iBlock = m_brStream.ReadInt64
 
                 m_iFirstUnusedBlock = iBlock
-                m_iNumUnsedBlocks -= 1
+                m_iNumUnusedBlocks -= 1
 
-                If m_iNumUnsedBlocks = 0 Then
+                If m_iNumUnusedBlocks = 0 Then
                     m_iFirstUnusedBlock = -1
                     m_iLastUnusedBlock = -1
                 End If
