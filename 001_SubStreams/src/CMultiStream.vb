@@ -562,35 +562,35 @@ Public Class CMultiStream
         If iNumBlocks > 0 Then
             Dim iBlock As Long
             Dim iNewFileLen As Long
-            Dim iPrevBlock As Long
+            Dim iPrevLinkLocation As Long
 
             iNewFileLen = Me.m_iNumberOfBlocksInFile + iNumBlocks
 
             m_Stream.SetLength(iNewFileLen * 4096)
 
             iBlock = m_iNumberOfBlocksInFile
-            iPrevBlock = -1
+            iPrevLinkLocation = -1
 
             If m_iNumUnusedBlocks <= 0 Then
                 m_iFirstUnusedBlock = iBlock
                 m_iLastUnusedBlock = iBlock
             Else
-                iPrevBlock = Me.BlockNumberToPhysicalLocationOfForwardLink(m_iLastUnusedBlock)
+                iPrevLinkLocation = Me.BlockNumberToPhysicalLocationOfForwardLink(m_iLastUnusedBlock)
             End If
             Do
                 zRet.Add(iBlock)
                 m_iLastUnusedBlock = iBlock
                 m_iNumUnusedBlocks += 1
-                If iPrevBlock > 0 Then
-                    m_Stream.Position = iPrevBlock
+                If iPrevLinkLocation > 0 Then
+                    m_Stream.Position = iPrevLinkLocation
                     m_bwStream.Write(CInt(iBlock))
                 End If
 
-                iPrevBlock = Me.BlockNumberToPhysicalLocationOfForwardLink(iBlock)
+                iPrevLinkLocation = Me.BlockNumberToPhysicalLocationOfForwardLink(iBlock)
 
                 iBlock += 1
                 If iBlock >= iNewFileLen Then
-                    m_Stream.Position = iPrevBlock
+                    m_Stream.Position = iPrevLinkLocation
                     m_bwStream.Write(CInt(0))
                     Exit Do
                 End If
