@@ -145,9 +145,9 @@ Public Class CMultiStream
             End If
 
             Dim aBlockReports(CInt(m_iNumberOfBlocksInFile - 1)) As Boolean
-            Dim iIpos As Long
-            For iIpos = 0 To m_iNumberOfBlocksInFile - 1
-                aBlockReports(CInt(iIpos)) = False ' This is an array index in array with length equal to number of blocks in stream
+            Dim iBlock As Long
+            For iBlock = 0 To m_iNumberOfBlocksInFile - 1
+                aBlockReports(CInt(iBlock)) = False ' This is an array index in array with length equal to number of blocks in stream
             Next
             Dim s As String
             s = ""
@@ -171,12 +171,12 @@ Public Class CMultiStream
 
             End If
 
-            For iIpos = 2 To m_iNumberOfBlocksInFile - 1
-                If Not aBlockReports(CInt(iIpos)) Then
+            For iBlock = 2 To m_iNumberOfBlocksInFile - 1
+                If Not aBlockReports(CInt(iBlock)) Then
                     Debugger.Break()
-                    sReport = sReport & "Unused block-(" & iIpos.ToString & ")" & vbCrLf
+                    sReport = sReport & "Unused block-(" & iBlock.ToString & ")" & vbCrLf
                 End If
-            Next ' iIpos
+            Next ' iBlock
 
             Dim iFileInfoHead As Long = 1
             If iNumBlocksUsed + iFileInfoHead <> m_iNumberOfBlocksInFile Then
