@@ -149,8 +149,6 @@ Public Class CMultiStream
             For iBlock = 0 To m_iNumberOfBlocksInFile - 1
                 aBlockReports(CInt(iBlock)) = False ' This is an array index in array with length equal to number of blocks in stream
             Next
-            Dim s As String
-            s = ""
 
             Dim iLast As Long
 
@@ -268,9 +266,6 @@ Public Class CMultiStream
 
         If Not ssd Is Nothing Then
             If p_bIsOpen Then
-
-                Dim sName As String
-                sName = ssd.m_sName
 
                 If Not ssd.p_bIsOpen Then
                     Dim iLast As Long
@@ -473,12 +468,10 @@ Public Class CMultiStream
     End Function
 
     Shared Function OpenFileStream(ByVal sFile As String, ByVal FileMode As FileMode, ByVal access As EFileShare, ByRef sError As String) As System.IO.FileStream
-        Dim msMultiStream As CMultiStream
         Dim fsFileStream As FileStream
         Dim ShareMode As FileShare
         Dim faAccess As FileAccess
 
-        msMultiStream = Nothing
         fsFileStream = Nothing
         ShareMode = FileShare.None
         faAccess = FileAccess.Read
