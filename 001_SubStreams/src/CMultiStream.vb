@@ -425,7 +425,7 @@ Public Class CMultiStream
                 End While
 
             Else
-                ' Failed to open m_ssStream
+                ' Failed to open m_ssFileIndex
             End If
 
 
