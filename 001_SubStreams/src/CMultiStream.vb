@@ -340,7 +340,7 @@ Public Class CMultiStream
                 Dim iLocation As Long
                 iLocation = BlockNumberToPhysicalLocationOfForwardLink(1)
                 m_Stream.Position = iLocation
-                m_bwStream.Write(CInt(0))
+                m_bwStream.Write(0)
 
                 m_ssFileIndex = m_FileIndexSsDesc.Open(sError)
 
@@ -584,7 +584,7 @@ Public Class CMultiStream
                 iBlock += 1
                 If iBlock >= iNewFileLen Then
                     m_Stream.Position = iPrevLinkLocation
-                    m_bwStream.Write(CInt(0))
+                    m_bwStream.Write(0)
                     Exit Do
                 End If
             Loop
@@ -625,7 +625,7 @@ Public Class CMultiStream
 
                 If iNumBlocks = 0 Then
                     m_Stream.Position = iLocation
-                    m_bwStream.Write(CInt(0))
+                    m_bwStream.Write(0)
                     Exit Do
                 End If
             Loop
