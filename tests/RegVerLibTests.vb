@@ -34,12 +34,12 @@ Public Class RegVerLibTests
             Assert.Equal(5000000000L, reg.ReadSetting_int64(ERegVerLib.TotalSessionTime))
             Assert.Equal(0, reg.ReadSetting_int32(ERegVerLib.TotalSessionTime))
 
-            Dim d8t As New Date(2024, 2, 29, 13, 45, 10, DateTimeKind.Utc)
-            reg.WriteSetting(ERegVerLib.dateInstalationDate, d8t)
-            Assert.Equal(d8t, reg.ReadSetting_date(ERegVerLib.dateInstalationDate))
+            Dim dt As New Date(2024, 2, 29, 13, 45, 10, DateTimeKind.Utc)
+            reg.WriteSetting(ERegVerLib.dateInstalationDate, dt)
+            Assert.Equal(dt, reg.ReadSetting_date(ERegVerLib.dateInstalationDate))
             Assert.Equal(DateTimeKind.Utc, reg.ReadSetting_date(ERegVerLib.dateInstalationDate).Kind)
             Assert.Equal(#1/1/1900#, reg.ReadSetting_date(ERegVerLib.DateLastUpdated))
-            Assert.Equal(d8t, reg.ReadSetting_date(ERegVerLib.DateLastUpdated, d8t))
+            Assert.Equal(dt, reg.ReadSetting_date(ERegVerLib.DateLastUpdated, dt))
         Finally
             DeleteSetting(reg.m_sAppName)
         End Try
@@ -63,7 +63,7 @@ Public Class RegVerLibTests
 
     <Fact>
     Public Sub StringWriterAndReaderRoundTrip()
-        Dim d8t As New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Local)
+        Dim dt As New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Local)
         Dim sw As New CStringWriter()
         sw.Add("ab")
         sw.Add("")
@@ -71,7 +71,7 @@ Public Class RegVerLibTests
         sw.Add(-5)
         sw.Add(1234567890123L)
         sw.Add(True)
-        sw.Add(d8t)
+        sw.Add(dt)
         Assert.StartsWith("2:ab0:4:a:1:2:-5", sw.p_sStream)
 
         Dim sr As CStringReader = Reader(sw)
@@ -81,7 +81,7 @@ Public Class RegVerLibTests
         Assert.Equal(-5, sr.GetNextInt())
         Assert.Equal(1234567890123L, sr.GetNextInt64())
         Assert.True(sr.GetNextBoolean())
-        Assert.Equal(d8t, sr.GetNextDate())
+        Assert.Equal(dt, sr.GetNextDate())
         ' Past the end: empty fields and zeros.
         Assert.Equal("", sr.GetNextString())
         Assert.Equal(0, sr.GetNextInt())

@@ -16,7 +16,7 @@ End Sub
 ''' for the next startup to show.
 ''' </summary>
 Public Sub Thread_GetUpdate()
-Dim dlsService As New RegVerLib.com.brabevik.www.Service
+Dim wsService As New RegVerLib.com.brabevik.www.Service
 Dim siRequest As New CStringWriter
 Dim reqUpdate As New CUpdateRequest
 reqUpdate.m_iCurrentNewsVersion = g_RegVerLibReg.ReadSetting_int32(ERegVerLib.IdOfLastNewsRecieved, 0)
@@ -30,17 +30,17 @@ reqUpdate.WriteTo_sw(siRequest)
 Dim sReply As String = ""
 'If does not maniges an update... 
 Try
-sReply = dlsService.CheckVersion(siRequest.p_sStream)
+sReply = wsService.CheckVersion(siRequest.p_sStream)
 Catch ex As Exception
 'No worries
 sReply = ""
 End Try
 If sReply <> "" Then
-Dim repReplay As New CUpdateReply
-repReplay.ReadFrom_sr(New CStringReader(sReply))
+Dim repReply As New CUpdateReply
+repReply.ReadFrom_sr(New CStringReader(sReply))
 ' A reply carrying neither a version nor news is stored as empty, so the next startup shows
 ' nothing.
-If repReplay.m_version Is Nothing And repReplay.m_news Is Nothing Then
+If repReply.m_version Is Nothing And repReply.m_news Is Nothing Then
 sReply = ""
 End If
 End If

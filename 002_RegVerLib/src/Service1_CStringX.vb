@@ -13,8 +13,8 @@ Public Class CStringWriter
 	''' Stores the Date as its ToBinary Int64, which keeps the Kind. CStringReader.GetNextDate
 	''' reverses it.
 	''' </summary>
-	Public Sub Add(ByVal d8t As Date)
-		Dim i64 As Long = d8t.ToBinary()
+	Public Sub Add(ByVal dt As Date)
+		Dim i64 As Long = dt.ToBinary()
 		Add(i64)
 	End Sub
 

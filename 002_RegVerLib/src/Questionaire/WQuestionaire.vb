@@ -29,22 +29,22 @@ Friend Class WQuestionaire
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' The web call below is synchronous on the UI thread, so Refresh forces this message to
         ' paint before the form stops responding.
-        Dim xbmf As New WNoButtonMessage("Sending your answers over the internet. This will just take a moment.", 400, 120)
-        xbmf.Show(Me)
-        xbmf.Refresh()
+        Dim wmSending As New WNoButtonMessage("Sending your answers over the internet. This will just take a moment.", 400, 120)
+        wmSending.Show(Me)
+        wmSending.Refresh()
 
 
-        Dim xQuestionareRequest As CQuestionareRequest
+        Dim reqQuestionare As CQuestionareRequest
         Dim eRejectionReason As ERejectionReason = ERejectionReason.None
-        Dim xRejectionReason As CRejectionReason = CType(c_cbReasons.SelectedItem, CRejectionReason)
+        Dim rrSelected As CRejectionReason = CType(c_cbReasons.SelectedItem, CRejectionReason)
 
         ' With nothing selected, the request reports ERejectionReason.None.
-        If Not xRejectionReason Is Nothing Then
-            eRejectionReason = xRejectionReason.p_RejectionReason
+        If Not rrSelected Is Nothing Then
+            eRejectionReason = rrSelected.p_RejectionReason
         End If
 
-        xQuestionareRequest = New CQuestionareRequest()
-        With xQuestionareRequest
+        reqQuestionare = New CQuestionareRequest()
+        With reqQuestionare
             .m_idProduct = m_idProduct
             .m_iRegistrationId = g_RegVerLibReg.ReadSetting_int32(ERegVerLib.RegistratinId, 0)
             .m_sVerson = m_sVersion
@@ -73,19 +73,19 @@ Friend Class WQuestionaire
             End If
         End With
 
-        Dim xRegVerLibWebRequestSender As New CStringWriter()
-        xQuestionareRequest.WriteTo_sw(xRegVerLibWebRequestSender)
+        Dim siRequest As New CStringWriter()
+        reqQuestionare.WriteTo_sw(siRequest)
 
-        Dim zwsRegVerLib As New com.brabevik.www.Service()
+        Dim wsService As New com.brabevik.www.Service()
         ' Any failure is swallowed, so the dialog still closes with OK whether or not the answers
         ' arrived.
         Try
-            zwsRegVerLib.UninstallQuestinaire(xRegVerLibWebRequestSender.p_sStream)
+            wsService.UninstallQuestinaire(siRequest.p_sStream)
         Catch ex As Exception
             'for now don't hangup the uninstall 
         End Try
 
-        xbmf.Close()
+        wmSending.Close()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
