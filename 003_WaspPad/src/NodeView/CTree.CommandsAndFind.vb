@@ -25,55 +25,55 @@ Partial Friend Class CTree
         Select Case sID
             Case "Edit"
                 Select Case CmdId
-                    Case 1
+                    Case ECmdsEdit.Copy
                         Cmd_Copy()
-                    Case 0
+                    Case ECmdsEdit.Cut
                         Cmd_Cut()
-                    Case 2
+                    Case ECmdsEdit.Paste
                         Cmd_Paste()
-                    Case 5
+                    Case ECmdsEdit.Properties
                         Cmd_Properties()
-                    Case 3
+                    Case ECmdsEdit.Find
                         Cmd_Find()
-                    Case 4
+                    Case ECmdsEdit.FindNext
                         Cmd_FindNext()
                 End Select
             Case "Insert"
                 Select Case CmdId
-                    Case 1
+                    Case ECmdsInsert.Chckbox
                         Cmd_InsertCheckBox()
-                    Case 0
+                    Case ECmdsInsert.URL
                         Cmd_InsertURL()
-                    Case 2
+                    Case ECmdsInsert.Picture
                         Cmd_InsertPicture()
-                    Case 3
+                    Case ECmdsInsert.Clip
                         Cmd_InsertClip()
                 End Select
             Case "Selection"
                 Select Case CmdId
-                    Case 7
+                    Case ECmdsSelection.SortSublistUp
                         Cmd_Sort(ESortDirection.Up)
-                    Case 8
+                    Case ECmdsSelection.SortSublistDown
                         Cmd_Sort(ESortDirection.Down)
-                    Case 2
+                    Case ECmdsSelection.DeleteNodes
                         Cmd_DeleteSelectedNodes()
-                    Case 4
+                    Case ECmdsSelection.ShrinkList
                         Cmd_Resize(-1)
-                    Case 3
+                    Case ECmdsSelection.EnlargeList
                         Cmd_Resize(1)
-                    Case 0
+                    Case ECmdsSelection.Indent
                         Cmd_Indent()
-                    Case 1
+                    Case ECmdsSelection.Outdent
                         Cmd_Outdent()
-                    Case 5
+                    Case ECmdsSelection.MoveNodeUp
                         Cmd_MoveNode(-1)
-                    Case 6
+                    Case ECmdsSelection.MoveNodeDown
                         Cmd_MoveNode(1)
-                    Case 9
+                    Case ECmdsSelection.Focus
                         Cmd_Focus()
-                    Case 10
+                    Case ECmdsSelection.FocusOnRoot
                         Cmd_FocusOnRoot()
-                    Case 11
+                    Case ECmdsSelection.AddColumn
                         Cmd_AddColumn()
                 End Select
         End Select
