@@ -231,7 +231,7 @@ Partial Friend Class CTree
         ' The divisor is 10,000 ticks per millisecond times 600, so msDur counts 600 ms blink
         ' phases, not milliseconds. CInt rounds to nearest, so 1.3 s elapsed gives 13,000,000 /
         ' 6,000,000 = 2.17, which is phase 2.
-        Dim msDur As Integer = CInt(Now.Subtract(m_caret.m_started).Ticks / (10000 * 600))
+        Dim msDur As Integer = CInt(Now.Subtract(m_caret.m_started).Ticks / (10000 * k_miliHalfCaretFlashPeriod))
         Dim [rem] As Integer = 0
         ' Even phases draw the caret and odd phases leave it off, so it shows about 600 ms and
         ' hides about 600 ms. Because of the rounding, the first 300 ms after a restart fall in
