@@ -716,7 +716,7 @@ Partial Friend Class CTree
             Cmd_Zoom((CType((e.Delta / 120), Integer)))
         Else
             If Me.p_bVScrollVisible Then
-                ApplyPossibleVScollDelta(CType(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange, Integer))
+                ApplyPossibleVScollDelta(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange)
             End If
         End If
 

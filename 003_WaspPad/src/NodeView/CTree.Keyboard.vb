@@ -53,9 +53,7 @@ Partial Friend Class CTree
             ' matches one exact chord (Ctrl+Shift+Right does not match Ctrl+Right).
             ksWhole = ksWhole Or e.KeyCode
 
-            Dim htcSure As Keys = CType(ksWhole, Keys)
-
-            Select Case htcSure
+            Select Case ksWhole
                 Case Keys.Alt Or Keys.Back
                     Me.m_RecordCenter.Undo()
                 Case Keys.Control Or Keys.Right
