@@ -767,8 +767,6 @@ Partial Friend Class CTree
         Dim nd As CNode = m_natCaret.m_nodeAt
         Dim ndp As CNode = Nothing
 
-        Dim col As Microsoft.VisualBasic.Collection = New Microsoft.VisualBasic.Collection
-
         ndp = nd.p_nodeParent
         ' Every ancestor up to the top level is expanded so the caret's node can be shown.
         Do Until ndp Is Nothing

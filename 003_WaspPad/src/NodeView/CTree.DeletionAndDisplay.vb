@@ -430,8 +430,7 @@ Partial Friend Class CTree
         Return dPt
     End Function
     Public Function DrectToCrect(ByVal dRect As Rectangle) As Rectangle
-        Dim ret As Rectangle = New Rectangle(dRect.X + Me.m_ptDataOffset.X, dRect.Y + Me.m_ptDataOffset.Y, dRect.Width, dRect.Height)
-        Return ret
+        Return New Rectangle(dRect.X + Me.m_ptDataOffset.X, dRect.Y + Me.m_ptDataOffset.Y, dRect.Width, dRect.Height)
     End Function
 #End Region
 
@@ -457,8 +456,7 @@ Partial Friend Class CTree
     End Sub
 
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        Dim ret As Boolean = False
-        Return ret
+        Return False
     End Function
 #End Region
 
@@ -497,7 +495,6 @@ Partial Friend Class CTree
             Dim sc_top, sc_bottom As Integer
 
             Dim nodeAt As CNode
-            Dim zancestors As New Collection
             nodeAt = node.p_nodeParent
             While nodeAt IsNot Nothing
                 nodeAt.Expand(Navigate.EActionSource.Application)
@@ -688,8 +685,7 @@ Partial Friend Class CTree
 
     Public Sub RedoFontRelatedSizes()
         'Get font height using GDI+
-        Dim fonttmp As Font = Me.Font
-        m_pixelFontSize = fonttmp.Height
+        m_pixelFontSize = Me.Font.Height
     End Sub
 
 
@@ -975,8 +971,6 @@ Partial Friend Class CTree
         If Not m_Selection Is Nothing Then
             ClearSelection()
         End If
-        Dim st As CSelection
-        st = m_Selection
 
     End Sub
 

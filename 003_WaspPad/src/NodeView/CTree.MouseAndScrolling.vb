@@ -610,8 +610,6 @@ Namespace NodeView
                         curs = Cursors.Default
 
                         If hit.m_node IsNot Nothing Then
-                            Dim hit2 As ENodeHitBit
-                            hit2 = hit.m_NodeHitBit
                             If hit.m_ActualBlockHit = EActualBlockHit.Yes Then
                                 curs = hit.m_blkHit(hit.m_scsrBlock, scsAt)
 

@@ -120,8 +120,7 @@ Partial Friend Class CTree
 
             ' The tree is already changed at this point; the record is only for undo and redo, so
             ' callers add it without running DoAction.
-            Dim recNew = New CRecord_Complex(Me, Me, selrecTargetOrig, Nothing, Nothing, zDeletions, Nothing, selr, selrec)
-            record = recNew
+            record = New CRecord_Complex(Me, Me, selrecTargetOrig, Nothing, Nothing, zDeletions, Nothing, selr, selrec)
 
         End If
         Return record
@@ -716,7 +715,6 @@ Partial Friend Class CTree
     Public Function GetAppropriateImgSize(ByVal img As Image, ByVal iNetScale As Integer) As Size
         Dim iHeight As Double = img.Size.Height
         Dim dreduction As Double = iHeight / img.Size.Width
-        Dim lFcastScale As Double = ScaleToMultiplier(iNetScale)
         Dim lWidth As Integer = CInt(modScale.GetFont(0).m_scFontHeight * 15.0)
         Dim pImgSizeHime As Integer = CInt(lWidth * dreduction)
         Return New Size(lWidth, pImgSizeHime)
