@@ -927,7 +927,7 @@ Partial Friend Class CTree
     End Sub
 
     Public Sub Cmd_Outdent()
-        UbTabSelectedSiblingNotesWithRecord()
+        UnTabSelectedSiblingNotesWithRecord()
     End Sub
 End Class
 End Namespace

@@ -87,7 +87,7 @@ Partial Friend Class CTree
                     e.SuppressKeyPress = True
                 Case Keys.Tab
                     If e.Shift Then 'negative tab
-                        Me.UbTabSelectedSiblingNotesWithRecord()
+                        Me.UnTabSelectedSiblingNotesWithRecord()
                     Else 'tab
                         Me.TabSelectedSiblingNotesWithRecord()
                     End If
@@ -445,7 +445,7 @@ Partial Friend Class CTree
         Return selr
     End Function
 
-    Public Sub UbTabSelectedSiblingNotesWithRecord()
+    Public Sub UnTabSelectedSiblingNotesWithRecord()
         Dim zNoteGroups As Collection(Of CNoteGroup) = Me.CreateSiblingNoteGroupsFromCurrentSelection
         If zNoteGroups IsNot Nothing Then
             If zNoteGroups.Count > 0 Then
