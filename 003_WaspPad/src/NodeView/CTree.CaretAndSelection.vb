@@ -697,7 +697,7 @@ Partial Friend Class CTree
         m_ndPrimeEnd = Nothing
     End Sub
 
-    Public Sub TryToSetSoloSelecitonWithInvallidation(ByVal nd As CNode)
+    Public Sub TryToSetSoloSelectionWithInvallidation(ByVal nd As CNode)
         If nd Is Nothing Then Exit Sub
         m_Selection.Invallidate(Me)
         SetPrimeSoloNodesSelection(nd)
@@ -752,9 +752,9 @@ Partial Friend Class CTree
         Else
             If nd IsNot Nothing Then
                 'trying to get another solo
-                Me.TryToSetSoloSelecitonWithInvallidation(Me.GetNodeRelative(nd, d, a, ESameList.No))
+                Me.TryToSetSoloSelectionWithInvallidation(Me.GetNodeRelative(nd, d, a, ESameList.No))
             ElseIf m_ndPrimeEnd IsNot Nothing Then
-                Me.TryToSetSoloSelecitonWithInvallidation(Me.GetNodeRelative(m_ndPrimeEnd, d, a, ESameList.No))
+                Me.TryToSetSoloSelectionWithInvallidation(Me.GetNodeRelative(m_ndPrimeEnd, d, a, ESameList.No))
             End If
 
         End If
