@@ -264,16 +264,16 @@ Partial Friend Class CTree
     End Property
 
     ''' <summary>
-    ''' Unlike ClearEveryThingExeptTheNotebookAndRecordstack, this also drops the notebook and
+    ''' Unlike ClearEveryThingExceptTheNotebookAndRecordstack, this also drops the notebook and
     ''' clears the undo history.
     ''' </summary>
     Public Sub ClearEveryThing()
         m_NoteSource = Nothing
         m_RecordCenter.Clear()
-        ClearEveryThingExeptTheNotebookAndRecordstack()
+        ClearEveryThingExceptTheNotebookAndRecordstack()
     End Sub
 
-    Public Sub ClearEveryThingExeptTheNotebookAndRecordstack()
+    Public Sub ClearEveryThingExceptTheNotebookAndRecordstack()
         ClearSelectionAndCaret()
         m_dAtPermanentX = 0
         m_epSweepContentDownAt = Nothing
@@ -300,7 +300,7 @@ Partial Friend Class CTree
     End Sub
     ''' <summary>Clears everything except the notebook and the recordstack.</summary>
     Public Sub BindTo(ByVal rn As WaspPad.NoteTree.CRackOfNotes, ByVal skeySoleBinding As String)
-        ClearEveryThingExeptTheNotebookAndRecordstack()
+        ClearEveryThingExceptTheNotebookAndRecordstack()
         m_rackofnotesBoundTo = rn
         m_skeyFocussedNode = skeySoleBinding
         EnsureCache()
