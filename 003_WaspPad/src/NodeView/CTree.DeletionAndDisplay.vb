@@ -21,7 +21,7 @@ Partial Friend Class CTree
 
 #Region "Record interfaces"
 
-    Public Sub DeleteJoinWitnNoteAboveAndRecord(ByVal noteAt As NoteTree.CNote, ByVal selrecBefore As CSelectionRecord_ExactAt)
+    Public Sub DeleteJoinWithNoteAboveAndRecord(ByVal noteAt As NoteTree.CNote, ByVal selrecBefore As CSelectionRecord_ExactAt)
         Dim noteAbove As NoteTree.CNote = noteAt.p_noteAbove
         Dim crecc As CRecord_Complex
         If noteAbove IsNot Nothing Then
@@ -130,7 +130,7 @@ Partial Friend Class CTree
                     End If
                     If Not AtMergePoint Then
                         'Delete the current note and record
-                        Me.DeleteJoinWitnNoteAboveAndRecord(p_nodeCaretAt.m_noteBoundTo, selrecBefore)
+                        Me.DeleteJoinWithNoteAboveAndRecord(p_nodeCaretAt.m_noteBoundTo, selrecBefore)
                     End If
                 End If
             Else
@@ -190,7 +190,7 @@ Partial Friend Class CTree
                         End If
                         If Not AtMergePoint Then
                             'Delete the note below current note and record
-                            Me.DeleteJoinWitnNoteAboveAndRecord(notePostToDeleteOrConsolidate, selrecBefore)
+                            Me.DeleteJoinWithNoteAboveAndRecord(notePostToDeleteOrConsolidate, selrecBefore)
                         End If
                     End If
                 End If
