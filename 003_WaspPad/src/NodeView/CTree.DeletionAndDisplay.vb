@@ -761,7 +761,7 @@ Partial Friend Class CTree
     End Sub
 
     'New re-entrant interface for Autoscroll timer
-    Public Sub EnsusreAutoScroll()
+    Public Sub EnsureAutoScroll()
         If Not c_timerAutoScroll.Enabled Then
             'to have only one timer running as things nest
             c_timerAutoScroll.Enabled = True

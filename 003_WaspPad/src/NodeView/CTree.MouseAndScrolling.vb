@@ -561,7 +561,7 @@ Namespace NodeView
 
             Else
 
-                EnsusreAutoScroll()
+                EnsureAutoScroll()
 
             End If
 
