@@ -315,7 +315,7 @@ Partial Friend Class CTree
 
 
     Public Overloads Sub OnEditNavigation(e As Navigate.CEventArgs_Navigate)
-        RaiseEvent Event_EditNavigationg(Me, e)
+        RaiseEvent Event_EditNavigation(Me, e)
     End Sub
 
 

@@ -44,7 +44,7 @@ Partial Friend Class CTree
 #Region "Events"
 
     Public Event Event_UnusedNodeNavigation As Event_UnusedNodeNavigationEventHandler
-    Public Event Event_EditNavigationg As Event_EditNavigationgEventHandler
+    Public Event Event_EditNavigation As Event_EditNavigationgEventHandler
     Public Event Event_NodeDoubleClick As Event_NodeDoubleClickEventHandler
     Public Event Event_NodeAltClick As Event_NodeAltClickEventHandler
     Friend Event Event_NodeSelectionChanged As WaspPad.general.EventType_NoArgs
