@@ -818,7 +818,7 @@ Partial Friend Class CTree
         m_penFore_SelectedOff = New Pen(Color.Black)
         m_penDarkFore_UnSelected = New Pen(Color.Black)
         m_penDashed = New Pen(Color.Gray)
-        m_MyInvlaidateDelegate = AddressOf MyInvalidate
+        m_MyInvalidateDelegate = AddressOf MyInvalidate
         Me.m_TempStore = Tempstore
         Me.AllowDrop = True
         Me.c_timerAutoScroll = TimerScroll

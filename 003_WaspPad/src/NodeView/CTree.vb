@@ -70,7 +70,7 @@ Partial Friend Class CTree
     Friend m_sFind_String As String
     Friend m_bFind_CaseSensitive As Boolean
     Friend m_bFind_WholeWord As Boolean
-    Friend m_MyInvlaidateDelegate As MyInvlaidateDelegateType
+    Friend m_MyInvalidateDelegate As MyInvlaidateDelegateType
     Friend m_registry As TRegAccess(Of ERegValues)
     Friend m_TempStore As WaspPad.management.CTempStore
     Friend m_rectPrint As System.Drawing.Rectangle
