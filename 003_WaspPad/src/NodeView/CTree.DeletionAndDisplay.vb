@@ -712,12 +712,12 @@ Partial Friend Class CTree
             Cmd_Zoom((CType((e.Delta / 120), Integer)))
         Else
             If Me.p_bVScrollVisible Then
-                ApplyPossibleVScollDelta(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange)
+                ApplyPossibleVScrollDelta(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange)
             End If
         End If
 
     End Sub
-    Public Sub ApplyPossibleVScollDelta(ByVal iDelta As Integer)
+    Public Sub ApplyPossibleVScrollDelta(ByVal iDelta As Integer)
         SetVScrollValue(c_vscroll.Value + iDelta)
     End Sub
 
@@ -751,7 +751,7 @@ Partial Friend Class CTree
                 iDeltaScroll = (CType((m_scMouseLastAt.Y - p_ViewRect.Height) / 50, Integer)) * c_vscroll.SmallChange
             End If
             If iDeltaScroll <> 0 Then
-                ApplyPossibleVScollDelta(iDeltaScroll)
+                ApplyPossibleVScrollDelta(iDeltaScroll)
                 DoOnMouseMove(m_scMouseLastAt, Control.MouseButtons())
             End If
         End If
