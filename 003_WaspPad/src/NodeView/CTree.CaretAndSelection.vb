@@ -24,17 +24,17 @@ Partial Friend Class CTree
         Select Case m_Selection.m_selectionType
             Case ESelectionType.Content
                 Dim ndpar As INodelistContainer = Me
-                Dim nodd As CNode = Nothing
+                Dim ndCommon As CNode = Nothing
                 Dim epTopDel As CEndPoint = m_Selection.m_epTop
                 Dim epBottomDel As CEndPoint = m_Selection.m_epBottom
                 ' Descend while both endpoints pick the same child index, so ndpar ends as the
-                ' deepest node list holding both ends and nodd as its owning node. nodd stays
+                ' deepest node list holding both ends and ndCommon as its owning node. ndCommon stays
                 ' Nothing when the ends part at the top level, which leaves the record's parent
                 ' key empty.
                 Do Until epTopDel.m_epSub Is Nothing Or epBottomDel.m_epSub Is Nothing
                     If epTopDel.m_indexAt <> epBottomDel.m_indexAt Then Exit Do
-                    nodd = ndpar.p_Nodes.Item(epTopDel.m_indexAt)
-                    ndpar = nodd
+                    ndCommon = ndpar.p_Nodes.Item(epTopDel.m_indexAt)
+                    ndpar = ndCommon
                     epTopDel = epTopDel.m_epSub
                     epBottomDel = epBottomDel.m_epSub
                 Loop
@@ -64,15 +64,15 @@ Partial Friend Class CTree
                 ' The surviving text is the top note up to the top end plus the bottom note after
                 ' the bottom end. It is merged into the top note, keeping at least one block even
                 ' when both parts are empty.
-                Dim znDel As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocTop.CopyContentBeforeCe(ceSocBeTop, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
-                Dim znDelAfter As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocBottom.CopyContentAfterCe(ceSocBeBottom, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
+                Dim znKeptBefore As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocTop.CopyContentBeforeCe(ceSocBeTop, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
+                Dim znKeptAfter As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rntSocBottom.CopyContentAfterCe(ceSocBeBottom, WaspPad.NoteTree.CNote.EEnsureNotEmpty.No)
 
-                Dim zNew As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = MergeContentLists(znDel, znDelAfter, EEnsureAlleastOneBlock.Yes)
+                Dim zNew As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = MergeContentLists(znKeptBefore, znKeptAfter, EEnsureAlleastOneBlock.Yes)
 
-                Dim ctv As CContentChange = New CContentChange
-                ctv.m_zNewContent = zNew
-                ctv.m_zOldContent = zOld
-                ctv.m_keyNoteTarget = ndSocTop.p_sKey
+                Dim contentChange As CContentChange = New CContentChange
+                contentChange.m_zNewContent = zNew
+                contentChange.m_zOldContent = zOld
+                contentChange.m_keyNoteTarget = ndSocTop.p_sKey
 
                 Dim zdReinsert As Collections.ObjectModel.Collection(Of CDeletion) = New Collections.ObjectModel.Collection(Of CDeletion)
                 Dim zmover As Collections.ObjectModel.Collection(Of CMover) = New Collections.ObjectModel.Collection(Of CMover)
@@ -83,13 +83,13 @@ Partial Friend Class CTree
                 End If
 
                 Dim skey = ""
-                If nodd IsNot Nothing Then
-                    skey = nodd.p_sKey
+                If ndCommon IsNot Nothing Then
+                    skey = ndCommon.p_sKey
                 End If
                 Dim sel As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
                 ' After the action the selection becomes a caret in the top note at the top end's
                 ' content offset.
-                rc = New CRecord_Complex(Me, Me, skey, ctv, zmover, Nothing, zdReinsert, sel, New CSelectionRecord_ExactAt(rntSocTop.p_sKey, ceSocBeTop))
+                rc = New CRecord_Complex(Me, Me, skey, contentChange, zmover, Nothing, zdReinsert, sel, New CSelectionRecord_ExactAt(rntSocTop.p_sKey, ceSocBeTop))
                 skeyRet = rntSocTop.p_sKey
                 ceRet = ceSocBeTop
             Case ESelectionType.Nodes
@@ -228,15 +228,15 @@ Partial Friend Class CTree
     Public Sub ApplyCaret(ByVal g As Graphics)
         If m_caret Is Nothing Then Exit Sub
 
-        ' The divisor is 10,000 ticks per millisecond times 600, so msDur counts 600 ms blink
+        ' The divisor is 10,000 ticks per millisecond times 600, so iPhase counts 600 ms blink
         ' phases, not milliseconds. CInt rounds to nearest, so 1.3 s elapsed gives 13,000,000 /
         ' 6,000,000 = 2.17, which is phase 2.
-        Dim msDur As Integer = CInt(Now.Subtract(m_caret.m_started).Ticks / (10000 * k_miliHalfCaretFlashPeriod))
+        Dim iPhase As Integer = CInt(Now.Subtract(m_caret.m_started).Ticks / (10000 * k_miliHalfCaretFlashPeriod))
         Dim [rem] As Integer = 0
         ' Even phases draw the caret and odd phases leave it off, so it shows about 600 ms and
         ' hides about 600 ms. Because of the rounding, the first 300 ms after a restart fall in
         ' phase 0 and show it.
-        Math.DivRem(msDur, 2, [rem])
+        Math.DivRem(iPhase, 2, [rem])
 
         'Not running on rem = 1,3,5
         If [rem] = 0 And p_IsActive Then
@@ -503,7 +503,7 @@ Partial Friend Class CTree
         Dim sel As CSelectionRecord_Nodes = New CSelectionRecord_Nodes(sParentInNT, nodeInsertAt.p_index + 1)
 
         ' The selection is captured before anything changes so that undo can restore it.
-        Dim selSice As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
+        Dim selBefore As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
 
         ' Leaves before any change when the note has no parent rack, so nothing is inserted or
         ' recorded.
@@ -518,7 +518,7 @@ Partial Friend Class CTree
 
         ReformatOneNodeAndPropagateResizeWithInvalidation(rsource.p_nodeParent, EAllwaysPropogate.No) 'INVALIDATIONS
         sel.Apply(Me) 'INVALIDATIONS
-        Dim rc As CRecord_Complex = New CRecord_Complex(Me, Me, sParentInNT, Nothing, Nothing, zd, Nothing, selSice, sel)
+        Dim rc As CRecord_Complex = New CRecord_Complex(Me, Me, sParentInNT, Nothing, Nothing, zd, Nothing, selBefore, sel)
         m_RecordCenter.AddAction(rc)
     End Sub
     ''' <summary>This can be expensive when caret is at end of sub-solumn multiplied by open siblings and their decendants - so avoid.</summary>
@@ -526,8 +526,8 @@ Partial Friend Class CTree
         Dim rc As CRecord_Complex = Nothing
         Dim nd As CNode = Me.p_nodeCaretAt
         If nd Is Nothing Then Exit Function
-        Dim rn As WaspPad.NoteTree.CNote = nd.m_noteBoundTo
-        If rn Is Nothing Then Exit Function
+        Dim nt As WaspPad.NoteTree.CNote = nd.m_noteBoundTo
+        If nt Is Nothing Then Exit Function
         Dim ce As Integer = nd.BeToCe(Me.p_beCaretOffset)
 
         Dim ndp As CNode = nd
@@ -536,57 +536,56 @@ Partial Friend Class CTree
             ndp = nd.p_nodeParent
             If ndp IsNot Nothing Then sParent = ndp.p_sKey
         End If
-        Dim props As CContentChange = Nothing
+        Dim contentChange As CContentChange = Nothing
         Dim zMover As Collections.ObjectModel.Collection(Of CMover) = New Collections.ObjectModel.Collection(Of CMover)
         Dim seldel As Collections.ObjectModel.Collection(Of CDeletion) = New Collections.ObjectModel.Collection(Of CDeletion)
-        ' selAt keeps the caret place before the action. Selice, set below, is where the caret
+        ' selAt keeps the caret place before the action. selAfter, set below, is where the caret
         ' goes after it.
         Dim selAt As CSelectionRecord_ExactAt = New CSelectionRecord_ExactAt(nd.p_sKey, ce)
 
         Dim ntNew As WaspPad.NoteTree.CNote = New WaspPad.NoteTree.CNote(m_NoteSource)
 
-        Dim Selice As ISelectionRecord = Nothing
+        Dim selAfter As ISelectionRecord = Nothing
 
         ' At content offset 0 an empty note goes in before the current one, and the caret stays at
         ' the start of the original note.
         If ce = 0 Then 'At Start - slap the cknt in in a jiffy
             ntNew.EnsureMinimumContent()
-            rn.p_notesParent.Insert(ntNew, rn.p_index)
-            Selice = New CSelectionRecord_ExactAt(rn.p_sKey, 0)
+            nt.p_notesParent.Insert(ntNew, nt.p_index)
+            selAfter = New CSelectionRecord_ExactAt(nt.p_sKey, 0)
         Else
             ' A split happens when the caret is before the last content offset, or anywhere in a
             ' collapsed node. A caret at the end of an expanded node instead adds an empty first
             ' child.
-            If ce < rn.p_ceLast Or (Not nd.p_bIsExpanded) Then
-                ' The names are reversed: znBeforeNoteContent holds the text after the caret and
-                ' goes to the new note. znAfterNoteContent holds the text before it and stays in
-                ' the original.
-                Dim znBeforeNoteContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rn.CopyContentAfterCe(ce, WaspPad.NoteTree.CNote.EEnsureNotEmpty.Yes)
-                Dim zoldContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rn.CopyContent()
-                Dim znAfterNoteContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = rn.CopyContentBeforeCe(ce, WaspPad.NoteTree.CNote.EEnsureNotEmpty.Yes)
+            If ce < nt.p_ceLast Or (Not nd.p_bIsExpanded) Then
+                ' znNewNoteContent holds the text after the caret and goes to the new note.
+                ' znKeptContent holds the text before it and stays in the original.
+                Dim znNewNoteContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = nt.CopyContentAfterCe(ce, WaspPad.NoteTree.CNote.EEnsureNotEmpty.Yes)
+                Dim zoldContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = nt.CopyContent()
+                Dim znKeptContent As Collections.ObjectModel.Collection(Of WaspPad.NoteTree.IContent) = nt.CopyContentBeforeCe(ce, WaspPad.NoteTree.CNote.EEnsureNotEmpty.Yes)
 
                 'Currently we must set content through object since version and callback must take place
-                rn.SetNewContent(znAfterNoteContent)
-                ntNew.SetNewContent(znBeforeNoteContent)
+                nt.SetNewContent(znKeptContent)
+                ntNew.SetNewContent(znNewNoteContent)
                 ' The new note sits directly after the original, so the split text reads on in
                 ' order.
-                rn.p_notesParent.Insert(ntNew, rn.p_index + 1)
+                nt.p_notesParent.Insert(ntNew, nt.p_index + 1)
                 ' ce is never 0 in this branch, so only an expanded node hands its children over
                 ' to the new note.
                 If nd.p_bIsExpanded Or ce = 0 Then
-                    Dim miArg As Integer = 0
+                    Dim iChild As Integer = 0
                     ' Children are gathered first and moved in a second loop, because removing
-                    ' from rn.Notes while enumerating it would break the For Each.
-                    Dim colt As Microsoft.VisualBasic.Collection = New Microsoft.VisualBasic.Collection
-                    For Each ntc As WaspPad.NoteTree.CNote In rn.Notes
+                    ' from nt.Notes while enumerating it would break the For Each.
+                    Dim colChildren As Microsoft.VisualBasic.Collection = New Microsoft.VisualBasic.Collection
+                    For Each ntc As WaspPad.NoteTree.CNote In nt.Notes
                         ' Each mover records the child's index under ntNew, counting from 0 in the
                         ' original order. For three children the indices are 0, 1 and 2.
-                        zMover.Add(New CMover(ntc, ntNew, miArg, CMover.EDelayFromIndex.No))
-                        colt.Add(ntc)
-                        miArg += 1
+                        zMover.Add(New CMover(ntc, ntNew, iChild, CMover.EDelayFromIndex.No))
+                        colChildren.Add(ntc)
+                        iChild += 1
                     Next
-                    For Each ntc As WaspPad.NoteTree.CNote In colt
-                        rn.Notes.Remove(ntc)
+                    For Each ntc As WaspPad.NoteTree.CNote In colChildren
+                        nt.Notes.Remove(ntc)
                         ntNew.Notes.Add(ntc)
                     Next
                     ' The new note is expanded so the moved children stay on screen as they were.
@@ -595,23 +594,23 @@ Partial Friend Class CTree
 
                 ' Only the split branch has a content change. The other branches record the note
                 ' creation alone.
-                props = New CContentChange
-                props.m_keyNoteTarget = nd.p_sKey
-                props.m_zNewContent = CopyCollectionOfContent(znAfterNoteContent)
-                props.m_zOldContent = CopyCollectionOfContent(zoldContent)
-                Selice = New CSelectionRecord_ExactAt(ntNew.p_sKey, 0)
+                contentChange = New CContentChange
+                contentChange.m_keyNoteTarget = nd.p_sKey
+                contentChange.m_zNewContent = CopyCollectionOfContent(znKeptContent)
+                contentChange.m_zOldContent = CopyCollectionOfContent(zoldContent)
+                selAfter = New CSelectionRecord_ExactAt(ntNew.p_sKey, 0)
             Else
                 ntNew.EnsureMinimumContent()
                 ' Caret at the end of an expanded node: the empty note becomes the first child.
-                rn.Notes.Insert(ntNew, 0)
-                Selice = New CSelectionRecord_ExactAt(ntNew.p_sKey, 0)
+                nt.Notes.Insert(ntNew, 0)
+                selAfter = New CSelectionRecord_ExactAt(ntNew.p_sKey, 0)
             End If
         End If
         seldel.Add(New CDeletion(ntNew, EDeletionType.Create))
-        rc = New CRecord_Complex(Me, Me, sParent, props, zMover, seldel, Nothing, selAt, Selice)
+        rc = New CRecord_Complex(Me, Me, sParent, contentChange, zMover, seldel, Nothing, selAt, selAfter)
 
         ReformatOneNodeAndPropagateResizeWithInvalidation(ndp, EAllwaysPropogate.No) 'INVALIDATIONS
-        Selice.Apply(Me) 'INVALIDATIONS
+        selAfter.Apply(Me) 'INVALIDATIONS
 
         Return rc
     End Function
