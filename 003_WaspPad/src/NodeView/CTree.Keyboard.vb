@@ -123,10 +123,10 @@ Partial Friend Class CTree
                             ' A pseudo-insertion at a solo-binding node ignores Return and records
                             ' nothing.
                             If sbest <> ESoloBindingState.PseudoInsertionAtSoloNode Then
-                                Dim sDeletedText As String = ""
+                                Dim skeyTopNote As String = ""
                                 Dim ceLostAt As Integer = 0
-                                Dim rc As CRecord_Complex = Me.MakeDeletionRecordWithCurrentSelection(sDeletedText, ceLostAt)
-                                If sDeletedText <> "" Then
+                                Dim rc As CRecord_Complex = Me.MakeDeletionRecordWithCurrentSelection(skeyTopNote, ceLostAt)
+                                If skeyTopNote <> "" Then
                                     rc.DoAction(ERecActions.UpdateAndSelect)
 
                                     Dim ri As CRecord_Complex = Me.InsertReturnAtCaret()
@@ -149,9 +149,9 @@ Partial Friend Class CTree
                             ' The selection anchor is captured before the caret moves, so the
                             ' selection is extended from the same end after the move. The same
                             ' pattern is used for the other Shift+arrow keys.
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
                             Me.MoveCaretLeft()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretLeft()
@@ -161,9 +161,9 @@ Partial Friend Class CTree
                 Case Keys.Right
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
                             Me.MoveCaretRight()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretRight()
@@ -183,9 +183,9 @@ Partial Friend Class CTree
                 Case Keys.Up
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
                             Me.MoveCaretUp()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretUp()
@@ -197,10 +197,10 @@ Partial Friend Class CTree
                 Case Keys.Down
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
 
                             Me.MoveCaretDown()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretDown()
@@ -212,9 +212,9 @@ Partial Friend Class CTree
                 Case Keys.End
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
                             Me.MoveCaretToEndOfLine()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretToEndOfLine()
@@ -224,9 +224,9 @@ Partial Friend Class CTree
                 Case Keys.Home
                     If (Me.p_nodeCaretAt IsNot Nothing) Then
                         If e.Shift Then
-                            Dim cqq As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
+                            Dim ai As CAtInitial = Me.GetBestCaretMatchingSelectionEnd
                             Me.MoveCaretToStartOfLine()
-                            Me.UpdateSelectionEndFromCaret(cqq)
+                            Me.UpdateSelectionEndFromCaret(ai)
                         Else
                             Me.ClearSelection()
                             Me.MoveCaretToStartOfLine()
@@ -267,20 +267,20 @@ Partial Friend Class CTree
 
         If Me.m_Selection IsNot Nothing Then
             If (Me.m_Selection.m_selectionType = ESelectionType.Content) Then
-                Dim sDeletedText As String = ""
+                Dim skeyTopNote As String = ""
                 Dim ceLostAt As Integer = 0
-                Dim rc As CRecord_Complex = Me.MakeDeletionRecordWithCurrentSelection(sDeletedText, ceLostAt)
-                If sDeletedText <> "" Then
+                Dim rc As CRecord_Complex = Me.MakeDeletionRecordWithCurrentSelection(skeyTopNote, ceLostAt)
+                If skeyTopNote <> "" Then
                     ' The deletion only updates the view. Selection is set by the insertion that
                     ' follows, which also puts the caret after the new character.
                     rc.DoAction(ERecActions.Update)
 
                     ' The string returned by the deletion record is used as a note key to find
                     ' where the character goes. If no note matches, only the deletion is recorded.
-                    Dim ndWhere As CNote = Me.m_NoteSource.GetNoteFromKey(sDeletedText)
+                    Dim ntWhere As CNote = Me.m_NoteSource.GetNoteFromKey(skeyTopNote)
 
-                    If ndWhere IsNot Nothing Then
-                        Dim rcic As IRecord = Me.MakeInsertCharacterRecord(e.KeyChar, ndWhere, ceLostAt)
+                    If ntWhere IsNot Nothing Then
+                        Dim rcic As IRecord = Me.MakeInsertCharacterRecord(e.KeyChar, ntWhere, ceLostAt)
                         If rcic IsNot Nothing Then
                             rcic.Redo(ERecActions.UpdateAndSelect)
 
@@ -466,22 +466,22 @@ Partial Friend Class CTree
         If (sbest = ESoloBindingState.None) AndAlso (zNoteGroups.Count > 0) Then
             Dim ntg As CNoteGroup = zNoteGroups(0)
             Dim ntFirst As CNote = ntg.m_znOn(0)
-            Dim ntUtArg As CNote = ntFirst.p_noteAbove
+            Dim ntAbove As CNote = ntFirst.p_noteAbove
 
             ' Nothing happens for the first child of a list, or for a note at the root, which has
             ' no parent.
-            If ntUtArg IsNot Nothing Then
+            If ntAbove IsNot Nothing Then
                 Dim ntMom As CNote = ntFirst.p_noteParent
                 If ntMom IsNot Nothing Then
                     RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.AmNoder
 
                     Dim iiInsert As Integer = ntFirst.p_index
-                    Dim ntUncle As CNote = ntMom.p_noteParent
+                    Dim ntGrandparent As CNote = ntMom.p_noteParent
 
                     Dim zMovers As New Collection(Of CMover)
-                    Dim sUncle As String = ""
-                    If (ntUncle IsNot Nothing) Then
-                        sUncle = ntUncle.p_sKey
+                    Dim sGrandparent As String = ""
+                    If (ntGrandparent IsNot Nothing) Then
+                        sGrandparent = ntGrandparent.p_sKey
                     End If
 
                     ' Example: the parent is at index 2 in the grandparent and groups hold A,B
@@ -500,8 +500,8 @@ Partial Friend Class CTree
                                 iInsertOn += 1
                             Next ntC
                             For Each ntC As CNote In ntgC.m_znOn
-                                ' ntUncle is Nothing at the root, and sUncle then stays "".
-                                zMovers.Add(New CMover(ntC, ntUncle, iInsertAfter, CMover.EDelayFromIndex.No))
+                                ' ntGrandparent is Nothing at the root, and sGrandparent then stays "".
+                                zMovers.Add(New CMover(ntC, ntGrandparent, iInsertAfter, CMover.EDelayFromIndex.No))
                                 iInsertAfter += 1
                             Next ntC
                         End If
@@ -517,8 +517,8 @@ Partial Friend Class CTree
                         ' The root list is used when there is no grandparent or its node cannot be
                         ' found.
                         Dim rnSelAt As CRackOfNodes = Me.Nodes ''weird way to de-null
-                        If ntUncle IsNot Nothing Then
-                            Dim ndTwin As CNode = Me.FindNodeFromKey(ntUncle.p_sKey)
+                        If ntGrandparent IsNot Nothing Then
+                            Dim ndTwin As CNode = Me.FindNodeFromKey(ntGrandparent.p_sKey)
                             If ndTwin IsNot Nothing Then
                                 rnSelAt = ndTwin.Nodes
                             End If
@@ -544,7 +544,7 @@ Partial Friend Class CTree
                         selr = New CSelectionRecord_None
                     End If
 
-                    Dim rc As New CRecord_Complex(Me, Me, sUncle, Nothing, zMovers, Nothing, Nothing, selrBefore, selr)
+                    Dim rc As New CRecord_Complex(Me, Me, sGrandparent, Nothing, zMovers, Nothing, Nothing, selrBefore, selr)
                     rc.Redo(ERecActions.UpdateAndSelect)
                     Me.m_RecordCenter.AddAction(rc)
                 End If
@@ -651,31 +651,31 @@ Partial Friend Class CTree
         If (sbest <> ESoloBindingState.Nodes_SoloNode) And (sbest <> ESoloBindingState.PseudoInsertionAtSoloNode) AndAlso (zNoteGroups.Count > 0) Then
             Dim ntg As CNoteGroup = zNoteGroups(0)
             Dim ntFirst As CNote = ntg.m_znOn(0)
-            Dim ntArg As CNote = ntFirst.p_notePrevious
+            Dim ntPrevious As CNote = ntFirst.p_notePrevious
 
             ' The first note of a list has no previous sibling and cannot be indented.
-            If ntArg IsNot Nothing Then
+            If ntPrevious IsNot Nothing Then
                 RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.AmNoder
 
-                Dim sBow As String = ""
+                Dim sParent As String = ""
                 If ntFirst.p_noteParent IsNot Nothing Then
-                    sBow = ntFirst.p_noteParent.p_sKey
+                    sParent = ntFirst.p_noteParent.p_sKey
                 End If
 
                 Dim zMovers As New Collection(Of CMover)
 
-                Dim ntNew As CNote = Nothing
-                Dim ntBew As CNote = Nothing
+                Dim ntGroupFirst As CNote = Nothing
+                Dim ntGroupPrevious As CNote = Nothing
                 Dim iInserted As Integer = 0 'increment for each note make deeper
                 For Each ntgC As CNoteGroup In zNoteGroups
-                    ntNew = ntgC.m_znOn(0)
-                    ntBew = ntNew.p_notePrevious
+                    ntGroupFirst = ntgC.m_znOn(0)
+                    ntGroupPrevious = ntGroupFirst.p_notePrevious
                     iInserted = 0
                     For Each ntC As CNote In ntgC.m_znOn
                         ' All movers are built before any move runs, so each target index is the
                         ' old child count plus the notes already queued. Example: 3 existing
                         ' children and 2 notes give indexes 3 and 4.
-                        zMovers.Add(New CMover(ntC, ntBew, ntBew.Notes.Count + iInserted, CMover.EDelayFromIndex.No))
+                        zMovers.Add(New CMover(ntC, ntGroupPrevious, ntGroupPrevious.Notes.Count + iInserted, CMover.EDelayFromIndex.No))
                         iInserted += 1
                     Next ntC
                 Next ntgC
@@ -685,14 +685,14 @@ Partial Friend Class CTree
 
                 If m_Selection IsNot Nothing Then
                     Dim rnSelAt As CRackOfNodes = Nothing
-                    Dim ndTwin As CNode = Me.FindNodeFromKey(ntArg.p_sKey)
+                    Dim ndTwin As CNode = Me.FindNodeFromKey(ntPrevious.p_sKey)
                     If ndTwin IsNot Nothing Then
                         rnSelAt = ndTwin.Nodes
                     End If
                     Dim zSelectionBitsNew As New Collection(Of CNodeSelectiongBit)
-                    ' The new selection covers only the first group. It uses ntArg's child count
+                    ' The new selection covers only the first group. It uses ntPrevious's child count
                     ' from before the move, so it must be computed before Redo below.
-                    zSelectionBitsNew.Add(New CNodeSelectiongBit(ntArg.Notes.Count, ntArg.Notes.Count + ntg.m_znOn.Count - 1))
+                    zSelectionBitsNew.Add(New CNodeSelectiongBit(ntPrevious.Notes.Count, ntPrevious.Notes.Count + ntg.m_znOn.Count - 1))
 
                     selr = New CSelectionRecord_Nodes(rnSelAt, zSelectionBitsNew)
                 Else
@@ -704,7 +704,7 @@ Partial Friend Class CTree
                     selr = New CSelectionRecord_None
                 End If
 
-                Dim rc As New CRecord_Complex(Me, Me, sBow, Nothing, zMovers, Nothing, Nothing, selrBefore, selr)
+                Dim rc As New CRecord_Complex(Me, Me, sParent, Nothing, zMovers, Nothing, Nothing, selrBefore, selr)
                 rc.Redo(ERecActions.UpdateAndSelect)
                 Me.m_RecordCenter.AddAction(rc)
             End If
