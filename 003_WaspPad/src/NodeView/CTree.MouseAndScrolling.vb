@@ -925,8 +925,8 @@ Namespace NodeView
 
                     Dim lceIndex As Int32 '            float formating width
                     Dim ceTopIndex As Int32
-                    Dim bottomceIndex As Int32
-                    Dim ceCarat As Int32
+                    Dim ceBottomIndex As Int32
+                    Dim ceCaret As Int32
                     Dim iCharIndent As Int32
 
 
@@ -938,11 +938,11 @@ Namespace NodeView
 
                     'Retain Caret
                     Dim sTopKey As String = ""
-                    Dim sButtomKey As String = ""
+                    Dim sBottomKey As String = ""
                     Dim sCaretKey As String = ""
 
                     ceTopIndex = 0
-                    bottomceIndex = 0
+                    ceBottomIndex = 0
                     ' The selection ends and the caret are saved as node key plus character index.
                     ' Layout rebuilds end points, so they are looked up again by key after the
                     ' precalcs.
@@ -950,19 +950,19 @@ Namespace NodeView
 
 
                         sTopKey = m_Selection.m_epTop.GetCeAndKey(Me, ceTopIndex)
-                        sButtomKey = m_Selection.m_epBottom.GetCeAndKey(Me, bottomceIndex)
+                        sBottomKey = m_Selection.m_epBottom.GetCeAndKey(Me, ceBottomIndex)
 
 
                     End If
 
 
-                    ceCarat = 0
+                    ceCaret = 0
                     sCaretKey = ""
                     If m_natCaret IsNot Nothing Then
 
                         InvalidateCaret()
                         sCaretKey = m_natCaret.m_nodeAt.p_sKey
-                        ceCarat = m_natCaret.m_ceAt
+                        ceCaret = m_natCaret.m_ceAt
                         InvalidateCaret()
 
                     End If
@@ -977,18 +977,18 @@ Namespace NodeView
                     Nodes.EnsureInterfacePrecalcs(rcharinfo, lceIndex, iIndent, iCharIndent)
                     If m_natCaret IsNot Nothing And sCaretKey IsNot Nothing Then
 
-                        SetCharacterEntryLocationFromKeyAndCe(sCaretKey, ceCarat)
+                        SetCharacterEntryLocationFromKeyAndCe(sCaretKey, ceCaret)
 
                     End If
 
                     'ReFetch End Points
-                    If GetSelectionType() = ESelType.Content And sTopKey <> "" And sButtomKey <> "" Then
+                    If GetSelectionType() = ESelType.Content And sTopKey <> "" And sBottomKey <> "" Then
 
                         Dim ndTop As CNode
                         Dim ndBot As CNode
 
                         ndTop = FindNodeFromKey(sTopKey)
-                        ndBot = FindNodeFromKey(sButtomKey)
+                        ndBot = FindNodeFromKey(sBottomKey)
 
                         ' If either end's node can no longer be found by key, the whole selection
                         ' is dropped instead of keeping half of it.
@@ -996,7 +996,7 @@ Namespace NodeView
 
                             m_Selection.m_epTop = ndTop.GetEndPoint(ndTop.CeToBe(ceTopIndex))
 
-                            m_Selection.m_epBottom = ndBot.GetEndPoint(ndBot.CeToBe(bottomceIndex))
+                            m_Selection.m_epBottom = ndBot.GetEndPoint(ndBot.CeToBe(ceBottomIndex))
 
                         Else
                             ClearSelection()
@@ -1069,23 +1069,23 @@ Namespace NodeView
 
         End Property
         Private Sub ReformatScrollBars()
-            Dim vis As Boolean
-            Dim hvis As Boolean
+            Dim bVscrollWasVisible As Boolean
+            Dim bHscrollWasVisible As Boolean
             Dim rect As Rectangle
-            Dim rv As Int32
-            Dim rw As Int32
-            Dim rhotg As Int32
-            Dim vsliclg As Int32
+            Dim iDataHeight As Int32
+            Dim iDataWidth As Int32
+            Dim iUsableHeight As Int32
+            Dim iUsableWidth As Int32
 
 
             rect = New Rectangle(0, 0, Me.Width, Me.Height)
 
 
-            rv = m_sizeData.Height
+            iDataHeight = m_sizeData.Height
 
-            rw = m_sizeData.Width
-            rhotg = p_VGap
-            vsliclg = Me.p_HGap
+            iDataWidth = m_sizeData.Width
+            iUsableHeight = p_VGap
+            iUsableWidth = Me.p_HGap
 
 
             c_vscroll.Top = 0
@@ -1097,14 +1097,14 @@ Namespace NodeView
             c_hscroll.Left = 0
 
 
-            vis = c_vscroll.Visible
-            hvis = c_hscroll.Visible
+            bVscrollWasVisible = c_vscroll.Visible
+            bHscrollWasVisible = c_hscroll.Visible
 
-            ' rhotg is the usable height and vsliclg the usable width. When the data is taller
-            ' than the view, the vertical bar takes its width out of the usable width.
-            If rv > rhotg Then
+            ' When the data is taller than the view, the vertical bar takes its width out of the
+            ' usable width.
+            If iDataHeight > iUsableHeight Then
 
-                vsliclg -= c_vscroll.Width
+                iUsableWidth -= c_vscroll.Width
 
                 p_bVScrollVisible = True
 
@@ -1120,13 +1120,13 @@ Namespace NodeView
             ' Wider data needs the horizontal strip, which takes its height out of the usable
             ' height. The vertical test is then repeated, because the height lost to that strip
             ' can make the data overflow vertically.
-            If rw > vsliclg Then
+            If iDataWidth > iUsableWidth Then
 
 
-                rhotg -= c_hscroll.Height
+                iUsableHeight -= c_hscroll.Height
 
-                If rv > rhotg Then
-                    vsliclg -= c_vscroll.Width
+                If iDataHeight > iUsableHeight Then
+                    iUsableWidth -= c_vscroll.Width
 
                     p_bVScrollVisible = True
 
@@ -1149,16 +1149,16 @@ Namespace NodeView
 
 
             c_hscroll.Visible = False
-            If rhotg > 0 And vsliclg > 0 Then
+            If iUsableHeight > 0 And iUsableWidth > 0 Then
 
 
-                If rv > rhotg Then
+                If iDataHeight > iUsableHeight Then
                     ' If the bottom of the data has scrolled above the bottom edge, the offset is
-                    ' pulled back so the last line sits on that edge. For example, rv = 800,
+                    ' pulled back so the last line sits on that edge. For example, iDataHeight = 800,
                     ' offset Y = -500 and bottom edge 400 give 300 < 400, so the offset becomes
                     ' 400 - 800 = -400.
-                    If rv + m_ptDataOffset.Y < p_BottomEdge Then
-                        m_ptDataOffset.Y = p_BottomEdge - rv
+                    If iDataHeight + m_ptDataOffset.Y < p_BottomEdge Then
+                        m_ptDataOffset.Y = p_BottomEdge - iDataHeight
                     End If
 
 
@@ -1166,14 +1166,14 @@ Namespace NodeView
                     ' LargeChange is the visible height and Maximum the full data height, so the
                     ' highest value the bar can reach is Maximum - LargeChange. For example, 1000
                     ' of data in a 300 high view scrolls from 0 to 700.
-                    c_vscroll.LargeChange = rhotg
-                    c_vscroll.Maximum = rv
+                    c_vscroll.LargeChange = iUsableHeight
+                    c_vscroll.Maximum = iDataHeight
                     c_vscroll.SmallChange = CInt(GetFont(m_iScale).m_scFontHeight)
 
 
                     ' A bar that was hidden before this layout starts at the top, and the data
                     ' offset is reset to match it.
-                    If vis = False Then
+                    If bVscrollWasVisible = False Then
                         c_vscroll.Value = c_vscroll.Minimum
                         m_ptDataOffset.Y = 0
 
@@ -1195,19 +1195,19 @@ Namespace NodeView
 
                 End If
 
-                If rw > vsliclg Then
-                    If rw + m_ptDataOffset.X < p_RightEdge Then
-                        m_ptDataOffset.X = p_RightEdge - rw
+                If iDataWidth > iUsableWidth Then
+                    If iDataWidth + m_ptDataOffset.X < p_RightEdge Then
+                        m_ptDataOffset.X = p_RightEdge - iDataWidth
 
                     End If
                     c_hscroll.Minimum = 0
-                    c_hscroll.LargeChange = vsliclg
-                    c_hscroll.Maximum = rw
-                    ' One arrow click moves a fifth of the data width, e.g. rw = 1000 gives steps
+                    c_hscroll.LargeChange = iUsableWidth
+                    c_hscroll.Maximum = iDataWidth
+                    ' One arrow click moves a fifth of the data width, e.g. iDataWidth = 1000 gives steps
                     ' of 200.
-                    c_hscroll.SmallChange = CInt(rw / 5)
+                    c_hscroll.SmallChange = CInt(iDataWidth / 5)
 
-                    If hvis = False Then
+                    If bHscrollWasVisible = False Then
 
 
                         c_hscroll.Value = 0
