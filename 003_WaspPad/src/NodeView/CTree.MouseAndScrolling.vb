@@ -923,7 +923,7 @@ Namespace NodeView
                 If Not m_suspender.p_bSuspended Then
 
 
-                    Dim lceIndex As Int32 '            float formating width
+                    Dim scdTop As Int32
                     Dim ceTopIndex As Int32
                     Dim ceBottomIndex As Int32
                     Dim ceCaret As Int32
@@ -970,11 +970,11 @@ Namespace NodeView
                     iIndent = 0
                     iCharIndent = GetIndentAmountFromIndent(iIndent)
 
-                    lceIndex = 0
+                    scdTop = 0
                     If p_bIsSoloBound Then
-                        lceIndex = 10
+                        scdTop = 10
                     End If
-                    Nodes.EnsureInterfacePrecalcs(rcharinfo, lceIndex, iIndent, iCharIndent)
+                    Nodes.EnsureInterfacePrecalcs(rcharinfo, scdTop, iIndent, iCharIndent)
                     If m_natCaret IsNot Nothing And sCaretKey IsNot Nothing Then
 
                         SetCharacterEntryLocationFromKeyAndCe(sCaretKey, ceCaret)
