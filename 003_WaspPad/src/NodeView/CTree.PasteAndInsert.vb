@@ -43,9 +43,9 @@ Partial Friend Class CTree
             Case ESelType.Insertion
                 zNoteList.Add(Me.p_nodeCaretAt.m_noteBoundTo)
             Case ESelType.Content, ESelType.Nodes
-                Dim fzSelEnabled As Collection(Of CNoteGroup) = Me.m_Selection.GetSiblingNoteGroups(Me)
-                For Each sel As CNoteGroup In fzSelEnabled
-                    For Each noteSelected As CNote In sel.m_znOn
+                Dim zGroups As Collection(Of CNoteGroup) = Me.m_Selection.GetSiblingNoteGroups(Me)
+                For Each ntg As CNoteGroup In zGroups
+                    For Each noteSelected As CNote In ntg.m_znOn
                         zNoteList.Add(noteSelected)
                     Next
                 Next
@@ -61,8 +61,8 @@ Partial Friend Class CTree
         ' A null list pastes nothing and returns Nothing, so callers must check before recording.
         If nli IsNot Nothing Then
 
-            Dim natCaret As CNode = Me.p_nodeCaretAt
-            crec = PasteNodeListImgAt(nli, natCaret.m_noteBoundTo, Me.p_ceCaretOffset)
+            Dim ndCaret As CNode = Me.p_nodeCaretAt
+            crec = PasteNodeListImgAt(nli, ndCaret.m_noteBoundTo, Me.p_ceCaretOffset)
         End If
         Return crec
     End Function
@@ -71,9 +71,9 @@ Partial Friend Class CTree
     Public Function PasteNodeListImgAfterNote(ByVal nli As CNoteListImg, ByVal ntTarget As CNote) As CRecord_Complex
         Dim record As CRecord_Complex = Nothing
         If nli IsNot Nothing Then
-            Dim selrecTargetOrig As String = "" '/// default to (root)
+            Dim skeyParentOrig As String = "" '/// default to (root)
             If ntTarget.p_noteParent IsNot Nothing Then
-                selrecTargetOrig = ntTarget.p_noteParent.p_sKey
+                skeyParentOrig = ntTarget.p_noteParent.p_sKey
             End If
 
             ' The selection is captured before anything changes, so undo can restore what the user
@@ -82,16 +82,16 @@ Partial Friend Class CTree
             ' target selection after paste
             Dim selrec As ISelectionRecord = Nothing
             Dim iIndexTarget As Integer = 0
-            Dim selrecTargetPasted As String = "" '/// default to root
-            Dim noder As CNode = Me.FindNodeFromKey(ntTarget.p_sKey)
-            If noder IsNot Nothing Then
-                If noder.p_nodeParent IsNot Nothing Then
-                    selrecTargetPasted = noder.p_nodeParent.p_sKey
+            Dim skeyParentPasted As String = "" '/// default to root
+            Dim ndTarget As CNode = Me.FindNodeFromKey(ntTarget.p_sKey)
+            If ndTarget IsNot Nothing Then
+                If ndTarget.p_nodeParent IsNot Nothing Then
+                    skeyParentPasted = ndTarget.p_nodeParent.p_sKey
                 End If
                 ' iIndexTarget starts at the target's node index and grows by one per inserted
                 ' note. It ends on the last pasted note: a target at 2 with 3 pasted notes (at 3,
                 ' 4 and 5) is selected at 5.
-                iIndexTarget = noder.p_index
+                iIndexTarget = ndTarget.p_index
             End If
 
             Dim zDeletions = New Collection(Of CDeletion)
@@ -111,16 +111,16 @@ Partial Friend Class CTree
 
             Dim zSelBits As New Collection(Of CNodeSelectiongBit)
             zSelBits.Add(New CNodeSelectiongBit(iIndexTarget, iIndexTarget))
-            selrec = New CSelectionRecord_Nodes(selrecTargetPasted, zSelBits)
+            selrec = New CSelectionRecord_Nodes(skeyParentPasted, zSelBits)
 
             ' Reformatting must come before Apply, because the selection record names nodes that
             ' must already exist in the view.
-            Me.ReformatAndInvallidate(Nothing, selrecTargetOrig)
+            Me.ReformatAndInvallidate(Nothing, skeyParentOrig)
             selrec.Apply(Me)
 
             ' The tree is already changed at this point; the record is only for undo and redo, so
             ' callers add it without running DoAction.
-            record = New CRecord_Complex(Me, Me, selrecTargetOrig, Nothing, Nothing, zDeletions, Nothing, selr, selrec)
+            record = New CRecord_Complex(Me, Me, skeyParentOrig, Nothing, Nothing, zDeletions, Nothing, selr, selrec)
 
         End If
         Return record
@@ -144,31 +144,31 @@ Partial Friend Class CTree
             Dim bAtLast As Boolean = ceAt = ntTarget.p_ceLast
             Dim recComplex As CRecord_Complex
 
-            Dim selrecTargetOrig As String = "" '/// default to (root)
+            Dim skeyParentOrig As String = "" '/// default to (root)
 
             If ntTarget.p_noteParent IsNot Nothing Then
-                selrecTargetOrig = ntTarget.p_noteParent.p_sKey
+                skeyParentOrig = ntTarget.p_noteParent.p_sKey
             End If
 
             ' content record
             Dim ceSplit As Integer = ceAt
             ' Both halves are made non-empty, so each note left by the split still holds at least
             ' one block.
-            Dim content_old1 As Collection(Of IContent) = ntTarget.CopyContentBeforeCe(ceSplit, CNote.EEnsureNotEmpty.Yes)
-            Dim content_old2 As Collection(Of IContent) = ntTarget.CopyContentAfterCe(ceSplit, CNote.EEnsureNotEmpty.Yes) ' inclusive
+            Dim zContentBefore As Collection(Of IContent) = ntTarget.CopyContentBeforeCe(ceSplit, CNote.EEnsureNotEmpty.Yes)
+            Dim zContentAfter As Collection(Of IContent) = ntTarget.CopyContentAfterCe(ceSplit, CNote.EEnsureNotEmpty.Yes) ' inclusive
 
-            Dim selrecTargetPasted As String = "" ' default (root)
+            Dim skeyParentPasted As String = "" ' default (root)
 
             Dim notelast As CNote = ntTarget
             Dim noteSecondPart As CNote = Nothing
 
             Dim contentchange As New CContentChange
             contentchange.m_keyNoteTarget = ntTarget.p_sKey
-            contentchange.m_zNewContent = ModNotes.CopyContentList(content_old1)
+            contentchange.m_zNewContent = ModNotes.CopyContentList(zContentBefore)
             ' The old content must be copied before SetNewContent below replaces it, or undo would
             ' restore the truncated text.
             contentchange.m_zOldContent = ntTarget.CopyContent()
-            ntTarget.SetNewContent(content_old1)
+            ntTarget.SetNewContent(zContentBefore)
 
             '/// INSERT non sticky notes, and the second part of current note
             Dim zDeletions As New Collection(Of CDeletion)
@@ -194,7 +194,7 @@ Partial Friend Class CTree
 
             ' insert second part of last note
             noteSecondPart = New CNote(Me.m_NoteSource)
-            noteSecondPart.SetNewContent(content_old2)
+            noteSecondPart.SetNewContent(zContentAfter)
             ' iIndex now points past every pasted note, so the second part always follows the
             ' whole paste.
             ntTarget.p_notesParent.Insert(noteSecondPart, iIndex)
@@ -224,7 +224,7 @@ Partial Friend Class CTree
             Dim selrecCur As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
             ' Without sticky merges the caret ends at the start of the second part.
             selr = New CSelectionRecord_ExactAt(noteSecondPart.p_sKey, 0)
-            record = New CRecord_Complex(Me, Me, selrecTargetOrig, contentchange, zMovers, zDeletions, Nothing, selrecCur, selr)
+            record = New CRecord_Complex(Me, Me, skeyParentOrig, contentchange, zMovers, zDeletions, Nothing, selrecCur, selr)
 
             recComplex = Nothing
             ' now add notes, for all the sticky image top sticky notes, to the end of the ntTarget note
@@ -250,12 +250,12 @@ Partial Friend Class CTree
                     contentMergeChange.m_zOldContent = ntTarget.CopyContent
                     contentMergeChange.m_zNewContent = MergeContentLists(ntTarget(0), ntStickyPrev(0), EEnsureAlleastOneBlock.Yes)
 
-                    selrecTargetPasted = ntStickyPrev.p_sKey ' change target selection (where the content initialy went)
+                    skeyParentPasted = ntStickyPrev.p_sKey ' change target selection (where the content initialy went)
                     zDeletions2.Add(New CDeletion(ntStickyPrev, EDeletionType.Delete))
                     ' If the first pasted note was also notelast, it is about to be deleted, so
                     ' the bottom merge must target ntTarget instead.
                     If (notelast Is ntStickyPrev) Then notelast = ntTarget
-                    recComplex = New CRecord_Complex(Me, Me, selrecTargetOrig, contentMergeChange, zMovers2, Nothing, zDeletions2, Nothing, selr)
+                    recComplex = New CRecord_Complex(Me, Me, skeyParentOrig, contentMergeChange, zMovers2, Nothing, zDeletions2, Nothing, selr)
                     ' The merge record is run immediately, since the tree must already be merged
                     ' before the bottom sticky step reads notelast.
                     recComplex.DoAction(ERecActions.None) 'default action
@@ -288,7 +288,7 @@ Partial Friend Class CTree
                     ' p_ceLast is read before recBottom runs, so the caret lands at the old end of
                     ' notelast, where the pasted text meets the text that followed the caret.
                     selr = New CSelectionRecord_ExactAt(notelast.p_sKey, notelast.p_ceLast)
-                    Dim recBottom As CRecord_Complex = New CRecord_Complex(Me, Me, selrecTargetOrig, contentMergeChange, zMovers3, Nothing, zDeletions2, Nothing, selr)
+                    Dim recBottom As CRecord_Complex = New CRecord_Complex(Me, Me, skeyParentOrig, contentMergeChange, zMovers3, Nothing, zDeletions2, Nothing, selr)
                     recBottom.DoAction(ERecActions.None) ' default action
 
                     ' The bottom record is chained after the top record when one exists, so replay
@@ -300,7 +300,7 @@ Partial Friend Class CTree
                     End If
                 End If
             End If
-            ReformatAndInvallidate(Nothing, selrecTargetOrig)
+            ReformatAndInvallidate(Nothing, skeyParentOrig)
             ' Applies whichever caret position was set last: the start of the second part, or the
             ' join made by the bottom merge.
             selr.Apply(Me)
@@ -577,12 +577,12 @@ Partial Friend Class CTree
 
         ' The object count is converted back to a character position in the merged list, favouring
         ' the start, which gives where the inserted block begins.
-        Dim cklConbinedContent As Collection(Of IContent) = MergeContentLists(cklContentBefore, cklContentNext,
+        Dim cklCombinedContent As Collection(Of IContent) = MergeContentLists(cklContentBefore, cklContentNext,
                                                                          EEnsureAlleastOneBlock.Yes)
 
         '/// find ceStartOfInsertedContent
-        ceStartOfInsertedContent = CNote.OeToCe(cklConbinedContent, oeEnd1, CNote.EFavour.Start) ' ths should be at the start of that terminator
-        Return cklConbinedContent
+        ceStartOfInsertedContent = CNote.OeToCe(cklCombinedContent, oeEnd1, CNote.EFavour.Start) ' ths should be at the start of that terminator
+        Return cklCombinedContent
     End Function
 
     '/// <summary>
@@ -664,8 +664,8 @@ Partial Friend Class CTree
     Public Sub Cmd_InsertPicture()
         ' Pictures are inserted only at a bare caret and only when an image store exists.
         If m_TempStore IsNot Nothing And GetSelectionType() = ESelType.Insertion Then
-            Dim natCaret As CNode = p_nodeCaretAt
-            If (natCaret IsNot Nothing) Then
+            Dim ndCaret As CNode = p_nodeCaretAt
+            If (ndCaret IsNot Nothing) Then
                 modQuestionaire.g_FeatureFlags = modQuestionaire.g_FeatureFlags Or FWaspPadFeatureFlags.Insert_picture
                 Dim szLastFilePos As String = m_registry.ReadSetting_str(ERegValues.LastLoadPicturePath, "")
                 If (szLastFilePos = "") Then
@@ -693,7 +693,7 @@ Partial Friend Class CTree
                     End Try
                     If img IsNot Nothing Then
                         Dim identry As Integer = m_TempStore.WriteImg(img)
-                        Dim imgPreferredSize As Size = Me.GetAppropriateImgSize(img, natCaret.p_iNetScale)
+                        Dim imgPreferredSize As Size = Me.GetAppropriateImgSize(img, ndCaret.p_iNetScale)
                         ' The last path is remembered only after the image has been stored.
                         If (identry <> 0) Then
                             InsertContentAtSelectionWithRecord(New CContent_Picture(imgPreferredSize, identry))
@@ -713,11 +713,11 @@ Partial Friend Class CTree
     ''' ratio. With a font height of 20, a 400x200 image becomes 300x150.
     ''' </summary>
     Public Function GetAppropriateImgSize(ByVal img As Image, ByVal iNetScale As Integer) As Size
-        Dim iHeight As Double = img.Size.Height
-        Dim dreduction As Double = iHeight / img.Size.Width
-        Dim lWidth As Integer = CInt(modScale.GetFont(0).m_scFontHeight * 15.0)
-        Dim pImgSizeHime As Integer = CInt(lWidth * dreduction)
-        Return New Size(lWidth, pImgSizeHime)
+        Dim rHeight As Double = img.Size.Height
+        Dim rAspect As Double = rHeight / img.Size.Width
+        Dim iWidth As Integer = CInt(modScale.GetFont(0).m_scFontHeight * 15.0)
+        Dim iHeight As Integer = CInt(iWidth * rAspect)
+        Return New Size(iWidth, iHeight)
     End Function
 
     '/// insert a tickbox at the current selection point
@@ -731,10 +731,10 @@ Partial Friend Class CTree
 #End Region
 
     Public Sub Cmd_AddColumn()
-        Dim nodeA As CNode = Me.GetSoloIndicatedNode()
-        If Not (nodeA Is Nothing) Then
-            Dim noteParent As CNote = nodeA.m_noteBoundTo
-            Dim parent As CRackOfNotes = noteParent.p_notesParent() ' get parent note
+        Dim nodeSolo As CNode = Me.GetSoloIndicatedNode()
+        If Not (nodeSolo Is Nothing) Then
+            Dim noteSolo As CNote = nodeSolo.m_noteBoundTo
+            Dim parent As CRackOfNotes = noteSolo.p_notesParent() ' get parent note
             If Not (parent Is Nothing) Then
                 parent.InsertColumn(-1)
             End If
@@ -756,26 +756,26 @@ Partial Friend Class CTree
             ' Sort() Transformation on Notes
             '///////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////
 
-            Dim noteParent As CNote = nodeSolo.m_noteBoundTo
+            Dim noteSolo As CNote = nodeSolo.m_noteBoundTo
 
             ' The sorted array gives the new order; each note is recorded as moving to its
             ' position in that array.
-            Dim aNote() As CNote = noteParent.p_notesParent.Sort(SortDirection)
+            Dim aNote() As CNote = noteSolo.p_notesParent.Sort(SortDirection)
 
-            Dim selrecTargetOrig As String = "" '/// default to root
-            If noteParent.p_noteParent IsNot Nothing Then
-                selrecTargetOrig = noteParent.p_noteParent.p_sKey
+            Dim skeyParentOrig As String = "" '/// default to root
+            If noteSolo.p_noteParent IsNot Nothing Then
+                skeyParentOrig = noteSolo.p_noteParent.p_sKey
             End If
             ' moves
             Dim zMovers As New Collection(Of CMover)
 
             For i As Integer = 0 To aNote.Length - 1
-                zMovers.Add(New CMover(aNote(i), noteParent.p_noteParent, i, CMover.EDelayFromIndex.No))
+                zMovers.Add(New CMover(aNote(i), noteSolo.p_noteParent, i, CMover.EDelayFromIndex.No))
             Next
 
             Dim selrecCur As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
             ' The target selection is None, so sorting leaves nothing selected.
-            Dim rec As New CRecord_Complex(Me, Me, selrecTargetOrig, Nothing,
+            Dim rec As New CRecord_Complex(Me, Me, skeyParentOrig, Nothing,
                                            zMovers, Nothing, Nothing,
                                            selrecCur, New CSelectionRecord_None)
             rec.DoAction(ERecActions.UpdateAndSelect)
@@ -825,17 +825,17 @@ Partial Friend Class CTree
                 ' Moves that would leave the range 0 to Count-1 are ignored. A node at index 0
                 ' with iDelta -1 stays put.
                 If (iIndexTarget >= 0 And iIndexTarget < noteNodesDesignated.p_notesParent.Count) Then
-                    Dim selrecTargetOrig As String = "" '/// default to root
+                    Dim skeyParentOrig As String = "" '/// default to root
                     If nodeSolo.p_nodeParent IsNot Nothing Then
-                        selrecTargetOrig = nodeSolo.p_nodeParent.p_sKey
+                        skeyParentOrig = nodeSolo.p_nodeParent.p_sKey
                     End If
                     Dim zMovers As New Collection(Of CMover)
                     zMovers.Add(New CMover(noteNodesDesignated, noteNodesDesignated.p_noteParent, iIndexTarget, CMover.EDelayFromIndex.Yes))
 
                     Dim selrecCur As ISelectionRecord = Me.MakeSelRecFromCurrentSelection()
                     ' After the move, the node at its new index in the same parent is selected.
-                    Dim selrecTarget As CSelectionRecord_Nodes = New CSelectionRecord_Nodes(selrecTargetOrig, iIndexTarget)
-                    Dim rec As New CRecord_Complex(Me, Me, selrecTargetOrig, Nothing,
+                    Dim selrecTarget As CSelectionRecord_Nodes = New CSelectionRecord_Nodes(skeyParentOrig, iIndexTarget)
+                    Dim rec As New CRecord_Complex(Me, Me, skeyParentOrig, Nothing,
                                                    zMovers, Nothing, Nothing,
                                                    selrecCur, selrecTarget)
                     rec.DoAction(ERecActions.UpdateAndSelect)
