@@ -549,9 +549,9 @@ Partial Friend Class CTree
 
     Public Sub EnsureScsRectVisible(ByVal scsR As Rectangle)
         If m_bVscrollVisible Then
-            Dim offfsetRectXY As Rectangle = scsR
-            offfsetRectXY.X -= Me.m_ptDataOffset.X
-            offfsetRectXY.Y -= Me.m_ptDataOffset.Y
+            Dim offsetRectXY As Rectangle = scsR
+            offsetRectXY.X -= Me.m_ptDataOffset.X
+            offsetRectXY.Y -= Me.m_ptDataOffset.Y
 
             Dim ViewportHeight As Integer
 
@@ -561,9 +561,9 @@ Partial Friend Class CTree
 
 
             If scsR.Top < 0 Then
-                iDesVScrollVal = offfsetRectXY.Top
+                iDesVScrollVal = offsetRectXY.Top
             ElseIf scsR.Bottom > ViewportHeight Then
-                iDesVScrollVal = offfsetRectXY.Top - (p_ViewRect.Height - offfsetRectXY.Height)
+                iDesVScrollVal = offsetRectXY.Top - (p_ViewRect.Height - offsetRectXY.Height)
             End If
 
             If iDesVScrollVal <> Integer.MinValue Then

@@ -550,7 +550,7 @@ Namespace NodeView
         Public Sub DoOnMouseMove(ByVal scsAt As Point, ByVal b As MouseButtons)
             Dim scdMouseAt As Point
             Dim hit As CHitResult
-            Dim nMouseOver As CNode
+            Dim ndMouseOver As CNode
             Dim curs As Cursor
 
             ' Leaving the view rectangle with the mouse starts auto-scroll, and coming back inside
@@ -566,10 +566,10 @@ Namespace NodeView
             End If
 
             scdMouseAt = SubtractPt(scsAt, m_ptDataOffset)
-            nMouseOver = Nothing
+            ndMouseOver = Nothing
             hit = GetNodeHeaderHitAtDataPt(scdMouseAt)
             If hit IsNot Nothing Then
-                nMouseOver = hit.m_node
+                ndMouseOver = hit.m_node
             End If
 
 
@@ -580,9 +580,9 @@ Namespace NodeView
                     UpdateNodeHandleSelection(hit, scdMouseAt)
                     ' The end of the prime range only follows the mouse over siblings of the start
                     ' node.
-                    If m_ndPrimeStart IsNot Nothing And nMouseOver IsNot Nothing Then
-                        If m_ndPrimeStart.p_nodesParent Is nMouseOver.p_nodesParent Then
-                            m_ndPrimeEnd = nMouseOver
+                    If m_ndPrimeStart IsNot Nothing And ndMouseOver IsNot Nothing Then
+                        If m_ndPrimeStart.p_nodesParent Is ndMouseOver.p_nodesParent Then
+                            m_ndPrimeEnd = ndMouseOver
                         End If
                     End If
 

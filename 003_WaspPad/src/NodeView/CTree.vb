@@ -241,19 +241,19 @@ Partial Friend Class CTree
     End Property
 
     Public Function GetIndentAmountFromIndent(ByVal iIndent As Integer) As Integer
-        Dim prime, height, d, rFactor, lMin As Double
+        Dim rHalfwayIndent, height, rMaxByFont, rFactor, rMax As Double
         height = k_iFontHeight
-        ' lMin is the ceiling for indentation: two thirds of the view width, capped at 20 base
+        ' rMax is the ceiling for indentation: two thirds of the view width, capped at 20 base
         ' font heights.
-        lMin = p_ViewRect.Width * 0.66
-        d = p_iBaseFontHeight * 20
-        If lMin > d Then lMin = d
-        prime = 20
-        ' With prime = 20, rFactor = 1 - 1/(iIndent/20 + 1) rises from 0 toward 1 without reaching
-        ' it. An indent of 0 gives the font height, 20 gives halfway, e.g. height + 0.5 * (lMin -
-        ' height), and deeper indents approach but never exceed lMin.
-        rFactor = 1 + -1 / ((iIndent / prime) + 1)
-        Return height + rFactor * (lMin - height)
+        rMax = p_ViewRect.Width * 0.66
+        rMaxByFont = p_iBaseFontHeight * 20
+        If rMax > rMaxByFont Then rMax = rMaxByFont
+        rHalfwayIndent = 20
+        ' With rHalfwayIndent = 20, rFactor = 1 - 1/(iIndent/20 + 1) rises from 0 toward 1 without reaching
+        ' it. An indent of 0 gives the font height, 20 gives halfway, e.g. height + 0.5 * (rMax -
+        ' height), and deeper indents approach but never exceed rMax.
+        rFactor = 1 + -1 / ((iIndent / rHalfwayIndent) + 1)
+        Return height + rFactor * (rMax - height)
     End Function
 
     Private m_natCaret As CAt
@@ -279,12 +279,12 @@ Partial Friend Class CTree
 
             ' The Nothing test must come before any member use inside the With block.
             If cmEdit IsNot Nothing AndAlso .p_bEnabled Then
-                Dim be As Boolean
+                Dim bCutCopy As Boolean
                 Dim bPastable As Boolean
                 Dim dob As IDataObject
                 Dim selType As ESelType = GetSelectionType()
                 ' Cut and Copy need a content or node selection. A bare caret is not enough.
-                be = (selType = ESelType.Content Or selType = ESelType.Nodes)
+                bCutCopy = (selType = ESelType.Content Or selType = ESelType.Nodes)
                 bPastable = False
                 dob = Clipboard.GetDataObject()
                 If dob IsNot Nothing Then
@@ -295,8 +295,8 @@ Partial Friend Class CTree
                     End If
                 End If
 
-                .SetCmdEnableState(ECmdsEdit.Cut, be)
-                .SetCmdEnableState(ECmdsEdit.Copy, be)
+                .SetCmdEnableState(ECmdsEdit.Cut, bCutCopy)
+                .SetCmdEnableState(ECmdsEdit.Copy, bCutCopy)
                 ' Paste needs both a caret or selection and clipboard data in one of the three
                 ' accepted formats.
                 .SetCmdEnableState(ECmdsEdit.Paste, selType <> ESelType.None And bPastable)
@@ -400,16 +400,16 @@ Partial Friend Class CTree
                         ePFirst = ePFirst.m_epSub
                         ePLast = ePLast.m_epSub
                     End While
-                    Dim epArr As CNode
-                    epArr = m_Selection.m_epTop.GetNodeAt(Me)
-                    beStart = epArr.BeToCe(ePFirst.p_epLast.m_beOffset)
+                    Dim ndTop As CNode
+                    ndTop = m_Selection.m_epTop.GetNodeAt(Me)
+                    beStart = ndTop.BeToCe(ePFirst.p_epLast.m_beOffset)
                     Dim indexCurr As Integer = ePFirst.m_indexAt
                     ' The start lies inside a sub-list, so the start's top-level ancestor is
                     ' skipped here, and the remainders of the nested lists are emitted by the loop
                     ' below.
                     If ePFirst.p_bHasSub Then
                         indexCurr += 1
-                        Dim epb As Collections.ObjectModel.Collection(Of CTopBit) = _
+                        Dim zTopBits As Collections.ObjectModel.Collection(Of CTopBit) = _
                           New Collections.ObjectModel.Collection(Of CTopBit)
                         Dim rnInner As CRackOfNodes = rn
                         Dim epe As CEndPoint = ePFirst
@@ -418,10 +418,10 @@ Partial Friend Class CTree
                             epe = epe.m_epSub
                             ' Inserting at 0 orders the levels innermost first, so notes come out
                             ' in document order from the start point outward.
-                            epb.Insert(0, New CTopBit(rnInner, epe))
+                            zTopBits.Insert(0, New CTopBit(rnInner, epe))
                         End While
                         Dim bIsFirst As Boolean = True
-                        For Each bit As CTopBit In epb
+                        For Each bit As CTopBit In zTopBits
                             Dim indexInFirstIfDeep As Integer
                             ' At the deepest level the start node itself is copied. At outer
                             ' levels the node at the index is the ancestor already covered, so
