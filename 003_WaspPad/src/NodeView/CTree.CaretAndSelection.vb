@@ -278,7 +278,7 @@ Partial Friend Class CTree
         m_dAtPermanentX = 0
         m_epSweepContentDownAt = Nothing
         m_hitresultSweepStart = Nothing
-        m_iScale = 0
+        m_iScale = k_iInitialScale
         m_nodeDownOn = Nothing
         m_ptDataOffset = Nothing
         m_rackofnotesBoundTo = Nothing

@@ -695,9 +695,9 @@ Partial Friend Class CTree
         RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.Zoom
         m_iScale += iDelta
 
-        If m_iScale < -10 Then m_iScale = -10
-        If (m_iScale > 20) Then
-            m_iScale = 20
+        If m_iScale < general.modGeneral.k_iScaleMin Then m_iScale = general.modGeneral.k_iScaleMin
+        If (m_iScale > general.modGeneral.k_iScaleMax) Then
+            m_iScale = general.modGeneral.k_iScaleMax
         End If
         Me.Reformat()
         Me.EnsureCaretVisible()
