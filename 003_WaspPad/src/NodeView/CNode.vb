@@ -1462,7 +1462,7 @@ Friend Class CNode
   Public Sub Collapse(ByVal ActionSource As Navigate.EActionSource)
     '// Has in invaldate cache
     If IsExpanded Then
-      m_treeParent.Event_NodeRequestsColapse(Me, ActionSource)
+      m_treeParent.Event_NodeRequestsCollapse(Me, ActionSource)
     End If
   End Sub
   '/////////////// hook on node visibility changes

@@ -38,7 +38,7 @@ Namespace NodeView
 
 #End Region
 
-        Public Sub Event_NodeRequestsColapse(ByVal node As CNode, ByVal ActionSource As EActionSource)
+        Public Sub Event_NodeRequestsCollapse(ByVal node As CNode, ByVal ActionSource As EActionSource)
 
 
             ' Before-collapse notifications run while the node is still expanded. The layout is
