@@ -36,7 +36,7 @@ Partial Friend Class CTree
     ''' content or node selection yields every note in its sibling groups. Any other selection type
     ''' yields an empty list.
     ''' </summary>
-    Public Function GetListOfIndictedSiblingNotes() As Collection(Of CNote)
+    Public Function GetListOfIndicatedSiblingNotes() As Collection(Of CNote)
         Dim zNoteList = New Collection(Of CNote)
 
         Select Case GetSelectionType()
