@@ -257,7 +257,7 @@ Partial Friend Class CTree
 
     End Sub
 
-    Public ReadOnly Property m_nodeFocussed() As CNode
+    Public ReadOnly Property p_nodeFocussed() As CNode
         Get
             Return Nothing
         End Get
