@@ -317,10 +317,10 @@ Partial Friend Class CTree
         Dim cnt As IContent = Nothing
         ' AnalyseCe finds the content item that holds ceAt and returns the offset inside that
         ' item.
-        Dim ptOff As Integer = ntAt.AnalyseCe(ceAt, cnt)
+        Dim ceInContent As Integer = ntAt.AnalyseCe(ceAt, cnt)
 
         If cnt IsNot Nothing Then
-            Dim eip As EInsertionPermission = cnt.InsertionPermission(ptOff, EInsertionType.Char)
+            Dim eip As EInsertionPermission = cnt.InsertionPermission(ceInContent, EInsertionType.Char)
 
             Select Case eip
                 Case EInsertionPermission.GoAhead

@@ -387,7 +387,7 @@ Partial Friend Class CTree
                     ' The result stays Nothing and sTextVersion is left unchanged unless at least
                     ' one note image gets collected.
                     CopySelectionToSerializableObject = Nothing
-                    Dim beStart, beEnd As Integer
+                    Dim ceStart As Integer
                     Dim ePFirst, ePLast As CEndPoint
                     Dim rn As CRackOfNodes
                     rn = Me.Nodes
@@ -402,7 +402,7 @@ Partial Friend Class CTree
                     End While
                     Dim ndTop As CNode
                     ndTop = m_Selection.m_epTop.GetNodeAt(Me)
-                    beStart = ndTop.BeToCe(ePFirst.p_epLast.m_beOffset)
+                    ceStart = ndTop.BeToCe(ePFirst.p_epLast.m_beOffset)
                     Dim indexCurr As Integer = ePFirst.m_indexAt
                     ' The start lies inside a sub-list, so the start's top-level ancestor is
                     ' skipped here, and the remainders of the nested lists are emitted by the loop
@@ -433,24 +433,24 @@ Partial Friend Class CTree
                             End If
 
                             For indexInLeaf As Integer = indexInFirstIfDeep To bit.m_rn.Count - 1
-                                nlist.m_zSubNotes.Add(New CNoteImg(bit.m_rn(indexInLeaf).m_noteBoundTo, beStart))
+                                nlist.m_zSubNotes.Add(New CNoteImg(bit.m_rn(indexInLeaf).m_noteBoundTo, ceStart))
                                 ' The start offset trims only the first note emitted; every later
                                 ' note is copied whole.
-                                beStart = 0
+                                ceStart = 0
                             Next
                             bIsFirst = False
                         Next
                     End If
 
                     For index As Integer = indexCurr To ePLast.m_indexAt - 1
-                        nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(index).m_noteBoundTo, beStart))
-                        beStart = 0
+                        nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(index).m_noteBoundTo, ceStart))
+                        ceStart = 0
                     Next
 
-                    ' The last note is cut at the bottom endpoint, and it gets beStart only when
+                    ' The last note is cut at the bottom endpoint, and it gets ceStart only when
                     ' it is also the first note copied.
-                    nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(ePLast.m_indexAt), ePLast, beStart))
-                    beStart = 0
+                    nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(ePLast.m_indexAt), ePLast, ceStart))
+                    ceStart = 0
                     nlist.m_bSticky = True
                 Case ESelectionType.Nodes
                     Dim rn As CRackOfNodes
