@@ -251,9 +251,9 @@ Partial Friend Class CTree
             RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.ChangeFocus
             ' The record holds the current focus key and selection so undo can restore them. Redo
             ' applies it before it is added to the record center.
-            Dim crg As New CRecord_Focus(Me, p_skeySoleReqiredNode, nodeFocus.p_sKey, MakeSelRecFromCurrentSelection, New CSelectionRecord_None)
-            crg.Redo(WaspPad.central.ERecActions.UpdateAndSelect)
-            m_RecordCenter.AddAction(crg)
+            Dim recFocus As New CRecord_Focus(Me, p_skeySoleReqiredNode, nodeFocus.p_sKey, MakeSelRecFromCurrentSelection, New CSelectionRecord_None)
+            recFocus.Redo(WaspPad.central.ERecActions.UpdateAndSelect)
+            m_RecordCenter.AddAction(recFocus)
         End If
     End Sub
     ''' <summary>
@@ -261,9 +261,9 @@ Partial Friend Class CTree
     ''' root.
     ''' </summary>
     Public Sub Cmd_FocusOnRoot()
-        Dim crgf As New CRecord_Focus(Me, p_skeySoleReqiredNode, "", MakeSelRecFromCurrentSelection, New CSelectionRecord_None)
-        crgf.Redo(WaspPad.central.ERecActions.UpdateAndSelect)
-        m_RecordCenter.AddAction(crgf)
+        Dim recFocus As New CRecord_Focus(Me, p_skeySoleReqiredNode, "", MakeSelRecFromCurrentSelection, New CSelectionRecord_None)
+        recFocus.Redo(WaspPad.central.ERecActions.UpdateAndSelect)
+        m_RecordCenter.AddAction(recFocus)
     End Sub
 
 #Region "WindowParent container stuff"

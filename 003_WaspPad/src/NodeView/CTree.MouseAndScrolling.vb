@@ -791,14 +791,14 @@ Namespace NodeView
                                 If sTxt <> "" Then
 
                                     Dim imgNotelist As CNoteListImg
-                                    Dim recap As IRecord
+                                    Dim recPaste As IRecord
 
                                     imgNotelist = MakeNoteListImgFromText(sTxt)
 
-                                    recap = PasteNodeListImgAt(imgNotelist, result.m_node.m_noteBoundTo, result.m_ceHit)
+                                    recPaste = PasteNodeListImgAt(imgNotelist, result.m_node.m_noteBoundTo, result.m_ceHit)
 
                                     ' The paste is recorded so that the drop can be undone.
-                                    m_RecordCenter.AddAction(recap)
+                                    m_RecordCenter.AddAction(recPaste)
 
                                 End If
 

@@ -326,13 +326,13 @@ Partial Friend Class CTree
             If cmInsert IsNot Nothing Then
                 ' Inserting needs a caret or a content selection. A node selection disables all
                 ' insert commands.
-                Dim b As Boolean = (Me.GetSelectionType() = ESelType.Insertion Or _
+                Dim bInsertable As Boolean = (Me.GetSelectionType() = ESelType.Insertion Or _
                                     Me.GetSelectionType() = ESelType.Content)
 
-                .SetCmdEnableState(ECmdsInsert.Chckbox, b)
-                .SetCmdEnableState(ECmdsInsert.URL, b)
-                .SetCmdEnableState(ECmdsInsert.Picture, b)
-                .SetCmdEnableState(ECmdsInsert.Clip, b)
+                .SetCmdEnableState(ECmdsInsert.Chckbox, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.URL, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.Picture, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.Clip, bInsertable)
             End If
         End With
         Dim cmSelection As WaspPad.Cmds.CCmdManager = p_cmSelection
