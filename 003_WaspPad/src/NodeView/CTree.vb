@@ -44,7 +44,7 @@ Partial Friend Class CTree
 #Region "Events"
 
     Public Event Event_UnusedNodeNavigation As Event_UnusedNodeNavigationEventHandler
-    Public Event Event_EditNavigationg As Event_EditNavigationgEventHandler
+    Public Event Event_EditNavigation As Event_EditNavigationgEventHandler
     Public Event Event_NodeDoubleClick As Event_NodeDoubleClickEventHandler
     Public Event Event_NodeAltClick As Event_NodeAltClickEventHandler
     Friend Event Event_NodeSelectionChanged As WaspPad.general.EventType_NoArgs
@@ -70,7 +70,7 @@ Partial Friend Class CTree
     Friend m_sFind_String As String
     Friend m_bFind_CaseSensitive As Boolean
     Friend m_bFind_WholeWord As Boolean
-    Friend m_MyInvlaidateDelegate As MyInvlaidateDelegateType
+    Friend m_MyInvalidateDelegate As MyInvlaidateDelegateType
     Friend m_registry As TRegAccess(Of ERegValues)
     Friend m_TempStore As WaspPad.management.CTempStore
     Friend m_rectPrint As System.Drawing.Rectangle
@@ -241,19 +241,19 @@ Partial Friend Class CTree
     End Property
 
     Public Function GetIndentAmountFromIndent(ByVal iIndent As Integer) As Integer
-        Dim prime, height, d, rFactor, lMin As Double
+        Dim rHalfwayIndent, height, rMaxByFont, rFactor, rMax As Double
         height = k_iFontHeight
-        ' lMin is the ceiling for indentation: two thirds of the view width, capped at 20 base
+        ' rMax is the ceiling for indentation: two thirds of the view width, capped at 20 base
         ' font heights.
-        lMin = p_ViewRect.Width * 0.66
-        d = p_iBaseFontHeight * 20
-        If lMin > d Then lMin = d
-        prime = 20
-        ' With prime = 20, rFactor = 1 - 1/(iIndent/20 + 1) rises from 0 toward 1 without reaching
-        ' it. An indent of 0 gives the font height, 20 gives halfway, e.g. height + 0.5 * (lMin -
-        ' height), and deeper indents approach but never exceed lMin.
-        rFactor = 1 + -1 / ((iIndent / prime) + 1)
-        Return height + rFactor * (lMin - height)
+        rMax = p_ViewRect.Width * 0.66
+        rMaxByFont = p_iBaseFontHeight * 20
+        If rMax > rMaxByFont Then rMax = rMaxByFont
+        rHalfwayIndent = 20
+        ' With rHalfwayIndent = 20, rFactor = 1 - 1/(iIndent/20 + 1) rises from 0 toward 1 without reaching
+        ' it. An indent of 0 gives the font height, 20 gives halfway, e.g. height + 0.5 * (rMax -
+        ' height), and deeper indents approach but never exceed rMax.
+        rFactor = 1 + -1 / ((iIndent / rHalfwayIndent) + 1)
+        Return height + rFactor * (rMax - height)
     End Function
 
     Private m_natCaret As CAt
@@ -279,12 +279,12 @@ Partial Friend Class CTree
 
             ' The Nothing test must come before any member use inside the With block.
             If cmEdit IsNot Nothing AndAlso .p_bEnabled Then
-                Dim be As Boolean
+                Dim bCutCopy As Boolean
                 Dim bPastable As Boolean
                 Dim dob As IDataObject
                 Dim selType As ESelType = GetSelectionType()
                 ' Cut and Copy need a content or node selection. A bare caret is not enough.
-                be = (selType = ESelType.Content Or selType = ESelType.Nodes)
+                bCutCopy = (selType = ESelType.Content Or selType = ESelType.Nodes)
                 bPastable = False
                 dob = Clipboard.GetDataObject()
                 If dob IsNot Nothing Then
@@ -295,8 +295,8 @@ Partial Friend Class CTree
                     End If
                 End If
 
-                .SetCmdEnableState(ECmdsEdit.Cut, be)
-                .SetCmdEnableState(ECmdsEdit.Copy, be)
+                .SetCmdEnableState(ECmdsEdit.Cut, bCutCopy)
+                .SetCmdEnableState(ECmdsEdit.Copy, bCutCopy)
                 ' Paste needs both a caret or selection and clipboard data in one of the three
                 ' accepted formats.
                 .SetCmdEnableState(ECmdsEdit.Paste, selType <> ESelType.None And bPastable)
@@ -326,13 +326,13 @@ Partial Friend Class CTree
             If cmInsert IsNot Nothing Then
                 ' Inserting needs a caret or a content selection. A node selection disables all
                 ' insert commands.
-                Dim b As Boolean = (Me.GetSelectionType() = ESelType.Insertion Or _
+                Dim bInsertable As Boolean = (Me.GetSelectionType() = ESelType.Insertion Or _
                                     Me.GetSelectionType() = ESelType.Content)
 
-                .SetCmdEnableState(ECmdsInsert.Chckbox, b)
-                .SetCmdEnableState(ECmdsInsert.URL, b)
-                .SetCmdEnableState(ECmdsInsert.Picture, b)
-                .SetCmdEnableState(ECmdsInsert.Clip, b)
+                .SetCmdEnableState(ECmdsInsert.Chckbox, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.URL, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.Picture, bInsertable)
+                .SetCmdEnableState(ECmdsInsert.Clip, bInsertable)
             End If
         End With
         Dim cmSelection As WaspPad.Cmds.CCmdManager = p_cmSelection
@@ -387,7 +387,7 @@ Partial Friend Class CTree
                     ' The result stays Nothing and sTextVersion is left unchanged unless at least
                     ' one note image gets collected.
                     CopySelectionToSerializableObject = Nothing
-                    Dim beStart, beEnd As Integer
+                    Dim ceStart As Integer
                     Dim ePFirst, ePLast As CEndPoint
                     Dim rn As CRackOfNodes
                     rn = Me.Nodes
@@ -400,16 +400,16 @@ Partial Friend Class CTree
                         ePFirst = ePFirst.m_epSub
                         ePLast = ePLast.m_epSub
                     End While
-                    Dim epArr As CNode
-                    epArr = m_Selection.m_epTop.GetNodeAt(Me)
-                    beStart = epArr.BeToCe(ePFirst.p_epLast.m_beOffset)
+                    Dim ndTop As CNode
+                    ndTop = m_Selection.m_epTop.GetNodeAt(Me)
+                    ceStart = ndTop.BeToCe(ePFirst.p_epLast.m_beOffset)
                     Dim indexCurr As Integer = ePFirst.m_indexAt
                     ' The start lies inside a sub-list, so the start's top-level ancestor is
                     ' skipped here, and the remainders of the nested lists are emitted by the loop
                     ' below.
                     If ePFirst.p_bHasSub Then
                         indexCurr += 1
-                        Dim epb As Collections.ObjectModel.Collection(Of CTopBit) = _
+                        Dim zTopBits As Collections.ObjectModel.Collection(Of CTopBit) = _
                           New Collections.ObjectModel.Collection(Of CTopBit)
                         Dim rnInner As CRackOfNodes = rn
                         Dim epe As CEndPoint = ePFirst
@@ -418,10 +418,10 @@ Partial Friend Class CTree
                             epe = epe.m_epSub
                             ' Inserting at 0 orders the levels innermost first, so notes come out
                             ' in document order from the start point outward.
-                            epb.Insert(0, New CTopBit(rnInner, epe))
+                            zTopBits.Insert(0, New CTopBit(rnInner, epe))
                         End While
                         Dim bIsFirst As Boolean = True
-                        For Each bit As CTopBit In epb
+                        For Each bit As CTopBit In zTopBits
                             Dim indexInFirstIfDeep As Integer
                             ' At the deepest level the start node itself is copied. At outer
                             ' levels the node at the index is the ancestor already covered, so
@@ -433,24 +433,24 @@ Partial Friend Class CTree
                             End If
 
                             For indexInLeaf As Integer = indexInFirstIfDeep To bit.m_rn.Count - 1
-                                nlist.m_zSubNotes.Add(New CNoteImg(bit.m_rn(indexInLeaf).m_noteBoundTo, beStart))
+                                nlist.m_zSubNotes.Add(New CNoteImg(bit.m_rn(indexInLeaf).m_noteBoundTo, ceStart))
                                 ' The start offset trims only the first note emitted; every later
                                 ' note is copied whole.
-                                beStart = 0
+                                ceStart = 0
                             Next
                             bIsFirst = False
                         Next
                     End If
 
                     For index As Integer = indexCurr To ePLast.m_indexAt - 1
-                        nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(index).m_noteBoundTo, beStart))
-                        beStart = 0
+                        nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(index).m_noteBoundTo, ceStart))
+                        ceStart = 0
                     Next
 
-                    ' The last note is cut at the bottom endpoint, and it gets beStart only when
+                    ' The last note is cut at the bottom endpoint, and it gets ceStart only when
                     ' it is also the first note copied.
-                    nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(ePLast.m_indexAt), ePLast, beStart))
-                    beStart = 0
+                    nlist.m_zSubNotes.Add(New CNoteImg(rn.Item(ePLast.m_indexAt), ePLast, ceStart))
+                    ceStart = 0
                     nlist.m_bSticky = True
                 Case ESelectionType.Nodes
                     Dim rn As CRackOfNodes

@@ -21,7 +21,7 @@ Partial Friend Class CTree
 
 #Region "Record interfaces"
 
-    Public Sub DeleteJoinWitnNoteAboveAndRecord(ByVal noteAt As NoteTree.CNote, ByVal selrecBefore As CSelectionRecord_ExactAt)
+    Public Sub DeleteJoinWithNoteAboveAndRecord(ByVal noteAt As NoteTree.CNote, ByVal selrecBefore As CSelectionRecord_ExactAt)
         Dim noteAbove As NoteTree.CNote = noteAt.p_noteAbove
         Dim crecc As CRecord_Complex
         If noteAbove IsNot Nothing Then
@@ -130,7 +130,7 @@ Partial Friend Class CTree
                     End If
                     If Not AtMergePoint Then
                         'Delete the current note and record
-                        Me.DeleteJoinWitnNoteAboveAndRecord(p_nodeCaretAt.m_noteBoundTo, selrecBefore)
+                        Me.DeleteJoinWithNoteAboveAndRecord(p_nodeCaretAt.m_noteBoundTo, selrecBefore)
                     End If
                 End If
             Else
@@ -190,7 +190,7 @@ Partial Friend Class CTree
                         End If
                         If Not AtMergePoint Then
                             'Delete the note below current note and record
-                            Me.DeleteJoinWitnNoteAboveAndRecord(notePostToDeleteOrConsolidate, selrecBefore)
+                            Me.DeleteJoinWithNoteAboveAndRecord(notePostToDeleteOrConsolidate, selrecBefore)
                         End If
                     End If
                 End If
@@ -315,7 +315,7 @@ Partial Friend Class CTree
 
 
     Public Overloads Sub OnEditNavigation(e As Navigate.CEventArgs_Navigate)
-        RaiseEvent Event_EditNavigationg(Me, e)
+        RaiseEvent Event_EditNavigation(Me, e)
     End Sub
 
 
@@ -430,8 +430,7 @@ Partial Friend Class CTree
         Return dPt
     End Function
     Public Function DrectToCrect(ByVal dRect As Rectangle) As Rectangle
-        Dim ret As Rectangle = New Rectangle(dRect.X + Me.m_ptDataOffset.X, dRect.Y + Me.m_ptDataOffset.Y, dRect.Width, dRect.Height)
-        Return ret
+        Return New Rectangle(dRect.X + Me.m_ptDataOffset.X, dRect.Y + Me.m_ptDataOffset.Y, dRect.Width, dRect.Height)
     End Function
 #End Region
 
@@ -457,8 +456,7 @@ Partial Friend Class CTree
     End Sub
 
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        Dim ret As Boolean = False
-        Return ret
+        Return False
     End Function
 #End Region
 
@@ -497,7 +495,6 @@ Partial Friend Class CTree
             Dim sc_top, sc_bottom As Integer
 
             Dim nodeAt As CNode
-            Dim zancestors As New Collection
             nodeAt = node.p_nodeParent
             While nodeAt IsNot Nothing
                 nodeAt.Expand(Navigate.EActionSource.Application)
@@ -552,9 +549,9 @@ Partial Friend Class CTree
 
     Public Sub EnsureScsRectVisible(ByVal scsR As Rectangle)
         If m_bVscrollVisible Then
-            Dim offfsetRectXY As Rectangle = scsR
-            offfsetRectXY.X -= Me.m_ptDataOffset.X
-            offfsetRectXY.Y -= Me.m_ptDataOffset.Y
+            Dim offsetRectXY As Rectangle = scsR
+            offsetRectXY.X -= Me.m_ptDataOffset.X
+            offsetRectXY.Y -= Me.m_ptDataOffset.Y
 
             Dim ViewportHeight As Integer
 
@@ -564,9 +561,9 @@ Partial Friend Class CTree
 
 
             If scsR.Top < 0 Then
-                iDesVScrollVal = offfsetRectXY.Top
+                iDesVScrollVal = offsetRectXY.Top
             ElseIf scsR.Bottom > ViewportHeight Then
-                iDesVScrollVal = offfsetRectXY.Top - (p_ViewRect.Height - offfsetRectXY.Height)
+                iDesVScrollVal = offsetRectXY.Top - (p_ViewRect.Height - offsetRectXY.Height)
             End If
 
             If iDesVScrollVal <> Integer.MinValue Then
@@ -688,8 +685,7 @@ Partial Friend Class CTree
 
     Public Sub RedoFontRelatedSizes()
         'Get font height using GDI+
-        Dim fonttmp As Font = Me.Font
-        m_pixelFontSize = fonttmp.Height
+        m_pixelFontSize = Me.Font.Height
     End Sub
 
 
@@ -699,9 +695,9 @@ Partial Friend Class CTree
         RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags = RegVerLib.Questionaire.modQuestionaire.g_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.Zoom
         m_iScale += iDelta
 
-        If m_iScale < -10 Then m_iScale = -10
-        If (m_iScale > 20) Then
-            m_iScale = 20
+        If m_iScale < general.modGeneral.k_iScaleMin Then m_iScale = general.modGeneral.k_iScaleMin
+        If (m_iScale > general.modGeneral.k_iScaleMax) Then
+            m_iScale = general.modGeneral.k_iScaleMax
         End If
         Me.Reformat()
         Me.EnsureCaretVisible()
@@ -716,12 +712,12 @@ Partial Friend Class CTree
             Cmd_Zoom((CType((e.Delta / 120), Integer)))
         Else
             If Me.p_bVScrollVisible Then
-                ApplyPossibleVScollDelta(CType(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange, Integer))
+                ApplyPossibleVScrollDelta(-(CType(e.Delta / 120, Integer)) * c_vscroll.SmallChange)
             End If
         End If
 
     End Sub
-    Public Sub ApplyPossibleVScollDelta(ByVal iDelta As Integer)
+    Public Sub ApplyPossibleVScrollDelta(ByVal iDelta As Integer)
         SetVScrollValue(c_vscroll.Value + iDelta)
     End Sub
 
@@ -755,7 +751,7 @@ Partial Friend Class CTree
                 iDeltaScroll = (CType((m_scMouseLastAt.Y - p_ViewRect.Height) / 50, Integer)) * c_vscroll.SmallChange
             End If
             If iDeltaScroll <> 0 Then
-                ApplyPossibleVScollDelta(iDeltaScroll)
+                ApplyPossibleVScrollDelta(iDeltaScroll)
                 DoOnMouseMove(m_scMouseLastAt, Control.MouseButtons())
             End If
         End If
@@ -765,7 +761,7 @@ Partial Friend Class CTree
     End Sub
 
     'New re-entrant interface for Autoscroll timer
-    Public Sub EnsusreAutoScroll()
+    Public Sub EnsureAutoScroll()
         If Not c_timerAutoScroll.Enabled Then
             'to have only one timer running as things nest
             c_timerAutoScroll.Enabled = True
@@ -822,7 +818,7 @@ Partial Friend Class CTree
         m_penFore_SelectedOff = New Pen(Color.Black)
         m_penDarkFore_UnSelected = New Pen(Color.Black)
         m_penDashed = New Pen(Color.Gray)
-        m_MyInvlaidateDelegate = AddressOf MyInvalidate
+        m_MyInvalidateDelegate = AddressOf MyInvalidate
         Me.m_TempStore = Tempstore
         Me.AllowDrop = True
         Me.c_timerAutoScroll = TimerScroll
@@ -975,8 +971,6 @@ Partial Friend Class CTree
         If Not m_Selection Is Nothing Then
             ClearSelection()
         End If
-        Dim st As CSelection
-        st = m_Selection
 
     End Sub
 
