@@ -12,11 +12,10 @@ Structure Navigation
 
 #Region " New "
     Shared Function FromMouseWheelDelta(ByVal iDelta As Integer) As Navigation
-        Dim key As Integer = ENavType.MouseWheel
         Dim qual As EQualifiers = MakeQualifiers(System.Windows.Forms.Control.ModifierKeys)
         ' One wheel notch is 120 delta units, so m_iMeta counts notches: -240 gives -2. CType
         ' rounds halves to even, so 60 gives 0 and 180 gives 2.
-        Return New Navigation(key, qual, CType(iDelta / 120, Integer))
+        Return New Navigation(ENavType.MouseWheel, qual, CType(iDelta / 120, Integer))
     End Function
 
     ''' <summary>
