@@ -149,7 +149,7 @@ Friend Class CEventArgs_Navigate
 #Region " access "
 
 #Region " qualifiers"
-    Public ReadOnly Property p_bShit() As Boolean
+    Public ReadOnly Property p_bShift() As Boolean
         Get
             Return Me.m_Navigation.p_bShift
         End Get
