@@ -159,7 +159,7 @@ Friend Class CEventArgs_Navigate
             Return Me.m_Navigation.p_bCtrl
         End Get
     End Property
-    Public ReadOnly Property p_bAld() As Boolean
+    Public ReadOnly Property p_bAlt() As Boolean
         Get
             Return Me.m_Navigation.p_bAlt
         End Get
