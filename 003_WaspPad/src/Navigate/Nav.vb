@@ -141,8 +141,8 @@ Friend Class CEventArgs_Navigate
     ''' <summary>
     ''' Leaves m_NavSource at NonSpecific.
     ''' </summary>
-    Sub New(ByVal NavType As Navigation)
-        m_Navigation = NavType
+    Sub New(ByVal Navigation As Navigation)
+        m_Navigation = Navigation
     End Sub
 #End Region
 
