@@ -822,23 +822,23 @@ Friend Class CNote
         Dim iVersion As Integer = r.m_br.ReadInt32()
         If iVersion = 1 Then
             Select Case r.m_br.ReadInt32()
-                Case 0
+                Case EContentType.Text
                     Dim cText As New CContent_Text
                     cText.ReadFromBr(r)
                     Return cText
-                Case 2
+                Case EContentType.Check
                     Dim cCheck As New CContent_CheckBox
                     cCheck.ReadFromBr(r)
                     Return cCheck
-                Case 3
+                Case EContentType.URL
                     Dim cUrl As New CContent_URL
                     cUrl.ReadFromBr(r)
                     Return cUrl
-                Case 4
+                Case EContentType.Picture
                     Dim cPicture As New CContent_Picture
                     cPicture.ReadFromBr(r)
                     Return cPicture
-                Case 5
+                Case EContentType.Clip
                     Dim cClip As New CContent_Clip
                     cClip.ReadFromBr(r)
                     Return cClip
