@@ -924,7 +924,7 @@ Friend Class CNote
         WriteToBw_io(w)
         abData = ms.GetBuffer()
         info.AddValue("binary", abData)
-        CType(w.m_msSource, SubStreams.CMultiStream).Close()
+        w.m_msSource.Close()
     End Sub
     Public Sub Event_SubNotesCleared() Implements IRNotesParent.Event_SubNotesCleared
     End Sub
