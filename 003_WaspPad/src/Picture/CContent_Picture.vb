@@ -44,7 +44,7 @@ Partial Friend Class CContent_Picture
                         If imgNew IsNot Nothing Then
 
                             m_id = w.m_msDest.GetNextAvailbaleStreamId("")
-                            Dim sub1 As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, CType(0, SubStreams.CMultiStream.ECreateIfDoesNotExist), "")
+                            Dim sub1 As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, "")
                             If sub1 IsNot Nothing Then
                                 general.WriteImgToStream(imgNew, sub1)
                                 sub1.Close()
