@@ -132,8 +132,7 @@ Partial Friend Class CContent_Picture
     ''' The range is ignored. The copy shares the same id, so both refer to the same stored image.
     ''' </summary>
     Public Function Copy(Optional ByVal ceFrom As Integer = 0, Optional ByVal ceTo As Integer = -1) As NoteTree.IContent Implements NoteTree.IContent.Copy
-        Dim pic As New CContent_Picture(m_size, m_id)
-        Return pic
+        Return New CContent_Picture(m_size, m_id)
     End Function
 
     Public Function GetObject(ByVal ObjectIndex As Integer) As Object Implements NoteTree.IContent.GetObject
