@@ -50,10 +50,10 @@ Friend Class CNoteBook
     ''' saved and loaded with the notebook, so keys keep counting after a reload.
     ''' </summary>
     Public Function GetNextNoteKey() As String
-        Dim ikey As String = m_iNextNoteKey.ToString
+        Dim sKey As String = m_iNextNoteKey.ToString
         m_iNextNoteKey += 1
 
-        Return ikey
+        Return sKey
     End Function
 
 
