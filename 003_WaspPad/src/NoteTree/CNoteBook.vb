@@ -95,9 +95,7 @@ Friend Class CNoteBook
             i += 1
         Next
 
-        Dim s2 As String = String.Concat(as1)
-
-        Return s2
+        Return String.Concat(as1)
     End Function
 
 
