@@ -29,11 +29,11 @@ Friend Class CContent_CheckBox
         change.m_zOldContent = ntCont.CopyContent()
         m_bState = Not m_bState
         change.m_zNewContent = ntCont.CopyContent()
-        Dim SelectionBefore As CSelectionRecord_None = Nothing
+        Dim SelectionAfter As CSelectionRecord_None = Nothing
         Dim zsr As ISelectionRecord = ma.m_treeEdit.MakeSelRecFromCurrentSelection()
-        SelectionBefore = New CSelectionRecord_None()
+        SelectionAfter = New CSelectionRecord_None()
         ma.m_treeEdit.ClearSelectionAndCaret()
-        rec = New CRecord_Complex(ma.m_treeEdit, ma.m_treeEdit, "", change, Nothing, Nothing, Nothing, zsr, SelectionBefore)
+        rec = New CRecord_Complex(ma.m_treeEdit, ma.m_treeEdit, "", change, Nothing, Nothing, Nothing, zsr, SelectionAfter)
         ma.m_treeEdit.m_RecordCenter.AddAction(rec)
         ma.m_treeEdit.InvalidateNoteContents(ntCont)
         Return True
