@@ -35,17 +35,17 @@ Friend Class CContent_Clip : Inherits CContent_Text
     End Property
 
     Friend Overrides Function ProcessMouseDown(ByVal noteContainer As CNote, ByVal MouseArgs As CMouseArgs) As Boolean
-        Dim iData As DataObject
+        Dim dataClip As DataObject
 
         'Define dropped text as clipboard data 
         MouseArgs.m_treeEdit.Cursor = Cursors.WaitCursor
-        iData = New DataObject()
+        dataClip = New DataObject()
         ' Only the plain text format is offered.
-        iData.SetData(DataFormats.Text, m_sClip)
+        dataClip.SetData(DataFormats.Text, m_sClip)
 
         'Put data in clipboard
         Beep()
-        Clipboard.SetDataObject(iData)
+        Clipboard.SetDataObject(dataClip)
 
         MouseArgs.m_treeEdit.Cursor = Cursors.Default
         Return True
