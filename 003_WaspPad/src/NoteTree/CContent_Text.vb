@@ -255,7 +255,7 @@ Friend Class CContent_Text
                 Dim bFirstOnLine As Boolean
                 Dim iBlockFirst As Integer
                 Dim iBlockLen As Integer
-                Dim zft As ECharType
+                Dim zCharType As ECharType
                 Dim zNextCharType As ECharType
 
                 Dim iGroupFirst As Integer = 0
@@ -276,20 +276,20 @@ Friend Class CContent_Text
                     iBlockFirst = iFirst
                     bFirstIteration = True
                     While Not bFirstOnLine And iFirst < iLen
-                        zft = GetCharType(s.Chars(iFirst))
-                        If zft = ECharType.Ret Then
+                        zCharType = GetCharType(s.Chars(iFirst))
+                        If zCharType = ECharType.Ret Then
                             iBlockLen = iFirst - iBlockFirst
                             iFirst += 1
                             bFirstOnLine = True
                             aba.m_NextBlockIsFirstOnLine = EFirstOnLine.Yes
                         Else
-                            zNextCharType = zft
+                            zNextCharType = zCharType
                             iGroupFirst = iFirst
                             iGroupLen = 0
-                            While iFirst < iLen And zNextCharType = zft
+                            While iFirst < iLen And zNextCharType = zCharType
                                 iGroupLen += 1
                                 zNextCharType = GetCharType(s.Chars(iFirst))
-                                If zNextCharType = zft Then iFirst += 1
+                                If zNextCharType = zCharType Then iFirst += 1
                             End While
                             iBlockLen = iFirst - iBlockFirst
                         End If
@@ -297,8 +297,8 @@ Friend Class CContent_Text
                         If Not bFirstOnLine Then
                             siz = MyMeasureText(ri.m_g, fontDef, s, iBlockFirst, iBlockLen, ri.m_RenderDest)
                             'if the first item is too big, need to break the word anyway right now
-                            If siz.Width > scdLeftToFill And iBlockLen <> 1 And zft <> ECharType.Space Then
-                                If zft = ECharType.Space Then
+                            If siz.Width > scdLeftToFill And iBlockLen <> 1 And zCharType <> ECharType.Space Then
+                                If zCharType = ECharType.Space Then
                                     iFirst = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
                                 ElseIf Not bFirstIteration Or scdLeftToFill <> aba.m_scWidth Then
                                     iFirst = iGroupFirst
@@ -320,7 +320,7 @@ Friend Class CContent_Text
                             End If
                         End If
 
-                        If zft = ECharType.Space Then bFirstIteration = False
+                        If zCharType = ECharType.Space Then bFirstIteration = False
                     End While
 
                     zbCreated = New CBlock_Text(Me, iBlockFirstAbs + iBlockFirst, iBlockLen, scBlockWidth, nftob, zfont)
