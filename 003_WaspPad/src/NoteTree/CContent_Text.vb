@@ -303,11 +303,11 @@ Friend Class CContent_Text
                                 ElseIf Not bFirstIteration Or scdLeftToFill <> aba.m_scWidth Then
                                     iFirst = iGroupFirst
                                 Else
-                                    Dim iTmp As Integer = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
-                                    If iTmp <> iGroupFirst Then
-                                        iFirst = iTmp
+                                    Dim iSplit As Integer = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
+                                    If iSplit <> iGroupFirst Then
+                                        iFirst = iSplit
                                     Else
-                                        iFirst = iTmp + 1
+                                        iFirst = iSplit + 1
                                     End If
                                 End If
 
