@@ -52,9 +52,9 @@ Friend Class CContent_CheckBox
     End Function
 
     Function Copy(Optional ceFrom As Integer = 0, Optional ceTo As Integer = -1) As IContent Implements IContent.Copy
-        Dim zCopy1 As New CContent_CheckBox
-        zCopy1.m_bState = m_bState
-        Return zCopy1
+        Dim zCopy As New CContent_CheckBox
+        zCopy.m_bState = m_bState
+        Return zCopy
     End Function
 
     Function GetObject(ObjectIndex As Integer) As Object Implements IContent.GetObject

@@ -67,9 +67,9 @@ Friend Class CContent_Text
     End Function
 
     Friend Overridable Function Copy(Optional ceFrom As Integer = 0, Optional ceTo As Integer = -1) As IContent Implements IContent.Copy
-        Dim zCopy1 As New CContent_Text
-        zCopy1.m_sText = CopyText(ceFrom, ceTo)
-        Return zCopy1
+        Dim zCopy As New CContent_Text
+        zCopy.m_sText = CopyText(ceFrom, ceTo)
+        Return zCopy
     End Function
 
     Function GetObject(ObjectIndex As Integer) As Object Implements IContent.GetObject
