@@ -195,7 +195,7 @@ Friend Class CContent_Text
                 g.DrawString(sText, f, br, ptAt.X, ptAt.Y, sf)
             End Using
         Else
-            TextRenderer.DrawText(g, sText, f, ptAt, colorText, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)
+            TextRenderer.DrawText(g, sText, f, ptAt, colorText, k_TextFormattingFlags)
         End If
     End Sub
 
@@ -217,7 +217,7 @@ Friend Class CContent_Text
             End Using
         Else
             sText = sText.Substring(iFirst, iLen)
-            Return TextRenderer.MeasureText(g, sText, f, Size.Empty, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)
+            Return TextRenderer.MeasureText(g, sText, f, Size.Empty, k_TextFormattingFlags)
         End If
     End Function
 
