@@ -188,7 +188,7 @@ Friend Class CContent_Text
 
     Public Shared Sub MyDrawText(g As Graphics, ptAt As Point, sText As String, colorText As Color, f As Font, RenderDest As ERenderDest)
         If RenderDest = ERenderDest.Printer Then
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+            g.TextRenderingHint = k_TextRenderingHint
             g.TextContrast = 12
             Dim sf As StringFormat = StringFormat.GenericTypographic
             Using br As New SolidBrush(colorText)
@@ -207,7 +207,7 @@ Friend Class CContent_Text
             End If
             Dim sf As StringFormat = StringFormat.GenericTypographic
             sf.FormatFlags = sf.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+            g.TextRenderingHint = k_TextRenderingHint
             Dim ranges(0) As CharacterRange
             ranges(0).First = iFirst
             ranges(0).Length = iLen
