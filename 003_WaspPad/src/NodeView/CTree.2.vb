@@ -79,7 +79,7 @@ Partial Friend Class CTree
                 ' When both ends are in one note, the content change alone covers the deletion, so
                 ' no notes are deleted or moved.
                 If SameNode = False Then
-                    rnt.CreatDelSel(WaspPad.NoteTree.EDelTraverseMode.Pre, rntSocTop, rntSocBottom, zmover, zdReinsert, WaspPad.NoteTree.eBase.Normal, 0, False)
+                    rnt.CreateDelSel(WaspPad.NoteTree.EDelTraverseMode.Pre, rntSocTop, rntSocBottom, zmover, zdReinsert, WaspPad.NoteTree.eBase.Normal, 0, False)
                 End If
 
                 Dim skey = ""

@@ -242,7 +242,7 @@ Friend Class CRackOfNotes
     ''' Post after nBot. dtm is ByRef, so a state change made inside a recursive call carries back
     ''' to the caller's loop.
     ''' </summary>
-    Friend Sub CreatDelSel(ByRef dtm As EDelTraverseMode, ByVal nTop As CNote, ByVal nBot As CNote, ByVal zMovers As ObjectModel.Collection(Of NodeView.CMover), ByVal zDeletions As ObjectModel.Collection(Of NodeView.CDeletion), ByVal Base As eBase, ByRef indexDescendantOfTopInsertion As Integer, ByVal bParentDeleted As Boolean)
+    Friend Sub CreateDelSel(ByRef dtm As EDelTraverseMode, ByVal nTop As CNote, ByVal nBot As CNote, ByVal zMovers As ObjectModel.Collection(Of NodeView.CMover), ByVal zDeletions As ObjectModel.Collection(Of NodeView.CDeletion), ByVal Base As eBase, ByRef indexDescendantOfTopInsertion As Integer, ByVal bParentDeleted As Boolean)
         Dim iSrcParentIndent As Integer = -1
         Dim i1forBots As Integer = 0
 
@@ -255,11 +255,11 @@ Friend Class CRackOfNotes
                         dtm = EDelTraverseMode.During
                         If nBot IsNot nTop Then
                             'the WaspPad bot has a child, if the bot has a child then the bot can't be SubOfBottom
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
                         End If
                     Else
                         If nTop.IsDescendantOf(n) Then
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
                         End If
                     End If
                 Case EDelTraverseMode.During
@@ -269,14 +269,14 @@ Friend Class CRackOfNotes
                         End If
                         dtm = EDelTraverseMode.Post
                         'call recursivly with SDT_passed = SDT_SubOfBottom
-                        n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.SubOfBottom, indexDescendantOfTopInsertion, True)
+                        n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.SubOfBottom, indexDescendantOfTopInsertion, True)
                     Else
                         If zDeletions IsNot Nothing Then
                             'If type = Copy then zDeletions is Nothing
                             zDeletions.Add(New NodeView.CDeletion(n, NodeView.EDeletionType.Delete))
                         End If
                         If nBot.IsDescendantOf(n) Then
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.Normal, indexDescendantOfTopInsertion, True)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.Normal, indexDescendantOfTopInsertion, True)
                         End If
                     End If
                 Case EDelTraverseMode.Post
