@@ -106,7 +106,7 @@ Friend Class CRackOfNotes
     ''' Layout is an Int32 count, then for each column a 12601 tag and an Int32 width.
     ''' ReadInternalsFromBr reads back the same layout.
     ''' </summary>
-    Public Sub WriteIternalsToBw(ByVal w As general.CWriter)
+    Public Sub WriteInternalsToBw(ByVal w As general.CWriter)
         If m_zColDescs Is Nothing Then
             w.m_bw.Write(0)
         Else

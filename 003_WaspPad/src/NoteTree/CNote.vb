@@ -772,7 +772,7 @@ Friend Class CNote
         For Each note As CNote In notes
             note.WriteToBw_io(w)
         Next
-        notes.WriteIternalsToBw(w)
+        notes.WriteInternalsToBw(w)
     End Sub
     ''' <summary>
     ''' Note format 6: key, expanded flag, then for each column-0 item a True flag, an Int32 type
