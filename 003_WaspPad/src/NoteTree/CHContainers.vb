@@ -143,7 +143,7 @@ Friend Class CRackOfNotes
     ''' <summary>
     ''' The collection is kept by reference, so later changes the caller makes to it show up here.
     ''' </summary>
-    Public Sub SetColmnDescs(ByVal zCDs As ObjectModel.Collection(Of CColumnDesc))
+    Public Sub SetColumnDescs(ByVal zCDs As ObjectModel.Collection(Of CColumnDesc))
         m_zColDescs = zCDs
     End Sub
 
