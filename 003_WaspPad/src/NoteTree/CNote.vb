@@ -553,7 +553,7 @@ Friend Class CNote
     Public Function MakeImg() As CNoteImg
         Return New CNoteImg(Me)
     End Function
-    Public Function MakeImgesOfSublist() As CNoteListImg
+    Public Function MakeImagesOfSublist() As CNoteListImg
         Dim nli As New CNoteListImg
         For Each note As CNote In Notes
             nli.m_zSubNotes.Add(note.MakeImg())

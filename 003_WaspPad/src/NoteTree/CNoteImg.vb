@@ -149,7 +149,7 @@ Namespace NoteTree
             Me.m_zContent = note.CopyContentAfterCe(ceFrom, CNote.EEnsureNotEmpty.Yes)
             Me.m_sKey = note.p_sKey
 
-            Me.m_SubNoteListImg = note.MakeImgesOfSublist()
+            Me.m_SubNoteListImg = note.MakeImagesOfSublist()
             If ceFrom > 0 Then
                 Me.m_EndOpenness = EEndOpenness.Start
             Else
@@ -162,7 +162,7 @@ Namespace NoteTree
             Me.m_sKey = note.p_sKey
 
 
-            Me.m_SubNoteListImg = note.MakeImgesOfSublist()
+            Me.m_SubNoteListImg = note.MakeImagesOfSublist()
             Me.m_EndOpenness = EEndOpenness.None
         End Sub
         ''' <summary>
