@@ -216,7 +216,7 @@ Friend Class CRackOfNotes
     ''' <summary>
     ''' Walks up through every ancestor, so the cost grows with depth.
     ''' </summary>
-    Public Function GetIndendentSlowly() As Integer
+    Public Function GetIndentSlowly() As Integer
         Return m_Parent.GetIndentSlowly + 1
     End Function
     ''' <summary>
@@ -288,7 +288,7 @@ Friend Class CRackOfNotes
                     Dim iDestIndent As Integer = nTop.GetIndentSlowly
                     ' -1 marks "not yet computed", so the indent walk up the tree runs once per
                     ' call.
-                    If iSrcParentIndent = -1 Then iSrcParentIndent = GetIndendentSlowly()
+                    If iSrcParentIndent = -1 Then iSrcParentIndent = GetIndentSlowly()
                     iDiffIndent = iSrcParentIndent - iDestIndent
                     ' A source level at least one deeper than nTop moves its notes under nTop.
                     ' indexDescendantOfTopInsertion is ByRef and shared across the whole walk, so
