@@ -6,7 +6,7 @@ Module ModNotes
     ''' <summary>
     ''' Extension without the leading dot.
     ''' </summary>
-    Friend Const k_NodeFileExtenstion As String = "ntp"
+    Friend Const k_NodeFileExtension As String = "ntp"
 
 #End Region
 
