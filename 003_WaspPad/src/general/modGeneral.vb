@@ -10,7 +10,7 @@ Module modGeneral
     ''' The outputs are set only when a backslash is neither the first nor the last character, for
     ''' example "C:\a\b.txt" gives "C:\a" and "b.txt". Otherwise the caller's values stay.
     ''' </summary>
-    Public Sub SeparaterFileFromPath(ByVal sFilePath As String, ByRef sPath As String, ByRef sFile As String)
+    Public Sub SeparateFileFromPath(ByVal sFilePath As String, ByRef sPath As String, ByRef sFile As String)
         Dim i As Integer = sFilePath.LastIndexOf("\"c)
         If i > 0 And i < sFilePath.Length - 1 Then
             sPath = sFilePath.Substring(0, i)
