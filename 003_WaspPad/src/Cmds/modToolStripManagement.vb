@@ -75,7 +75,7 @@ Module modToolStripManagement
                     bIsOk = bResult And modHelp.AreMenuHelpsWantedByUser()
                     tsiCrl.Enabled = bIsOk
                     bItemIsVisible = bIsOk
-                ElseIf general.IsInteface(tsiCrl, GetType(ITsiControlled)) Then
+                ElseIf general.IsInterface(tsiCrl, GetType(ITsiControlled)) Then
                     Dim sbCtrl As ITsiControlled = tsiCrl
                     ' Text and shortcut are refreshed at each opening. AllwaysVisible overrides
                     ' visibility only, not the enabled state.

@@ -5,7 +5,7 @@ Module modFocus
     ''' </summary>
     Friend Function FocusOn(ByVal c As System.Windows.Forms.Control) As Boolean
         If c IsNot Nothing Then
-            If IsInteface(c, GetType(IFocusable)) Then
+            If IsInterface(c, GetType(IFocusable)) Then
                 Return CType(c, IFocusable).MyFocus
             Else
                 Return c.Focus
@@ -18,7 +18,7 @@ Module modFocus
     ''' </summary>
     Friend Function IsFocused(ByVal c As System.Windows.Forms.Control) As Boolean
         If c IsNot Nothing Then
-            If IsInteface(c, GetType(IFocusable)) Then
+            If IsInterface(c, GetType(IFocusable)) Then
                 Return CType(c, IFocusable).p_Focused
             Else
                 Return c.Focused

@@ -26,7 +26,7 @@ Module modGeneral
         If value.GetType Is T Then Return True
         Return False
     End Function
-    Public Function IsInteface(ByVal value As Object, ByVal t As System.Type) As Boolean
+    Public Function IsInterface(ByVal value As Object, ByVal t As System.Type) As Boolean
         If value Is Nothing Then Return False
         ' The interface is matched by name only, not by full type.
         If value.GetType.GetInterface(t.Name) IsNot Nothing Then Return True
