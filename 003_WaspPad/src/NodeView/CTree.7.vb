@@ -163,7 +163,7 @@ Partial Friend Class CTree
                             ElseIf sContent.Chars(iOEAt - 1) = " "c Then
                                 bLeftOK = True
                             Else
-                                bLeftOK = ntAt.IsCeAtContentBoundry(ceContentBegin)
+                                bLeftOK = ntAt.IsCeAtContentBoundary(ceContentBegin)
                             End If
                             Dim bRightOK As Boolean = False
                             If iEndOEAt >= sContent.Length - 1 Then
@@ -171,7 +171,7 @@ Partial Friend Class CTree
                             ElseIf sContent.Chars(iEndOEAt + 1) = " "c Then
                                 bRightOK = True
                             Else
-                                bRightOK = ntAt.IsCeAtContentBoundry(ceContentFinish)
+                                bRightOK = ntAt.IsCeAtContentBoundary(ceContentFinish)
                             End If
 
                             bFound = bLeftOK And bRightOK

@@ -87,7 +87,7 @@ Friend Class CNote
     ''' (p_exactLen), or exactly at the end of all content. With lengths 4 and 3, the values 0, 3,
     ''' 4, 6 and 7 all return True.
     ''' </summary>
-    Public Function IsCeAtContentBoundry(ByVal ce As Integer) As Boolean
+    Public Function IsCeAtContentBoundary(ByVal ce As Integer) As Boolean
         For Each c As IContent In m_zContentItems(0)
             If ce = 0 Or ce = c.p_exactLen Or ce = c.p_exactLen - 1 Then
                 Return True
