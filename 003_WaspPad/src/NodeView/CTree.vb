@@ -113,7 +113,7 @@ Partial Friend Class CTree
         ' The sponsor's area is invalidated before the reference is dropped so that it gets
         ' repainted away.
         If m_wSponsor IsNot Nothing Then
-            m_wSponsor.Invallidate()
+            m_wSponsor.Invalidate()
             m_wSponsor = Nothing
         End If
     End Sub
@@ -121,7 +121,7 @@ Partial Friend Class CTree
         'called from central 
         If m_wSponsor IsNot Nothing Then
             m_wSponsor.p_nFade = nFade
-            m_wSponsor.Invallidate()
+            m_wSponsor.Invalidate()
         End If
     End Sub
 

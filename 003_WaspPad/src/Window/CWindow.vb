@@ -265,7 +265,7 @@ Namespace Window
         Public Overridable Sub OnMouseUp(ByVal e As MouseEventArgs)
 
         End Sub
-        Public Sub Invallidate()
+        Public Sub Invalidate()
             ' Uses the screen area from the last Reformat, so it goes stale after a move until
             ' Reformat runs again.
             m_tree.Invalidate(m_scsArea)

@@ -26,7 +26,7 @@ Namespace Window
             ' Capture makes sure the release reaches this button even when the mouse is let go
             ' outside it.
             SetCapture(True)
-            Invallidate()
+            Invalidate()
         End Sub
         Public Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
             MyBase.OnMouseUp(e)
@@ -39,7 +39,7 @@ Namespace Window
                 OnClick()
             End If
             m_state = EState.Up
-            Invallidate()
+            Invalidate()
         End Sub
         Protected Overrides Sub Render(ByVal g As System.Drawing.Graphics)
             MyBase.Render(g)

@@ -60,7 +60,7 @@ Namespace Window
                             'Set fade level
                             p_nFade = CDbl(m_iLifeTick) / CDbl(32)
                         End If
-                        Invallidate()
+                        Invalidate()
                     End If
                 Case ESponsorStatus.Post
                     'Fade complete
