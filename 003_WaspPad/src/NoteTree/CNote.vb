@@ -541,10 +541,10 @@ Friend Class CNote
     ''' <summary>
     ''' Clears the notebook on the whole subtree, so p_bIsVallid becomes False for every note in it.
     ''' </summary>
-    Friend Sub Invallidate()
+    Friend Sub Invalidate()
         m_bookParent = Nothing
         For Each noteChild As CNote In Notes
-            noteChild.Invallidate()
+            noteChild.Invalidate()
         Next
     End Sub
     Friend Overridable Function p_bIsVallid() As Boolean
