@@ -539,7 +539,7 @@ Friend Class CNote
         Next
     End Sub
     ''' <summary>
-    ''' Clears the notebook on the whole subtree, so p_bIsVallid becomes False for every note in it.
+    ''' Clears the notebook on the whole subtree, so p_bIsValid becomes False for every note in it.
     ''' </summary>
     Friend Sub Invalidate()
         m_bookParent = Nothing
@@ -547,7 +547,7 @@ Friend Class CNote
             noteChild.Invalidate()
         Next
     End Sub
-    Friend Overridable Function p_bIsVallid() As Boolean
+    Friend Overridable Function p_bIsValid() As Boolean
         Return Me.m_bookParent IsNot Nothing
     End Function
     Public Function MakeImg() As CNoteImg
