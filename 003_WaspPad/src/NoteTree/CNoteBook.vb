@@ -248,7 +248,6 @@ Friend Class CNoteBook
         Dim bSuccess As Boolean = True
 
         Dim mstream As SubStreams.CMultiStream = Nothing
-        Dim sErr As String = ""
 
         If bSuccess = True Then
             'Copy file over to dest.
