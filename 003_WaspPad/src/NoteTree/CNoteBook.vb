@@ -252,7 +252,7 @@ Friend Class CNoteBook
         If bSuccess = True Then
             'Copy file over to dest.
             'Open dest.
-            Dim sErr2 As String = ""
+            Dim sErr As String = ""
 
             ' With no source multi-file, an existing target is deleted so a fresh file is created
             ' and the id check below is skipped.
@@ -261,7 +261,7 @@ Friend Class CNoteBook
                     Try
                         My.Computer.FileSystem.DeleteFile(sFilePath)
                     Catch ex As Exception
-                        sErr2 = ex.Message
+                        sErr = ex.Message
                     End Try
                 End If
             Else
@@ -272,27 +272,27 @@ Friend Class CNoteBook
                         My.Computer.FileSystem.CopyFile(p_sMultiFile, sFilePath, True)
 
                     Catch ex As Exception
-                        sErr2 = ex.Message
+                        sErr = ex.Message
                     End Try
                 End If
             End If
 
 
-            If sErr2 = "" Then
-                mstream = SubStreams.CMultiStream.OpenMultiStreamFile(sFilePath, IO.FileMode.OpenOrCreate, SubStreams.EFileShare.ReadWrite_NoShare, sErr2)
-                If mstream Is Nothing And sErr2 = "" Then
-                    sErr2 = "File Error."
+            If sErr = "" Then
+                mstream = SubStreams.CMultiStream.OpenMultiStreamFile(sFilePath, IO.FileMode.OpenOrCreate, SubStreams.EFileShare.ReadWrite_NoShare, sErr)
+                If mstream Is Nothing And sErr = "" Then
+                    sErr = "File Error."
                 End If
 
-                If sErr2 <> "" Then
+                If sErr <> "" Then
                     mstream = Nothing
                 End If
             End If
 
-            If sErr2 = "" Then
-                Dim s As SubStreams.CSubStream = mstream.OpenSubStream("Main", SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, sErr2)
+            If sErr = "" Then
+                Dim s As SubStreams.CSubStream = mstream.OpenSubStream("Main", SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, sErr)
 
-                If sErr2 = "" Then
+                If sErr = "" Then
                     Dim bw As New IO.BinaryWriter(s)
                     Dim w As New general.CWriter(bw, mstream, general.EImgDest.Store, Nothing, p_TempStore)
 
@@ -308,22 +308,22 @@ Friend Class CNoteBook
                             s.Seek(0, IO.SeekOrigin.Begin)
 
                             If iFileId <> m_fileId Then
-                                sErr2 = "File has been destroyed since it was loaded."
+                                sErr = "File has been destroyed since it was loaded."
                             End If
 
                         End If
 
-                        If sErr2 = "" Then
+                        If sErr = "" Then
                             WriteToBw_io(w)
 
                         End If
 
                     Catch ex2 As IO.IOException
-                        sErr2 = ex2.Message
+                        sErr = ex2.Message
                     End Try
 
                     ' Keeps only the substreams that notes still reference, plus the main stream.
-                    If sErr2 = "" Then
+                    If sErr = "" Then
                         Dim c As New Microsoft.VisualBasic.Collection
                         Me.Notes.GetListOfSubStreamIds(c)
 
@@ -332,7 +332,7 @@ Friend Class CNoteBook
                         Try
                             mstream.DeleteUnusedStreams(c)
                         Catch ex2 As IO.IOException
-                            sErr2 = ex2.Message
+                            sErr = ex2.Message
                         End Try
                     End If
                 End If
@@ -342,15 +342,15 @@ Friend Class CNoteBook
                     mstream.Close()
                     bSuccess = True
                 Catch ex As Exception
-                    sErr2 = ex.Message
+                    sErr = ex.Message
                 End Try
 
                 mstream = Nothing
             End If
 
 
-            If sErr2 <> "" Then
-                MsgBox(sErr2, MsgBoxStyle.OkOnly, "Error saving '" + sFilePath + "'")
+            If sErr <> "" Then
+                MsgBox(sErr, MsgBoxStyle.OkOnly, "Error saving '" + sFilePath + "'")
                 bSuccess = False
             Else
                 ' Later saves then write in place to this file.
