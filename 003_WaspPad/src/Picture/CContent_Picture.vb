@@ -44,10 +44,10 @@ Partial Friend Class CContent_Picture
                         If imgNew IsNot Nothing Then
 
                             m_id = w.m_msDest.GetNextAvailbaleStreamId("")
-                            Dim sub1 As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, "")
-                            If sub1 IsNot Nothing Then
-                                general.WriteImgToStream(imgNew, sub1)
-                                sub1.Close()
+                            Dim subImg As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, "")
+                            If subImg IsNot Nothing Then
+                                general.WriteImgToStream(imgNew, subImg)
+                                subImg.Close()
                             Else
                                 ' Id 0 means no picture. It is used when the sub-stream cannot be
                                 ' opened or when no destination or temp store is given.
