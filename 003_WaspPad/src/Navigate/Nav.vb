@@ -12,11 +12,10 @@ Structure Navigation
 
 #Region " New "
     Shared Function FromMouseWheelDelta(ByVal iDelta As Integer) As Navigation
-        Dim key As Integer = 12
         Dim qual As EQualifiers = MakeQualifiers(System.Windows.Forms.Control.ModifierKeys)
         ' One wheel notch is 120 delta units, so m_iMeta counts notches: -240 gives -2. CType
         ' rounds halves to even, so 60 gives 0 and 180 gives 2.
-        Return New Navigation(key, qual, CType(iDelta / 120, Integer))
+        Return New Navigation(ENavType.MouseWheel, qual, CType(iDelta / 120, Integer))
     End Function
 
     ''' <summary>
@@ -142,15 +141,15 @@ Friend Class CEventArgs_Navigate
     ''' <summary>
     ''' Leaves m_NavSource at NonSpecific.
     ''' </summary>
-    Sub New(ByVal NavType As Navigation)
-        m_Navigation = NavType
+    Sub New(ByVal Navigation As Navigation)
+        m_Navigation = Navigation
     End Sub
 #End Region
 
 #Region " access "
 
 #Region " qualifiers"
-    Public ReadOnly Property p_bShit() As Boolean
+    Public ReadOnly Property p_bShift() As Boolean
         Get
             Return Me.m_Navigation.p_bShift
         End Get
@@ -160,7 +159,7 @@ Friend Class CEventArgs_Navigate
             Return Me.m_Navigation.p_bCtrl
         End Get
     End Property
-    Public ReadOnly Property p_bAld() As Boolean
+    Public ReadOnly Property p_bAlt() As Boolean
         Get
             Return Me.m_Navigation.p_bAlt
         End Get

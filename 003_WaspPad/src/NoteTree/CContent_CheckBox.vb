@@ -29,11 +29,11 @@ Friend Class CContent_CheckBox
         change.m_zOldContent = ntCont.CopyContent()
         m_bState = Not m_bState
         change.m_zNewContent = ntCont.CopyContent()
-        Dim SelectionBefore As CSelectionRecord_None = Nothing
+        Dim SelectionAfter As CSelectionRecord_None = Nothing
         Dim zsr As ISelectionRecord = ma.m_treeEdit.MakeSelRecFromCurrentSelection()
-        SelectionBefore = New CSelectionRecord_None()
+        SelectionAfter = New CSelectionRecord_None()
         ma.m_treeEdit.ClearSelectionAndCaret()
-        rec = New CRecord_Complex(ma.m_treeEdit, ma.m_treeEdit, "", change, Nothing, Nothing, Nothing, zsr, SelectionBefore)
+        rec = New CRecord_Complex(ma.m_treeEdit, ma.m_treeEdit, "", change, Nothing, Nothing, Nothing, zsr, SelectionAfter)
         ma.m_treeEdit.m_RecordCenter.AddAction(rec)
         ma.m_treeEdit.InvalidateNoteContents(ntCont)
         Return True
@@ -52,9 +52,9 @@ Friend Class CContent_CheckBox
     End Function
 
     Function Copy(Optional ceFrom As Integer = 0, Optional ceTo As Integer = -1) As IContent Implements IContent.Copy
-        Dim zCopy1 As New CContent_CheckBox
-        zCopy1.m_bState = m_bState
-        Return zCopy1
+        Dim zCopy As New CContent_CheckBox
+        zCopy.m_bState = m_bState
+        Return zCopy
     End Function
 
     Function GetObject(ObjectIndex As Integer) As Object Implements IContent.GetObject

@@ -67,9 +67,9 @@ Friend Class CContent_Text
     End Function
 
     Friend Overridable Function Copy(Optional ceFrom As Integer = 0, Optional ceTo As Integer = -1) As IContent Implements IContent.Copy
-        Dim zCopy1 As New CContent_Text
-        zCopy1.m_sText = CopyText(ceFrom, ceTo)
-        Return zCopy1
+        Dim zCopy As New CContent_Text
+        zCopy.m_sText = CopyText(ceFrom, ceTo)
+        Return zCopy
     End Function
 
     Function GetObject(ObjectIndex As Integer) As Object Implements IContent.GetObject
@@ -188,14 +188,14 @@ Friend Class CContent_Text
 
     Public Shared Sub MyDrawText(g As Graphics, ptAt As Point, sText As String, colorText As Color, f As Font, RenderDest As ERenderDest)
         If RenderDest = ERenderDest.Printer Then
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+            g.TextRenderingHint = k_TextRenderingHint
             g.TextContrast = 12
             Dim sf As StringFormat = StringFormat.GenericTypographic
             Using br As New SolidBrush(colorText)
                 g.DrawString(sText, f, br, ptAt.X, ptAt.Y, sf)
             End Using
         Else
-            TextRenderer.DrawText(g, sText, f, ptAt, colorText, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)
+            TextRenderer.DrawText(g, sText, f, ptAt, colorText, k_TextFormattingFlags)
         End If
     End Sub
 
@@ -207,7 +207,7 @@ Friend Class CContent_Text
             End If
             Dim sf As StringFormat = StringFormat.GenericTypographic
             sf.FormatFlags = sf.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
-            g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
+            g.TextRenderingHint = k_TextRenderingHint
             Dim ranges(0) As CharacterRange
             ranges(0).First = iFirst
             ranges(0).Length = iLen
@@ -217,7 +217,7 @@ Friend Class CContent_Text
             End Using
         Else
             sText = sText.Substring(iFirst, iLen)
-            Return TextRenderer.MeasureText(g, sText, f, Size.Empty, TextFormatFlags.NoPadding Or TextFormatFlags.PreserveGraphicsClipping Or TextFormatFlags.PreserveGraphicsTranslateTransform Or TextFormatFlags.SingleLine)
+            Return TextRenderer.MeasureText(g, sText, f, Size.Empty, k_TextFormattingFlags)
         End If
     End Function
 
@@ -255,7 +255,7 @@ Friend Class CContent_Text
                 Dim bFirstOnLine As Boolean
                 Dim iBlockFirst As Integer
                 Dim iBlockLen As Integer
-                Dim zft As ECharType
+                Dim zCharType As ECharType
                 Dim zNextCharType As ECharType
 
                 Dim iGroupFirst As Integer = 0
@@ -276,20 +276,20 @@ Friend Class CContent_Text
                     iBlockFirst = iFirst
                     bFirstIteration = True
                     While Not bFirstOnLine And iFirst < iLen
-                        zft = GetCharType(s.Chars(iFirst))
-                        If zft = ECharType.Ret Then
+                        zCharType = GetCharType(s.Chars(iFirst))
+                        If zCharType = ECharType.Ret Then
                             iBlockLen = iFirst - iBlockFirst
                             iFirst += 1
                             bFirstOnLine = True
                             aba.m_NextBlockIsFirstOnLine = EFirstOnLine.Yes
                         Else
-                            zNextCharType = zft
+                            zNextCharType = zCharType
                             iGroupFirst = iFirst
                             iGroupLen = 0
-                            While iFirst < iLen And zNextCharType = zft
+                            While iFirst < iLen And zNextCharType = zCharType
                                 iGroupLen += 1
                                 zNextCharType = GetCharType(s.Chars(iFirst))
-                                If zNextCharType = zft Then iFirst += 1
+                                If zNextCharType = zCharType Then iFirst += 1
                             End While
                             iBlockLen = iFirst - iBlockFirst
                         End If
@@ -297,17 +297,17 @@ Friend Class CContent_Text
                         If Not bFirstOnLine Then
                             siz = MyMeasureText(ri.m_g, fontDef, s, iBlockFirst, iBlockLen, ri.m_RenderDest)
                             'if the first item is too big, need to break the word anyway right now
-                            If siz.Width > scdLeftToFill And iBlockLen <> 1 And zft <> ECharType.Space Then
-                                If zft = ECharType.Space Then
+                            If siz.Width > scdLeftToFill And iBlockLen <> 1 And zCharType <> ECharType.Space Then
+                                If zCharType = ECharType.Space Then
                                     iFirst = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
                                 ElseIf Not bFirstIteration Or scdLeftToFill <> aba.m_scWidth Then
                                     iFirst = iGroupFirst
                                 Else
-                                    Dim iTmp As Integer = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
-                                    If iTmp <> iGroupFirst Then
-                                        iFirst = iTmp
+                                    Dim iSplit As Integer = SplitAt(ri.m_g, scdLeftToFill, s, iBlockFirst, iGroupFirst, iGroupLen, fontDef, scBlockWidth, ri.m_RenderDest)
+                                    If iSplit <> iGroupFirst Then
+                                        iFirst = iSplit
                                     Else
-                                        iFirst = iTmp + 1
+                                        iFirst = iSplit + 1
                                     End If
                                 End If
 
@@ -320,7 +320,7 @@ Friend Class CContent_Text
                             End If
                         End If
 
-                        If zft = ECharType.Space Then bFirstIteration = False
+                        If zCharType = ECharType.Space Then bFirstIteration = False
                     End While
 
                     zbCreated = New CBlock_Text(Me, iBlockFirstAbs + iBlockFirst, iBlockLen, scBlockWidth, nftob, zfont)

@@ -106,7 +106,7 @@ Friend Class CRackOfNotes
     ''' Layout is an Int32 count, then for each column a 12601 tag and an Int32 width.
     ''' ReadInternalsFromBr reads back the same layout.
     ''' </summary>
-    Public Sub WriteIternalsToBw(ByVal w As general.CWriter)
+    Public Sub WriteInternalsToBw(ByVal w As general.CWriter)
         If m_zColDescs Is Nothing Then
             w.m_bw.Write(0)
         Else
@@ -143,7 +143,7 @@ Friend Class CRackOfNotes
     ''' <summary>
     ''' The collection is kept by reference, so later changes the caller makes to it show up here.
     ''' </summary>
-    Public Sub SetColmnDescs(ByVal zCDs As ObjectModel.Collection(Of CColumnDesc))
+    Public Sub SetColumnDescs(ByVal zCDs As ObjectModel.Collection(Of CColumnDesc))
         m_zColDescs = zCDs
     End Sub
 
@@ -216,7 +216,7 @@ Friend Class CRackOfNotes
     ''' <summary>
     ''' Walks up through every ancestor, so the cost grows with depth.
     ''' </summary>
-    Public Function GetIndendentSlowly() As Integer
+    Public Function GetIndentSlowly() As Integer
         Return m_Parent.GetIndentSlowly + 1
     End Function
     ''' <summary>
@@ -242,7 +242,7 @@ Friend Class CRackOfNotes
     ''' Post after nBot. dtm is ByRef, so a state change made inside a recursive call carries back
     ''' to the caller's loop.
     ''' </summary>
-    Friend Sub CreatDelSel(ByRef dtm As EDelTraverseMode, ByVal nTop As CNote, ByVal nBot As CNote, ByVal zMovers As ObjectModel.Collection(Of NodeView.CMover), ByVal zDeletions As ObjectModel.Collection(Of NodeView.CDeletion), ByVal Base As eBase, ByRef indexDescendantOfTopInsertion As Integer, ByVal bParentDeleted As Boolean)
+    Friend Sub CreateDelSel(ByRef dtm As EDelTraverseMode, ByVal nTop As CNote, ByVal nBot As CNote, ByVal zMovers As ObjectModel.Collection(Of NodeView.CMover), ByVal zDeletions As ObjectModel.Collection(Of NodeView.CDeletion), ByVal Base As eBase, ByRef indexDescendantOfTopInsertion As Integer, ByVal bParentDeleted As Boolean)
         Dim iSrcParentIndent As Integer = -1
         Dim i1forBots As Integer = 0
 
@@ -255,11 +255,11 @@ Friend Class CRackOfNotes
                         dtm = EDelTraverseMode.During
                         If nBot IsNot nTop Then
                             'the WaspPad bot has a child, if the bot has a child then the bot can't be SubOfBottom
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
                         End If
                     Else
                         If nTop.IsDescendantOf(n) Then
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, zDeletions, eBase.Normal, indexDescendantOfTopInsertion, False)
                         End If
                     End If
                 Case EDelTraverseMode.During
@@ -269,14 +269,14 @@ Friend Class CRackOfNotes
                         End If
                         dtm = EDelTraverseMode.Post
                         'call recursivly with SDT_passed = SDT_SubOfBottom
-                        n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.SubOfBottom, indexDescendantOfTopInsertion, True)
+                        n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.SubOfBottom, indexDescendantOfTopInsertion, True)
                     Else
                         If zDeletions IsNot Nothing Then
                             'If type = Copy then zDeletions is Nothing
                             zDeletions.Add(New NodeView.CDeletion(n, NodeView.EDeletionType.Delete))
                         End If
                         If nBot.IsDescendantOf(n) Then
-                            n.Notes.CreatDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.Normal, indexDescendantOfTopInsertion, True)
+                            n.Notes.CreateDelSel(dtm, nTop, nBot, zMovers, Nothing, eBase.Normal, indexDescendantOfTopInsertion, True)
                         End If
                     End If
                 Case EDelTraverseMode.Post
@@ -288,7 +288,7 @@ Friend Class CRackOfNotes
                     Dim iDestIndent As Integer = nTop.GetIndentSlowly
                     ' -1 marks "not yet computed", so the indent walk up the tree runs once per
                     ' call.
-                    If iSrcParentIndent = -1 Then iSrcParentIndent = GetIndendentSlowly()
+                    If iSrcParentIndent = -1 Then iSrcParentIndent = GetIndentSlowly()
                     iDiffIndent = iSrcParentIndent - iDestIndent
                     ' A source level at least one deeper than nTop moves its notes under nTop.
                     ' indexDescendantOfTopInsertion is ByRef and shared across the whole walk, so

@@ -87,7 +87,7 @@ Friend Class CNote
     ''' (p_exactLen), or exactly at the end of all content. With lengths 4 and 3, the values 0, 3,
     ''' 4, 6 and 7 all return True.
     ''' </summary>
-    Public Function IsCeAtContentBoundry(ByVal ce As Integer) As Boolean
+    Public Function IsCeAtContentBoundary(ByVal ce As Integer) As Boolean
         For Each c As IContent In m_zContentItems(0)
             If ce = 0 Or ce = c.p_exactLen Or ce = c.p_exactLen - 1 Then
                 Return True
@@ -539,21 +539,21 @@ Friend Class CNote
         Next
     End Sub
     ''' <summary>
-    ''' Clears the notebook on the whole subtree, so p_bIsVallid becomes False for every note in it.
+    ''' Clears the notebook on the whole subtree, so p_bIsValid becomes False for every note in it.
     ''' </summary>
-    Friend Sub Invallidate()
+    Friend Sub Invalidate()
         m_bookParent = Nothing
         For Each noteChild As CNote In Notes
-            noteChild.Invallidate()
+            noteChild.Invalidate()
         Next
     End Sub
-    Friend Overridable Function p_bIsVallid() As Boolean
+    Friend Overridable Function p_bIsValid() As Boolean
         Return Me.m_bookParent IsNot Nothing
     End Function
     Public Function MakeImg() As CNoteImg
         Return New CNoteImg(Me)
     End Function
-    Public Function MakeImgesOfSublist() As CNoteListImg
+    Public Function MakeImagesOfSublist() As CNoteListImg
         Dim nli As New CNoteListImg
         For Each note As CNote In Notes
             nli.m_zSubNotes.Add(note.MakeImg())
@@ -772,7 +772,7 @@ Friend Class CNote
         For Each note As CNote In notes
             note.WriteToBw_io(w)
         Next
-        notes.WriteIternalsToBw(w)
+        notes.WriteInternalsToBw(w)
     End Sub
     ''' <summary>
     ''' Note format 6: key, expanded flag, then for each column-0 item a True flag, an Int32 type
@@ -822,23 +822,23 @@ Friend Class CNote
         Dim iVersion As Integer = r.m_br.ReadInt32()
         If iVersion = 1 Then
             Select Case r.m_br.ReadInt32()
-                Case 0
+                Case EContentType.Text
                     Dim cText As New CContent_Text
                     cText.ReadFromBr(r)
                     Return cText
-                Case 2
+                Case EContentType.Check
                     Dim cCheck As New CContent_CheckBox
                     cCheck.ReadFromBr(r)
                     Return cCheck
-                Case 3
+                Case EContentType.URL
                     Dim cUrl As New CContent_URL
                     cUrl.ReadFromBr(r)
                     Return cUrl
-                Case 4
+                Case EContentType.Picture
                     Dim cPicture As New CContent_Picture
                     cPicture.ReadFromBr(r)
                     Return cPicture
-                Case 5
+                Case EContentType.Clip
                     Dim cClip As New CContent_Clip
                     cClip.ReadFromBr(r)
                     Return cClip
@@ -924,7 +924,7 @@ Friend Class CNote
         WriteToBw_io(w)
         abData = ms.GetBuffer()
         info.AddValue("binary", abData)
-        CType(w.m_msSource, SubStreams.CMultiStream).Close()
+        w.m_msSource.Close()
     End Sub
     Public Sub Event_SubNotesCleared() Implements IRNotesParent.Event_SubNotesCleared
     End Sub

@@ -44,10 +44,10 @@ Partial Friend Class CContent_Picture
                         If imgNew IsNot Nothing Then
 
                             m_id = w.m_msDest.GetNextAvailableStreamId("")
-                            Dim sub1 As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, CType(0, SubStreams.CMultiStream.ECreateIfDoesNotExist), "")
-                            If sub1 IsNot Nothing Then
-                                general.WriteImgToStream(imgNew, sub1)
-                                sub1.Close()
+                            Dim subImg As SubStreams.CSubStream = w.m_msDest.OpenSubStream(m_id.ToString, SubStreams.CMultiStream.ECreateIfDoesNotExist.Yes, "")
+                            If subImg IsNot Nothing Then
+                                general.WriteImgToStream(imgNew, subImg)
+                                subImg.Close()
                             Else
                                 ' Id 0 means no picture. It is used when the sub-stream cannot be
                                 ' opened or when no destination or temp store is given.
@@ -132,8 +132,7 @@ Partial Friend Class CContent_Picture
     ''' The range is ignored. The copy shares the same id, so both refer to the same stored image.
     ''' </summary>
     Public Function Copy(Optional ByVal ceFrom As Integer = 0, Optional ByVal ceTo As Integer = -1) As NoteTree.IContent Implements NoteTree.IContent.Copy
-        Dim pic As New CContent_Picture(m_size, m_id)
-        Return pic
+        Return New CContent_Picture(m_size, m_id)
     End Function
 
     Public Function GetObject(ByVal ObjectIndex As Integer) As Object Implements NoteTree.IContent.GetObject
