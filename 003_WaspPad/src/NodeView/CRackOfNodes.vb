@@ -465,7 +465,7 @@ Namespace NodeView
                 ' Out-of-range indexes return Nothing instead of throwing. EnsureEndPoint and
                 ' GetNodeFromDataPt depend on this.
                 If index < m_ArrayList.Count And index >= 0 Then
-                    Return DirectCast(m_ArrayList.Item(index), CNode)
+                    Return m_ArrayList.Item(index)
                 Else
                     Return Nothing
                 End If

@@ -31,7 +31,7 @@ Friend Class CRecord_InsertChar
     Public Sub Redo(ByVal UpdateAndSel As ERecActions) _
                 Implements IRecord.Redo
 
-        Dim content As CNote = CType(m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt), CNote)
+        Dim content As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
 
         If content IsNot Nothing Then
             ' Undo deletes at this same index, so it relies on the note being unchanged since the
@@ -52,7 +52,7 @@ Friend Class CRecord_InsertChar
     End Sub 'Redo
     Public Sub Undo(ByVal UpdateAndSel As ERecActions) Implements IRecord.Undo
 
-        Dim content As CNote = CType(m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt), CNote)
+        Dim content As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
         If content IsNot Nothing Then
 
             content.DeleteObject(m_ceInsertAt)

@@ -518,7 +518,7 @@ Friend Class CSelection
 
         Select Case m_selectionType
             Case ESelectionType.Content
-                nSibOn = CType(m_epTop.GetNodeAt(tree), CNode)
+                nSibOn = m_epTop.GetNodeAt(tree)
 
                 'Create a noteGroup for the partial selection content in the sub feilds.
                 '  bu even if there is no sub cells, the selection memeber in the noteGroup
@@ -1027,8 +1027,8 @@ Friend Class CSelectionTraverse
                 ' The selection starts at or above this content and runs past the node, so the
                 ' children are wholly inside.
                 stSub = New CSelectionTraverse( _
-                                    CType(Nothing, CEndPoint), _
-                                    CType(Nothing, CEndPoint) _
+                                    Nothing, _
+                                    Nothing _
                                 )
             End If
         ElseIf (m_nrSelectParent Is nodeAt.p_nodesParent) _
