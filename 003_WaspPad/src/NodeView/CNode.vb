@@ -1721,7 +1721,7 @@ Friend Class CNode
         ' At scale 18 with a relative step of 5, they get 20.
         Dim scdTopChild As Integer = scdTop
         'lets assume child is one step bigger as per conventions
-        riChild.m_iNetScale = Math.Max(Math.Min(riChild.m_iNetScale + Nodes.p_iRelScale, 20), -10)
+        riChild.m_iNetScale = Math.Max(Math.Min(riChild.m_iNetScale + Nodes.p_iRelScale, k_iScaleMax), k_iScaleMin)
 
 
         ' The child indent in data units comes from the tree for level iIndent + 1.

@@ -269,7 +269,7 @@ Namespace NodeView
         Public Function Render(ByVal ri As CRenderInfo) As Global.WaspPad.NodeView.ERowListRenderResult
             Dim lr As ERowListRenderResult = ERowListRenderResult.OK
             ' Scale
-            ri.m_iNetScale = Math.Max(Math.Min((ri.m_iNetScale + Me.p_iRelScale), 20), -10)
+            ri.m_iNetScale = Math.Max(Math.Min((ri.m_iNetScale + Me.p_iRelScale), k_iScaleMax), k_iScaleMin)
             Render = ERowListRenderResult.OK
             For Each Node As CNode In m_ArrayList
                 lr = Node.Render(ri)
@@ -293,7 +293,7 @@ Namespace NodeView
         ''' </summary>
         Public ReadOnly Property p_iNetRelScale() As Integer
             Get
-                Return Math.Max(Math.Min((m_Parent.p_iNetRelScale + Me.p_iRelScale), 20), -10)
+                Return Math.Max(Math.Min((m_Parent.p_iNetRelScale + Me.p_iRelScale), k_iScaleMax), k_iScaleMin)
             End Get
         End Property
         Public Function RptToDpt(ByVal rPt As PointF) As Point
