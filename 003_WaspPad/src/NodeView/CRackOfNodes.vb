@@ -29,11 +29,11 @@ Namespace NodeView
             If notes.Count <> Count Then Stop : Return
             Dim noteEnum As Collections.IEnumerator = notes.GetEnumerator()
             ' Iterate
-            Dim IE As IEnumerator = Me.GetEnumerator()
+            Dim nodeEnum As IEnumerator = Me.GetEnumerator()
             Dim nodeThis As CNode
             Dim noteThis As Global.WaspPad.NoteTree.CNote
-            While IE.MoveNext()
-                nodeThis = DirectCast(IE.Current(), CNode)
+            While nodeEnum.MoveNext()
+                nodeThis = DirectCast(nodeEnum.Current(), CNode)
                 noteEnum.MoveNext()
                 noteThis = DirectCast(noteEnum.Current(), Global.WaspPad.NoteTree.CNote)
                 nodeThis.CheckIntegrity(noteThis)
