@@ -207,17 +207,17 @@ Namespace NodeView
                     End If
                     iIndex += 1
                 Next ' note 
-                Dim zepfoNodesTooMany As Collections.ObjectModel.Collection(Of CNode) = New Collections.ObjectModel.Collection(Of CNode)()
+                Dim znodesTooMany As Collections.ObjectModel.Collection(Of CNode) = New Collections.ObjectModel.Collection(Of CNode)()
                 ' After the loop every note's node sits at the front, so equal counts mean there
                 ' are no extras. Extras are collected first because Remove edits m_ArrayList,
                 ' which cannot change while it is being enumerated.
                 If m_Parent.p_zNotes.Count <> m_ArrayList.Count Then
                     For Each node As CNode In m_ArrayList
-                        If Not m_Parent.p_zNotes.ContainsKey(node.p_sKey) Then zepfoNodesTooMany.Add(node)
+                        If Not m_Parent.p_zNotes.ContainsKey(node.p_sKey) Then znodesTooMany.Add(node)
                     Next
                 End If
                 ' Going through Remove tears each node down and raises the removal events.
-                For Each node As CNode In zepfoNodesTooMany
+                For Each node As CNode In znodesTooMany
                     Me.Remove(node)
                 Next 'next 
             Else
