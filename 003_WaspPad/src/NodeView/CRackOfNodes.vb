@@ -510,10 +510,10 @@ Namespace NodeView
                 ' The old list is kept so each of its nodes can be invalidated after both
                 ' collections are empty. The parent is told only when something was actually
                 ' removed.
-                Dim AL_A As Generic.List(Of CNode) = m_ArrayList
+                Dim listOld As Generic.List(Of CNode) = m_ArrayList
                 m_Hashtable.Clear()
                 m_ArrayList = New Generic.List(Of CNode)
-                For Each node As CNode In AL_A
+                For Each node As CNode In listOld
                     node.p_bIsVallid = False
                 Next 'next 
                 m_Parent.Event_SubNodesCleared()
