@@ -302,9 +302,9 @@ Namespace NodeView
         Public Function DtoR(ByVal d As Integer) As Double
             Return modScale.DtoR(d, Me.p_iNetRelScale)
         End Function
-        Public Function GetScsRect(ByVal ptDataOffest As Point) As Rectangle
+        Public Function GetScsRect(ByVal ptDataOffset As Point) As Rectangle
             Dim rectShifted As Rectangle = New Rectangle(m_scdRect.Location, m_scdRect.Size)
-            rectShifted.Offset(ptDataOffest)
+            rectShifted.Offset(ptDataOffset)
             Return rectShifted
         End Function
         Public ReadOnly Property p_dRect() As Rectangle
