@@ -332,9 +332,9 @@ Friend Class CNode
   ''' The bottom comes back through the ByRef argument of GetScdLineTop.
   ''' </summary>
   Friend Function GetScdLineBot(ByVal iLine As Integer) As Integer
-    Dim ri As Integer = 0
-    GetScdLineTop(iLine, ri)
-    Return ri
+    Dim scdLineBot As Integer = 0
+    GetScdLineTop(iLine, scdLineBot)
+    Return scdLineBot
   End Function
 
   ''' <summary>
