@@ -877,10 +877,10 @@ Friend Class CNode
   '/////////////////////// navigation
   Public Function GetLineFromBe(ByVal be As Integer) As Integer
     Dim iLine As Integer
-    Dim a As Integer = 0
-    Dim b As Integer = 0
-    Dim c As Integer = 0
-    Me.AnalysePositionFromBe(be, iLine, a, b, c)
+    Dim beOffset As Integer = 0
+    Dim beFirst As Integer = 0
+    Dim beLast As Integer = 0
+    Me.AnalysePositionFromBe(be, iLine, beOffset, beFirst, beLast)
 
     Return iLine
   End Function
