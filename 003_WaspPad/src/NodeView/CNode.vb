@@ -2296,14 +2296,14 @@ Friend Class CNode
         Dim bFirstRow As Boolean
         Dim scdBlockTop As Double
 
-        Dim CFaceRenderInfo As New CFaceRenderInfo
-        CFaceRenderInfo.m_graphics = ri.m_graphics
-        CFaceRenderInfo.m_iNetScale = ri.m_iNetScale
-        CFaceRenderInfo.m_BackgroundStatus = bNewState
-        CFaceRenderInfo.m_RenderDest = ri.m_RenderDest
+        Dim friFace As New CFaceRenderInfo
+        friFace.m_graphics = ri.m_graphics
+        friFace.m_iNetScale = ri.m_iNetScale
+        friFace.m_BackgroundStatus = bNewState
+        friFace.m_RenderDest = ri.m_RenderDest
 
-        CFaceRenderInfo.m_tree = Me.m_treeParent
-        CFaceRenderInfo.m_nodeRendering = Me
+        friFace.m_tree = Me.m_treeParent
+        friFace.m_nodeRendering = Me
 
         Dim ptBlock As Point
         Dim scLineHeight, ixForBlock As Integer
@@ -2316,8 +2316,8 @@ Friend Class CNode
         If HeaderSelectionType = EHeaderSelectionType.WholeContent Then
           ' The sentinels sit 100000 inside the Integer range. This leaves room to subtract block
           ' lengths below without overflowing, as long as the face is shorter than that.
-          CFaceRenderInfo.beSelectRelStart = Int32.MinValue + 100000
-          CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+          friFace.beSelectRelStart = Int32.MinValue + 100000
+          friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
         ElseIf ContentSelectionPartA IsNot Nothing Then
 
@@ -2326,19 +2326,19 @@ Friend Class CNode
           Select Case ContentSelectionPart
 
             Case ESelectionPart.ContentAll
-              CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+              friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
             Case ESelectionPart.ContentStart
-              CFaceRenderInfo.beSelectRelStart = ContentSelectionPartA.m_exactTop
-              CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+              friFace.beSelectRelStart = ContentSelectionPartA.m_exactTop
+              friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
             Case ESelectionPart.ContentEnd
-              CFaceRenderInfo.beSelectRelStart = Int32.MinValue + 100000
-              CFaceRenderInfo.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
+              friFace.beSelectRelStart = Int32.MinValue + 100000
+              friFace.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
 
             Case ESelectionPart.ContentBoth
-              CFaceRenderInfo.beSelectRelStart = ContentSelectionPartA.m_exactTop
-              CFaceRenderInfo.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
+              friFace.beSelectRelStart = ContentSelectionPartA.m_exactTop
+              friFace.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
 
           End Select
         End If
@@ -2349,7 +2349,7 @@ Friend Class CNode
         ptBlock = RectFaceScs.Location
         bFirstRow = True
         scdBlockTop = ptBlock.Y
-        scLineHeight = modScale.GetFont(CFaceRenderInfo.m_iNetScale).m_scFontHeight
+        scLineHeight = modScale.GetFont(friFace.m_iNetScale).m_scFontHeight
         ixForBlock = 0
 
         '//draw flags
@@ -2361,14 +2361,14 @@ Friend Class CNode
           bFirstRow = False
           '////// is it1st on line
           If b.p_bIsFirstOnLine Then
-            If CFaceRenderInfo.beSelectRelStart < 0 _
-            AndAlso CFaceRenderInfo.beSelectRelEnd >= 0 Then
-              CFaceRenderInfo.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock.X - ixRowSelectBarOffset, ptBlock.Y, ixRowSelectBarOffset, scLineHeight))
+            If friFace.beSelectRelStart < 0 _
+            AndAlso friFace.beSelectRelEnd >= 0 Then
+              friFace.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock.X - ixRowSelectBarOffset, ptBlock.Y, ixRowSelectBarOffset, scLineHeight))
               ixForBlock = ptBlock.X
             End If
           End If
 
-          b.Render(CFaceRenderInfo, RectFaceScs, ptBlock)
+          b.Render(friFace, RectFaceScs, ptBlock)
 
           If b.p_bIsLastOnLine Then
             ptBlock.X = RectFaceScs.Location.X
@@ -2376,15 +2376,15 @@ Friend Class CNode
             ptBlock.Y = scdBlockTop
             If ixForBlock <> ptBlock.X Then
               If _
-                CFaceRenderInfo.beSelectRelStart <= b.p_exactLen _
-                AndAlso CFaceRenderInfo.beSelectRelEnd > b.p_exactLen _
+                friFace.beSelectRelStart <= b.p_exactLen _
+                AndAlso friFace.beSelectRelEnd > b.p_exactLen _
                  Then
-                CFaceRenderInfo.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock, New Size(ixRowSelectBarOffset, scLineHeight)))
+                friFace.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock, New Size(ixRowSelectBarOffset, scLineHeight)))
               End If
             End If
           End If
-          CFaceRenderInfo.beSelectRelStart -= b.p_exactLen
-          CFaceRenderInfo.beSelectRelEnd -= b.p_exactLen
+          friFace.beSelectRelStart -= b.p_exactLen
+          friFace.beSelectRelEnd -= b.p_exactLen
         Next
 
       End If
