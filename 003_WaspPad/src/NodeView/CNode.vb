@@ -2145,7 +2145,7 @@ Friend Class CNode
 
     If ri.m_scsClip.IntersectsWith(rectWholeNode) Then
       '///// visible info
-      Dim bNewState As EBackgroundStatus
+      Dim BackgroundStatus As EBackgroundStatus
       Dim bIsExpanded, bContentVisible As Boolean
       Dim brushBack, brushHandleFace, brushLabel As Brush
       Dim rectExpander As Rectangle
@@ -2199,7 +2199,7 @@ Friend Class CNode
       '////// set up states based on content selected and not show expanded mode
       bIsExpanded = Me.IsExpanded
       scFontHeight = Me.m_scFontHeight
-      bNewState = ri.m_BackgroundStatus
+      BackgroundStatus = ri.m_BackgroundStatus
 
       '////// set up draw colors for face and line
       iSelectState = ESelectedState.None
@@ -2207,9 +2207,9 @@ Friend Class CNode
       ' and its children. It shows as Selected only while the tree has focus and does not hide the
       ' selection.
       If (HeaderSelectionType = EHeaderSelectionType.WholeNode _
-      Or bNewState <> EBackgroundStatus.Empty _
+      Or BackgroundStatus <> EBackgroundStatus.Empty _
       ) Then
-        bNewState = EBackgroundStatus.Highlighted
+        BackgroundStatus = EBackgroundStatus.Highlighted
         riChild.m_BackgroundStatus = EBackgroundStatus.Filled
         If m_treeParent.Focused And Not (m_treeParent.HideSelection) Then
           iSelectState = ESelectedState.Selected
@@ -2263,7 +2263,7 @@ Friend Class CNode
         ' The box is one pixel smaller than the expander, because DrawRectangle draws one pixel
         ' past its width and height.
         Dim rectBox As New Rectangle(rectExpander.X, rectExpander.Y, rectExpander.Width - 1, rectExpander.Height - 1)
-        If bNewState = EBackgroundStatus.Empty Then
+        If BackgroundStatus = EBackgroundStatus.Empty Then
           Dim brushExpander As New LinearGradientBrush(rectBox, Color.White, Color.LightBlue, LinearGradientMode.BackwardDiagonal)
           gIn.FillRectangle(brushExpander, rectBox)
           brushExpander.Dispose()
@@ -2299,7 +2299,7 @@ Friend Class CNode
         Dim friFace As New CFaceRenderInfo
         friFace.m_graphics = ri.m_graphics
         friFace.m_iNetScale = ri.m_iNetScale
-        friFace.m_BackgroundStatus = bNewState
+        friFace.m_BackgroundStatus = BackgroundStatus
         friFace.m_RenderDest = ri.m_RenderDest
 
         friFace.m_tree = Me.m_treeParent
