@@ -2492,14 +2492,14 @@ Friend Class CNode
     scdBlock.X = rectFace.Location.X
     scdBlock.Y = rectFace.Location.Y
     Dim dBlockTop As Double = rectFace.Location.Y
-    Dim b_bScdInLine As Boolean = False
+    Dim bScdInLine As Boolean = False
 
 
     For Each b In Me(0)
       If b.p_bIsFirstOnLine Then
         If Not bFirstBlockInNode Then
-          If b_bScdInLine Then
-            b_bScdInLine = False
+          If bScdInLine Then
+            bScdInLine = False
             Exit For
           Else
             scdBlock.X = rectFace.Location.X
@@ -2519,11 +2519,11 @@ Friend Class CNode
       '                                                   that is on the same line as us
       '     3 we are in the left block but not in the right line
       If b.p_bIsFirstOnLine Then
-        b_bScdInLine = scdPt.Y >= scdBlock.Y And scdPt.Y <= scdBlock.Y + iBlockHeight
+        bScdInLine = scdPt.Y >= scdBlock.Y And scdPt.Y <= scdBlock.Y + iBlockHeight
       End If
-      If b_bScdInLine Then
+      If bScdInLine Then
         If b.p_bIsFirstOnLine And scdPt.X <= rectFace.Location.X Then
-          b_bScdInLine = False
+          bScdInLine = False
           Exit For
         End If
         scdBlock.Width = b.p_scWidth
@@ -2533,7 +2533,7 @@ Friend Class CNode
           ActualBlockHit = EActualBlockHit.Yes
           be += b.GetBeFromScOffset(m_treeParent.m_graphicsAdhoc, _
                                             scdPt.X - scdBlock.X, m_treeParent.m_RenderDest)
-          b_bScdInLine = False
+          bScdInLine = False
           Exit For
         Else
           'Case 2
