@@ -31,12 +31,12 @@ Friend Class CRecord_InsertChar
     Public Sub Redo(ByVal UpdateAndSel As ERecActions) _
                 Implements IRecord.Redo
 
-        Dim content As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
+        Dim note As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
 
-        If content IsNot Nothing Then
+        If note IsNot Nothing Then
             ' Undo deletes at this same index, so it relies on the note being unchanged since the
             ' insert.
-            content.InsertObject(m_charInsert, m_ceInsertAt)
+            note.InsertObject(m_charInsert, m_ceInsertAt)
             If (UpdateAndSel And ERecActions.Update) Then
                 Me.UpdateDisplay()
             End If
@@ -52,10 +52,10 @@ Friend Class CRecord_InsertChar
     End Sub 'Redo
     Public Sub Undo(ByVal UpdateAndSel As ERecActions) Implements IRecord.Undo
 
-        Dim content As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
-        If content IsNot Nothing Then
+        Dim note As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
+        If note IsNot Nothing Then
 
-            content.DeleteObject(m_ceInsertAt)
+            note.DeleteObject(m_ceInsertAt)
             If (UpdateAndSel And ERecActions.UpdateAndSelect) Then
                 ' Either flag enters here, and each is tested on its own below, so Select alone
                 ' moves the caret as in Redo.
