@@ -107,8 +107,8 @@ Friend Class CRecord_InsertChar
 
             ' For example, an insert at 5 gives 6 after redo and 5 after undo, before CeToBe is
             ' applied.
-            Dim ceAt As Integer = node.CeToBe(Me.m_ceInsertAt + iDeltaLocation)
-            m_treeEdit.SetCharacterEntryLocation(New CAt(node, ceAt), _
+            Dim beAt As Integer = node.CeToBe(Me.m_ceInsertAt + iDeltaLocation)
+            m_treeEdit.SetCharacterEntryLocation(New CAt(node, beAt), _
                                                    CTree.ESetPermanentX.Yes)
         End If
     End Sub
