@@ -176,10 +176,10 @@ Friend Class CRecord_Complex
             ' 1 reinsert at 1, then at 4, so the earlier insert is already counted when the later
             ' one lands. The order of equal indexes is unspecified.
             Array.Sort(aMovers)
-            Dim i As CMover
+            Dim moveSorted As CMover
 
-            For Each i In aMovers
-                i.Undo(Me.m_NoteSource, Me.m_treeEdit.m_NoteSource)
+            For Each moveSorted In aMovers
+                moveSorted.Undo(Me.m_NoteSource, Me.m_treeEdit.m_NoteSource)
             Next
         End If
 
