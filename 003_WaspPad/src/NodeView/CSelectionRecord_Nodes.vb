@@ -25,28 +25,28 @@ Friend Class CSelectionRecord_Nodes
         Me.m_zNodeSelectiongBits.Add(New CNodeSelectiongBit(indexSolo, indexSolo))
     End Sub 'New
     Public Sub New(ByVal keyParent As String, _
-                  ByVal zs As Collection(Of CNodeSelectiongBit))
+                  ByVal znsb As Collection(Of CNodeSelectiongBit))
 
         m_skeyParent = keyParent
-        Dim s As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
 
-        For Each s In zs
+        For Each nsb In znsb
             ' The record keeps what Copy returns, not the caller's bits.
-            Me.m_zNodeSelectiongBits.Add(s.Copy)
+            Me.m_zNodeSelectiongBits.Add(nsb.Copy)
         Next
     End Sub 'New
     Public Sub New(ByVal nodes As CRackOfNodes, _
-                   ByVal zs As Collection(Of CNodeSelectiongBit))
+                   ByVal znsb As Collection(Of CNodeSelectiongBit))
 
         Dim ndParent As CNode = nodes.p_nodeParent
         If ndParent IsNot Nothing Then
             m_skeyParent = ndParent.p_sKey
         End If
 
-        Dim s As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
 
-        For Each s In zs
-            Me.m_zNodeSelectiongBits.Add(s.Copy)
+        For Each nsb In znsb
+            Me.m_zNodeSelectiongBits.Add(nsb.Copy)
         Next
 
     End Sub 'New
