@@ -58,14 +58,14 @@ Friend Class CSelectionRecord_Nodes
         Dim Nodes As CRackOfNodes = tree.Nodes
         If m_skeyParent <> "" Then
 
-            Dim p As CNote = tree.m_NoteSource.GetNoteFromKey(m_skeyParent)
-            If p IsNot Nothing Then
+            Dim noteParent As CNote = tree.m_NoteSource.GetNoteFromKey(m_skeyParent)
+            If noteParent IsNot Nothing Then
 
                 ' Expansion and any reformat happen before FindNodeFromKey, so the lookup sees the
                 ' expanded tree.
-                Dim fReformat As Boolean = p.ExpandToVisibility()
-                If p.p_bExpanded = False Then
-                    p.p_bExpanded = True
+                Dim fReformat As Boolean = noteParent.ExpandToVisibility()
+                If noteParent.p_bExpanded = False Then
+                    noteParent.p_bExpanded = True
                     fReformat = True
                 End If
                 If fReformat Then
