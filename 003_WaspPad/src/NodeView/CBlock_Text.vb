@@ -214,17 +214,17 @@ Namespace NodeView
                 Case ESelectionOverlap.Partial
                     ' The current clip is restored after the segments are drawn.
                     Dim clipOld As Region = fri.m_graphics.Clip
-                    Dim rectUseBefor As New Rectangle(0, scsPtAt.Y, 0, m_font.m_iscFontHeight)
+                    Dim rectClip As New Rectangle(0, scsPtAt.Y, 0, m_font.m_iscFontHeight)
                     If iBefLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X
-                        rectUseBefor.Width = iBefScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X
+                        rectClip.Width = iBefScLen
+                        g.SetClip(rectClip)
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), clrFore, m_font.m_font, rd)
                     End If
                     If iSelectLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X + iBefScLen
-                        rectUseBefor.Width = iSelectScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X + iBefScLen
+                        rectClip.Width = iSelectScLen
+                        g.SetClip(rectClip)
                         Dim rectHighlighted As New Rectangle(scsPtAt.X + iBefScLen, _
                         scsPtAt.Y, _
                         iSelectScLen, _
@@ -233,9 +233,9 @@ Namespace NodeView
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), Color.White, m_font.m_font, rd)
                     End If
                     If iAftLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X + iBefScLen + iSelectScLen
-                        rectUseBefor.Width = iAftScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X + iBefScLen + iSelectScLen
+                        rectClip.Width = iAftScLen
+                        g.SetClip(rectClip)
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), clrFore, m_font.m_font, rd)
                     End If
                     If clipOld IsNot Nothing Then
