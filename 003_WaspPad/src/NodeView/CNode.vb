@@ -1018,7 +1018,7 @@ Friend Class CNode
   End Property
 
   '/////////// header height
-  Friend ReadOnly Property p_scHeadeHeght() As Integer
+  Friend ReadOnly Property p_scHeadHeight() As Integer
     Get
       Return m_scHeadHeight
     End Get
@@ -1714,7 +1714,7 @@ Friend Class CNode
       'reformat whole for new width
 
       EnsureHeadInterfaceSizePrecalcs(scWidth, ri)
-      scdTop += Me.p_scHeadeHeght
+      scdTop += Me.p_scHeadHeight
       Dim riChild As New CRecacheInfo(ri, ri.m_iNetScale)
       If p_bIsExpanded Then
         ' Children use the parent scale plus the rack's relative scale, clamped to -10 through 20.

@@ -507,7 +507,7 @@ Partial Friend Class CTree
 
             'scroll to keep node visible
             sc_top = node.p_scsTop
-            sc_bottom = sc_top + node.p_scHeadeHeght()
+            sc_bottom = sc_top + node.p_scHeadHeight()
 
             'if the bottom of node is below the y window portion, the 
             'increase the offset so that the bottom appears at bottom (if possible)
@@ -518,7 +518,7 @@ Partial Friend Class CTree
             If m_bVscrollVisible Then
 
                 'if the header is taller than the viewport, then put the row with the cursor at 1/3 of the viewport height
-                Dim bEnlargeNodeExceedsView As Boolean = node.p_scHeadeHeght > ViewportHeight
+                Dim bEnlargeNodeExceedsView As Boolean = node.p_scHeadHeight > ViewportHeight
                 If bEnlargeNodeExceedsView Then
                     Dim iScrollContext = 100
                     If iScrollContext > ViewportHeight - 50 Then
