@@ -1011,7 +1011,7 @@ Friend Class CNode
   End Property
 
   '/////////// total node height
-  Friend ReadOnly Property p_scTotalHeght() As Integer
+  Friend ReadOnly Property p_scTotalHeight() As Integer
     Get
       Return m_scHeadHeight + m_scSubListHeight
     End Get
@@ -1887,7 +1887,7 @@ Friend Class CNode
   '//////////////////////////////// Node rect Xb1
   Public ReadOnly Property p_scWholeNodeHeight() As Integer
     Get
-      ' Includes the child list only while expanded. p_scTotalHeght adds the child list height in
+      ' Includes the child list only while expanded. p_scTotalHeight adds the child list height in
       ' any state.
       If p_bIsExpanded Then
         Return Me.m_scHeadHeight + Me.m_scSubListHeight
