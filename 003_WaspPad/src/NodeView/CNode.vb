@@ -1903,11 +1903,10 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdRectWholeNode_Total() As Rectangle
     Get
-      Dim rect As New Rectangle(Me.m_scdLeft, _
-                                Me.m_scdTop, _
-                                Me.m_treeParent.m_scTotalPageWidth - Me.m_scdLeft, _
-                                p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(Me.m_scdLeft, _
+                           Me.m_scdTop, _
+                           Me.m_treeParent.m_scTotalPageWidth - Me.m_scdLeft, _
+                           p_scWholeNodeHeight)
     End Get
   End Property
   Public ReadOnly Property p_scsRectWholeNode_Total() As Rectangle
@@ -1924,11 +1923,9 @@ Friend Class CNode
   '//////////////////////////////  ???????  used  for drag and drop
   Public ReadOnly Property p_scdRectWholeNode() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(m_scdLeft, m_scdTop, _
+      Return New Rectangle(m_scdLeft, m_scdTop, _
               m_treeParent.m_scPageWidth - m_scdLeft, _
               p_scWholeNodeHeight)
-      Return rect
     End Get
   End Property
 #End Region
@@ -1952,16 +1949,12 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdRectTotalNodeLine() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(0, Me.m_scdTop, m_treeParent.m_scTotalPageWidth, p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(0, Me.m_scdTop, m_treeParent.m_scTotalPageWidth, p_scWholeNodeHeight)
     End Get
   End Property
   Public ReadOnly Property p_scdRectWholeNodeLine() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(0, Me.m_scdTop, m_treeParent.m_scPageWidth, p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(0, Me.m_scdTop, m_treeParent.m_scPageWidth, p_scWholeNodeHeight)
     End Get
   End Property
 
@@ -2002,33 +1995,27 @@ Friend Class CNode
 #End Region
 
   Friend Function GetScsRectHeaderLine_Total() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
+    Return New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
                          m_scdTop + m_treeParent.m_ptDataOffset.Y, _
                          m_treeParent.m_scTotalPageWidth, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   Friend Function GetScsRectHeaderLine() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
+    Return New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
                          m_scdTop + m_treeParent.m_ptDataOffset.Y, _
                          m_treeParent.m_scPageWidth, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   ''' <summary>
   ''' Spans from x 0 to the indent, header height tall, offset by ptData.
   ''' </summary>
   Friend Function GetScsRectHandle(ByVal ptData As Point) As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + ptData.X, _
+    Return New Rectangle(0 + ptData.X, _
                          m_scdTop + ptData.Y, _
                          m_scdLeft, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
 #End Region
@@ -2040,14 +2027,11 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdBigExpander() As Rectangle
     Get
-      Dim r As Rectangle
-
       '// header only( small expander )
-      r = New Rectangle(m_scdLeft, _
-                      m_scdTop, _
-                      Me.m_scFontHeight, _
-                      Me.m_scFontHeight)
-      Return r
+      Return New Rectangle(m_scdLeft, _
+                         m_scdTop, _
+                         Me.m_scFontHeight, _
+                         Me.m_scFontHeight)
     End Get
   End Property
   ''' <summary>
@@ -2086,12 +2070,10 @@ Friend Class CNode
   ''' The face runs from the right of the handle column to the page width, header height tall.
   ''' </summary>
   Friend Function GetScdRectFace() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(m_scdLeft + m_scFontHeight, _
+    Return New Rectangle(m_scdLeft + m_scFontHeight, _
                          m_scdTop, _
                          m_treeParent.m_scPageWidth - (m_scdLeft + m_scFontHeight), _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   Friend Function GetScsRectFace() As Rectangle
@@ -2110,9 +2092,8 @@ Friend Class CNode
   ''' </summary>
   Friend Function GetScsRectSubListLines_Visible(ByVal ptData As Point) As Rectangle
 
-    Dim rect As New Rectangle(0, m_scdTop + Me.m_scHeadHeight + ptData.Y, _
+    Return New Rectangle(0, m_scdTop + Me.m_scHeadHeight + ptData.Y, _
             m_treeParent.m_scTotalPageWidth, m_scSubListHeight)
-    Return rect
   End Function
 #End Region
 #End Region
