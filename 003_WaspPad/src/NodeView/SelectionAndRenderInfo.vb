@@ -512,7 +512,7 @@ Friend Class CSelection
         Dim index1 As Integer
         Dim index2 As Integer
         Dim nsbT As CNodeSelectiongBit
-        Dim nsbB As CNodeSelectiongBit
+        Dim nsbNext As CNodeSelectiongBit
         Dim nSib As CNode
         Dim iTopOfNext As Integer
 
@@ -573,8 +573,8 @@ Friend Class CSelection
                 For Each nsbT In m_zNodeSelectiongBits
                     iTopOfNext = m_rnSelectParent.Count - 1
                     If m_zNodeSelectiongBits.Count > index2 Then
-                        nsbB = m_zNodeSelectiongBits.Item(index2)
-                        iTopOfNext = nsbB.m_indexTop - 1
+                        nsbNext = m_zNodeSelectiongBits.Item(index2)
+                        iTopOfNext = nsbNext.m_indexTop - 1
                     End If
 
                     ngSib = New NoteTree.CNoteGroup
