@@ -511,7 +511,7 @@ Friend Class CSelection
         Dim ngSib As NoteTree.CNoteGroup
         Dim index1 As Integer
         Dim index2 As Integer
-        Dim nsbT As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
         Dim nsbNext As CNodeSelectiongBit
         Dim nSib As CNode
         Dim iTopOfNext As Integer
@@ -570,7 +570,7 @@ Friend Class CSelection
                 ' [1,2] and [5,6] in an 8-node rack, the first group is on 1..2 with 3..4 after,
                 ' and the second is on 5..6 with 7 after.
                 index2 = 1
-                For Each nsbT In m_zNodeSelectiongBits
+                For Each nsb In m_zNodeSelectiongBits
                     iTopOfNext = m_rnSelectParent.Count - 1
                     If m_zNodeSelectiongBits.Count > index2 Then
                         nsbNext = m_zNodeSelectiongBits.Item(index2)
@@ -578,13 +578,13 @@ Friend Class CSelection
                     End If
 
                     ngSib = New NoteTree.CNoteGroup
-                    For index1 = nsbT.m_indexTop To nsbT.m_indexBottom
+                    For index1 = nsb.m_indexTop To nsb.m_indexBottom
                         nSib = m_rnSelectParent(index1)
                         If Not nSib Is Nothing Then
                             ngSib.m_znOn.Add(nSib.m_noteBoundTo)
                         End If
                     Next
-                    For index1 = nsbT.m_indexBottom + 1 To iTopOfNext
+                    For index1 = nsb.m_indexBottom + 1 To iTopOfNext
                         nSib = m_rnSelectParent(index1)
                         If Not nSib Is Nothing Then
                             ngSib.m_znAfter.Add(nSib.m_noteBoundTo)
