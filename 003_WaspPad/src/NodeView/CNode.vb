@@ -1370,12 +1370,12 @@ Friend Class CNode
   '////////////////// Get global index
   Friend Function GetGlobalIndexSlowly() As Integer
     Dim iIndex As Integer
-    Dim l As CRackOfNodes
-    l = p_rnParent
+    Dim rnParent As CRackOfNodes
+    rnParent = p_rnParent
 
     ' Do we have a list to look here?
-    If l IsNot Nothing Then
-      iIndex = l.IndexOf(Me)
+    If rnParent IsNot Nothing Then
+      iIndex = rnParent.IndexOf(Me)
       If iIndex >= 0 Then
         If m_nodeParent IsNot Nothing Then
           iIndex += m_nodeParent.GetIndentSlowly() + 1
