@@ -43,7 +43,7 @@ Namespace NodeView
         ''' </summary>
         ''' <remarks>
         ''' </remarks>
-        Friend m_bFirstOnLine As EFirstOnLine
+        Friend m_FirstOnLine As EFirstOnLine
 
         ''' <summary>
         ''' Set when this run ends its line.
@@ -121,7 +121,7 @@ Namespace NodeView
             m_i1stChar = i1stChar
             m_iLen = iLen
             m_scWidth = scWidth
-            m_bFirstOnLine = FirstOnLine
+            m_FirstOnLine = FirstOnLine
             m_font = f
         End Sub
 
@@ -249,7 +249,7 @@ Namespace NodeView
 
         Public ReadOnly Property p_bIsFirstOnLine() As Boolean Implements IBlock.p_bIsFirstOnLine
             Get
-                Return m_bFirstOnLine = EFirstOnLine.Yes
+                Return m_FirstOnLine = EFirstOnLine.Yes
             End Get
         End Property
 
