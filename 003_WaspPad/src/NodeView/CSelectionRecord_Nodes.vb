@@ -63,12 +63,12 @@ Friend Class CSelectionRecord_Nodes
 
                 ' Expansion and any reformat happen before FindNodeFromKey, so the lookup sees the
                 ' expanded tree.
-                Dim fReformat As Boolean = noteParent.ExpandToVisibility()
+                Dim bReformat As Boolean = noteParent.ExpandToVisibility()
                 If noteParent.p_bExpanded = False Then
                     noteParent.p_bExpanded = True
-                    fReformat = True
+                    bReformat = True
                 End If
-                If fReformat Then
+                If bReformat Then
                     tree.Reformat()
                 End If
                 Dim nd As CNode = tree.FindNodeFromKey(m_skeyParent)
