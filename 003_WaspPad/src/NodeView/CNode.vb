@@ -2153,7 +2153,7 @@ Friend Class CNode
       End If
 
       Dim scFontHeight As Integer
-      Dim iSelectState As ESelectedState
+      Dim SelectedState As ESelectedState
 
       '////// Check if my header line is selected
       Dim ContentSelectionPartA As CSelectionPart
@@ -2183,7 +2183,7 @@ Friend Class CNode
       BackgroundStatus = ri.m_BackgroundStatus
 
       '////// set up draw colors for face and line
-      iSelectState = ESelectedState.None
+      SelectedState = ESelectedState.None
       ' A whole-node selection, or a highlight inherited from an ancestor, highlights this header
       ' and its children. It shows as Selected only while the tree has focus and does not hide the
       ' selection.
@@ -2193,21 +2193,21 @@ Friend Class CNode
         BackgroundStatus = EBackgroundStatus.Highlighted
         riChild.m_BackgroundStatus = EBackgroundStatus.Filled
         If m_treeParent.Focused And Not (m_treeParent.HideSelection) Then
-          iSelectState = ESelectedState.Selected
+          SelectedState = ESelectedState.Selected
         Else
-          iSelectState = ESelectedState.SelectedOff
+          SelectedState = ESelectedState.SelectedOff
         End If
         riChild.m_BackgroundStatus = EBackgroundStatus.Highlighted
       End If
 
       '////// color and brush selections
-      brushBack = p_treeParent.p_brushBack(iSelectState)
-      brushHandleFace = p_treeParent(iSelectState)
+      brushBack = p_treeParent.p_brushBack(SelectedState)
+      brushHandleFace = p_treeParent(SelectedState)
 
-      penHandleFore = p_treeParent.p_penFore(iSelectState, ri.m_SubListOccupied)
-      penDarkFore = p_treeParent.p_penDarkFore(iSelectState)
-      penFore = p_treeParent.p_penFore(iSelectState, ri.m_SubListOccupied)
-      brushLabel = p_treeParent.p_brushLabel(iSelectState)
+      penHandleFore = p_treeParent.p_penFore(SelectedState, ri.m_SubListOccupied)
+      penDarkFore = p_treeParent.p_penDarkFore(SelectedState)
+      penFore = p_treeParent.p_penFore(SelectedState, ri.m_SubListOccupied)
+      brushLabel = p_treeParent.p_brushLabel(SelectedState)
 
       bContentVisible = ri.m_scsClip.IntersectsWith(rectNode)
 
