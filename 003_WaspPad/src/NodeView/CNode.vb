@@ -1780,7 +1780,7 @@ Friend Class CNode
       Next
       ' GetNumberOfLines and the line walks count lines by this flag, so the final line would
       ' otherwise be missed.
-      abNode.SetLastBlocInListAsLastBlockOnLine()
+      abNode.SetLastBlockInListAsLastBlockOnLine()
       m_exactFaceLen = abNode.m_exactFaceLen
       ' An empty note still has one caret slot, so p_beFaceLast is 0 rather than -1.
       If m_exactFaceLen = 0 Then

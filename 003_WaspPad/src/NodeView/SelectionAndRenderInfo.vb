@@ -765,7 +765,7 @@ Friend Class CAddBlockArgs
         ' m_zBlocks and m_blockFirstOnCurrentLine still belong to that line.
         If blockNew.p_bIsFirstOnLine Then
             If m_zBlocks.Count > 0 Then _
-                        SetLastBlocInListAsLastBlockOnLine()
+                        SetLastBlockInListAsLastBlockOnLine()
             m_blockFirstOnCurrentLine = blockNew
         End If
         With blockNew
@@ -787,7 +787,7 @@ Friend Class CAddBlockArgs
     ''' height and counts the line. AddBlock only closes a line when the next one starts, so the
     ''' last line stays open until this is called.
     ''' </summary>
-    Public Sub SetLastBlocInListAsLastBlockOnLine()
+    Public Sub SetLastBlockInListAsLastBlockOnLine()
         If Not m_blockFirstOnCurrentLine Is Nothing Then _
                 m_blockFirstOnCurrentLine.p_scLineHeight = m_scLineHeight
 
@@ -801,7 +801,7 @@ Friend Class CAddBlockArgs
 
 
         m_iNumLines += 1
-    End Sub 'SetLastBlocInListAsLastBlockOnLine()
+    End Sub 'SetLastBlockInListAsLastBlockOnLine()
 
 End Class 'CAddBlockArgs
 
