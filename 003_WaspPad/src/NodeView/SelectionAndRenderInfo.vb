@@ -822,7 +822,7 @@ Friend Class CSelectionTraverse
     Friend m_endpointAtTop As CEndPoint
     Friend m_endpointAtBottom As CEndPoint
     Friend m_zNodeSelectiongBits As Collections.ObjectModel.Collection(Of CNodeSelectiongBit)
-    Friend m_nrSelectParent As CRackOfNodes
+    Friend m_rnSelectParent As CRackOfNodes
 
     ''' <summary>
     ''' Either endpoint may be Nothing, meaning the selection is unbounded on that side.
@@ -843,7 +843,7 @@ Friend Class CSelectionTraverse
             m_endpointAtBottom = selection.m_epBottom
         Else
             m_zNodeSelectiongBits = selection.m_zNodeSelectiongBits
-            m_nrSelectParent = selection.m_rnSelectParent
+            m_rnSelectParent = selection.m_rnSelectParent
         End If
     End Sub 'New
 
@@ -1031,7 +1031,7 @@ Friend Class CSelectionTraverse
                                     Nothing _
                                 )
             End If
-        ElseIf (m_nrSelectParent Is nodeAt.p_nodesParent) _
+        ElseIf (m_rnSelectParent Is nodeAt.p_nodesParent) _
                     And (Not m_zNodeSelectiongBits Is Nothing) _
                 Then
 
