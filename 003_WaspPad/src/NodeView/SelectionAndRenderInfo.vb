@@ -705,14 +705,14 @@ Friend Class CRecacheInfo
                 ByVal g As System.Drawing.Graphics, _
                 ByVal iNetScale As Integer, _
                 ByVal iIndent As Integer, _
-                ByVal sctreeright As Integer, _
+                ByVal scdTreeRight As Integer, _
                 ByVal RenderDest As ERenderDest, _
                 ByVal msdStore As SubStreams.CMultiStream_Delaid, _
                 ByVal tempStore As management.CTempStore _
             )
         m_iNetScale = iNetScale
         m_iIndent = iIndent
-        m_scdTreeRight = sctreeright
+        m_scdTreeRight = scdTreeRight
         m_g = g
         m_RenderDest = RenderDest
         m_msdStore = msdStore
