@@ -40,7 +40,7 @@ Namespace NodeView
         ''' <returns></returns>
         ''' <remarks>
         ''' </remarks>
-        Public Function OnDblClik(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements IBlock.OnDblClik
+        Public Function OnDblClick(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements IBlock.OnDblClick
             Return False
         End Function
 

@@ -88,7 +88,7 @@ Namespace NodeView
             ' when no block handled it and the hit is on the expander.
             If hit IsNot Nothing AndAlso (hit.m_blkHit IsNot Nothing And hit.m_ActualBlockHit = EActualBlockHit.Yes) Then
                 Dim args As New CMouseArgs(Me, MouseButtons, hit.m_scsrBlock, scsAt, hit.m_node)
-                bHandled = hit.m_blkHit.OnDblClik(args)
+                bHandled = hit.m_blkHit.OnDblClick(args)
             End If
 
             If hit IsNot Nothing And Not bHandled AndAlso hit.m_NodeHitBit = ENodeHitBit.Expander Then

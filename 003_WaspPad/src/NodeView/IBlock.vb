@@ -38,7 +38,7 @@ Namespace NodeView
     Function OnMouseDown( _
            ByVal e As MouseEventArgs, _
            ByVal MouseArgs As CMouseArgs) As IMouseCaptor
-    Function OnDblClik(ByVal MouseArgs As CMouseArgs) As Boolean
+    Function OnDblClick(ByVal MouseArgs As CMouseArgs) As Boolean
     Default ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As Cursor
 #End Region
 #Region "Debug"

@@ -325,7 +325,7 @@ Friend Class CBlock_Picture
     Private m_img As Image
     Private m_scLineHeight As Integer = 0
 
-    Public Function OnDblClik(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements NodeView.IBlock.OnDblClik
+    Public Function OnDblClick(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements NodeView.IBlock.OnDblClick
         If Me.m_img IsNot Nothing Then
             MouseArgs.m_treeEdit.FindForm()
             Dim sz As Size = m_img.Size
