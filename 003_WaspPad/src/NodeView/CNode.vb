@@ -214,11 +214,11 @@ Friend Class CNode
     Dim old As Rectangle = p_scdRectHeaderLine
     ' The old header rectangle is read before reformatting so a change can be detected. The stream
     ' is opened read-only on the tree's bound file for the layout and closed at the end.
-    Dim msd1 As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
+    Dim msd As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
 
     'change the value
     EnsureHeadInterfaceSizePrecalcs(GetFaceWidthFromCachedValues, _
-                                               New CRecacheInfo(Me, m_treeParent, msd1, _
+                                               New CRecacheInfo(Me, m_treeParent, msd, _
                                                                 m_treeParent.m_RenderDest))
 
     'Test for change in height and propogate       
@@ -235,7 +235,7 @@ Friend Class CNode
     End If
 
     'dispose for stream
-    msd1.Close()
+    msd.Close()
   End Sub
 
 
