@@ -43,7 +43,7 @@ Namespace NodeView
         ''' </summary>
         ''' <remarks>
         ''' </remarks>
-        Friend m_bFirstOnLine As EFirstOnLine
+        Friend m_FirstOnLine As EFirstOnLine
 
         ''' <summary>
         ''' Set when this run ends its line.
@@ -78,7 +78,7 @@ Namespace NodeView
         ''' <returns></returns>
         ''' <remarks>
         ''' </remarks>
-        Public Function OnDblClik(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements IBlock.OnDblClik
+        Public Function OnDblClick(ByVal MouseArgs As NoteTree.CMouseArgs) As Boolean Implements IBlock.OnDblClick
             Return False
         End Function
 
@@ -121,7 +121,7 @@ Namespace NodeView
             m_i1stChar = i1stChar
             m_iLen = iLen
             m_scWidth = scWidth
-            m_bFirstOnLine = FirstOnLine
+            m_FirstOnLine = FirstOnLine
             m_font = f
         End Sub
 
@@ -214,17 +214,17 @@ Namespace NodeView
                 Case ESelectionOverlap.Partial
                     ' The current clip is restored after the segments are drawn.
                     Dim clipOld As Region = fri.m_graphics.Clip
-                    Dim rectUseBefor As New Rectangle(0, scsPtAt.Y, 0, m_font.m_iscFontHeight)
+                    Dim rectClip As New Rectangle(0, scsPtAt.Y, 0, m_font.m_iscFontHeight)
                     If iBefLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X
-                        rectUseBefor.Width = iBefScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X
+                        rectClip.Width = iBefScLen
+                        g.SetClip(rectClip)
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), clrFore, m_font.m_font, rd)
                     End If
                     If iSelectLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X + iBefScLen
-                        rectUseBefor.Width = iSelectScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X + iBefScLen
+                        rectClip.Width = iSelectScLen
+                        g.SetClip(rectClip)
                         Dim rectHighlighted As New Rectangle(scsPtAt.X + iBefScLen, _
                         scsPtAt.Y, _
                         iSelectScLen, _
@@ -233,9 +233,9 @@ Namespace NodeView
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), Color.White, m_font.m_font, rd)
                     End If
                     If iAftLen > 0 Then
-                        rectUseBefor.X = scsPtAt.X + iBefScLen + iSelectScLen
-                        rectUseBefor.Width = iAftScLen
-                        g.SetClip(rectUseBefor)
+                        rectClip.X = scsPtAt.X + iBefScLen + iSelectScLen
+                        rectClip.Width = iAftScLen
+                        g.SetClip(rectClip)
                         NoteTree.CContent_Text.MyDrawText(fri.m_graphics, scsPtAt, m_Text.p_sText.Substring(m_i1stChar, m_iLen), clrFore, m_font.m_font, rd)
                     End If
                     If clipOld IsNot Nothing Then
@@ -249,7 +249,7 @@ Namespace NodeView
 
         Public ReadOnly Property p_bIsFirstOnLine() As Boolean Implements IBlock.p_bIsFirstOnLine
             Get
-                Return m_bFirstOnLine = EFirstOnLine.Yes
+                Return m_FirstOnLine = EFirstOnLine.Yes
             End Get
         End Property
 

@@ -214,11 +214,11 @@ Friend Class CNode
     Dim old As Rectangle = p_scdRectHeaderLine
     ' The old header rectangle is read before reformatting so a change can be detected. The stream
     ' is opened read-only on the tree's bound file for the layout and closed at the end.
-    Dim msd1 As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
+    Dim msd As New CMultiStream_Delaid(m_treeParent.p_sBoundFile, IO.FileMode.Open, EFileShare.Read_Shared)
 
     'change the value
     EnsureHeadInterfaceSizePrecalcs(GetFaceWidthFromCachedValues, _
-                                               New CRecacheInfo(Me, m_treeParent, msd1, _
+                                               New CRecacheInfo(Me, m_treeParent, msd, _
                                                                 m_treeParent.m_RenderDest))
 
     'Test for change in height and propogate       
@@ -235,7 +235,7 @@ Friend Class CNode
     End If
 
     'dispose for stream
-    msd1.Close()
+    msd.Close()
   End Sub
 
 
@@ -332,9 +332,9 @@ Friend Class CNode
   ''' The bottom comes back through the ByRef argument of GetScdLineTop.
   ''' </summary>
   Friend Function GetScdLineBot(ByVal iLine As Integer) As Integer
-    Dim ri As Integer = 0
-    GetScdLineTop(iLine, ri)
-    Return ri
+    Dim scdLineBot As Integer = 0
+    GetScdLineTop(iLine, scdLineBot)
+    Return scdLineBot
   End Function
 
   ''' <summary>
@@ -877,10 +877,10 @@ Friend Class CNode
   '/////////////////////// navigation
   Public Function GetLineFromBe(ByVal be As Integer) As Integer
     Dim iLine As Integer
-    Dim a As Integer = 0
-    Dim b As Integer = 0
-    Dim c As Integer = 0
-    Me.AnalysePositionFromBe(be, iLine, a, b, c)
+    Dim beOffset As Integer = 0
+    Dim beFirst As Integer = 0
+    Dim beLast As Integer = 0
+    Me.AnalysePositionFromBe(be, iLine, beOffset, beFirst, beLast)
 
     Return iLine
   End Function
@@ -1011,14 +1011,14 @@ Friend Class CNode
   End Property
 
   '/////////// total node height
-  Friend ReadOnly Property p_scTotalHeght() As Integer
+  Friend ReadOnly Property p_scTotalHeight() As Integer
     Get
       Return m_scHeadHeight + m_scSubListHeight
     End Get
   End Property
 
   '/////////// header height
-  Friend ReadOnly Property p_scHeadeHeght() As Integer
+  Friend ReadOnly Property p_scHeadHeight() As Integer
     Get
       Return m_scHeadHeight
     End Get
@@ -1370,12 +1370,12 @@ Friend Class CNode
   '////////////////// Get global index
   Friend Function GetGlobalIndexSlowly() As Integer
     Dim iIndex As Integer
-    Dim l As CRackOfNodes
-    l = p_rnParent
+    Dim rnParent As CRackOfNodes
+    rnParent = p_rnParent
 
     ' Do we have a list to look here?
-    If l IsNot Nothing Then
-      iIndex = l.IndexOf(Me)
+    If rnParent IsNot Nothing Then
+      iIndex = rnParent.IndexOf(Me)
       If iIndex >= 0 Then
         If m_nodeParent IsNot Nothing Then
           iIndex += m_nodeParent.GetIndentSlowly() + 1
@@ -1714,14 +1714,14 @@ Friend Class CNode
       'reformat whole for new width
 
       EnsureHeadInterfaceSizePrecalcs(scWidth, ri)
-      scdTop += Me.p_scHeadeHeght
+      scdTop += Me.p_scHeadHeight
       Dim riChild As New CRecacheInfo(ri, ri.m_iNetScale)
       If p_bIsExpanded Then
         ' Children use the parent scale plus the rack's relative scale, clamped to -10 through 20.
         ' At scale 18 with a relative step of 5, they get 20.
         Dim scdTopChild As Integer = scdTop
         'lets assume child is one step bigger as per conventions
-        riChild.m_iNetScale = Math.Max(Math.Min(riChild.m_iNetScale + Nodes.p_iRelScale, 20), -10)
+        riChild.m_iNetScale = Math.Max(Math.Min(riChild.m_iNetScale + Nodes.p_iRelScale, k_iScaleMax), k_iScaleMin)
 
 
         ' The child indent in data units comes from the tree for level iIndent + 1.
@@ -1780,7 +1780,7 @@ Friend Class CNode
       Next
       ' GetNumberOfLines and the line walks count lines by this flag, so the final line would
       ' otherwise be missed.
-      abNode.SetLastBlocInListAsLastBlockOnLine()
+      abNode.SetLastBlockInListAsLastBlockOnLine()
       m_exactFaceLen = abNode.m_exactFaceLen
       ' An empty note still has one caret slot, so p_beFaceLast is 0 rather than -1.
       If m_exactFaceLen = 0 Then
@@ -1887,7 +1887,7 @@ Friend Class CNode
   '//////////////////////////////// Node rect Xb1
   Public ReadOnly Property p_scWholeNodeHeight() As Integer
     Get
-      ' Includes the child list only while expanded. p_scTotalHeght adds the child list height in
+      ' Includes the child list only while expanded. p_scTotalHeight adds the child list height in
       ' any state.
       If p_bIsExpanded Then
         Return Me.m_scHeadHeight + Me.m_scSubListHeight
@@ -1903,11 +1903,10 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdRectWholeNode_Total() As Rectangle
     Get
-      Dim rect As New Rectangle(Me.m_scdLeft, _
-                                Me.m_scdTop, _
-                                Me.m_treeParent.m_scTotalPageWidth - Me.m_scdLeft, _
-                                p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(Me.m_scdLeft, _
+                           Me.m_scdTop, _
+                           Me.m_treeParent.m_scTotalPageWidth - Me.m_scdLeft, _
+                           p_scWholeNodeHeight)
     End Get
   End Property
   Public ReadOnly Property p_scsRectWholeNode_Total() As Rectangle
@@ -1924,11 +1923,9 @@ Friend Class CNode
   '//////////////////////////////  ???????  used  for drag and drop
   Public ReadOnly Property p_scdRectWholeNode() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(m_scdLeft, m_scdTop, _
+      Return New Rectangle(m_scdLeft, m_scdTop, _
               m_treeParent.m_scPageWidth - m_scdLeft, _
               p_scWholeNodeHeight)
-      Return rect
     End Get
   End Property
 #End Region
@@ -1952,16 +1949,12 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdRectTotalNodeLine() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(0, Me.m_scdTop, m_treeParent.m_scTotalPageWidth, p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(0, Me.m_scdTop, m_treeParent.m_scTotalPageWidth, p_scWholeNodeHeight)
     End Get
   End Property
   Public ReadOnly Property p_scdRectWholeNodeLine() As Rectangle
     Get
-      Dim rect As Rectangle
-      rect = New Rectangle(0, Me.m_scdTop, m_treeParent.m_scPageWidth, p_scWholeNodeHeight)
-      Return rect
+      Return New Rectangle(0, Me.m_scdTop, m_treeParent.m_scPageWidth, p_scWholeNodeHeight)
     End Get
   End Property
 
@@ -2002,33 +1995,27 @@ Friend Class CNode
 #End Region
 
   Friend Function GetScsRectHeaderLine_Total() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
+    Return New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
                          m_scdTop + m_treeParent.m_ptDataOffset.Y, _
                          m_treeParent.m_scTotalPageWidth, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   Friend Function GetScsRectHeaderLine() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
+    Return New Rectangle(0 + m_treeParent.m_ptDataOffset.X, _
                          m_scdTop + m_treeParent.m_ptDataOffset.Y, _
                          m_treeParent.m_scPageWidth, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   ''' <summary>
   ''' Spans from x 0 to the indent, header height tall, offset by ptData.
   ''' </summary>
   Friend Function GetScsRectHandle(ByVal ptData As Point) As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(0 + ptData.X, _
+    Return New Rectangle(0 + ptData.X, _
                          m_scdTop + ptData.Y, _
                          m_scdLeft, _
                          m_scHeadHeight)
-    Return rect
   End Function
 
 #End Region
@@ -2040,14 +2027,11 @@ Friend Class CNode
   ''' </summary>
   Public ReadOnly Property p_scdBigExpander() As Rectangle
     Get
-      Dim r As Rectangle
-
       '// header only( small expander )
-      r = New Rectangle(m_scdLeft, _
-                      m_scdTop, _
-                      Me.m_scFontHeight, _
-                      Me.m_scFontHeight)
-      Return r
+      Return New Rectangle(m_scdLeft, _
+                         m_scdTop, _
+                         Me.m_scFontHeight, _
+                         Me.m_scFontHeight)
     End Get
   End Property
   ''' <summary>
@@ -2086,12 +2070,10 @@ Friend Class CNode
   ''' The face runs from the right of the handle column to the page width, header height tall.
   ''' </summary>
   Friend Function GetScdRectFace() As Rectangle
-    Dim rect As Rectangle
-    rect = New Rectangle(m_scdLeft + m_scFontHeight, _
+    Return New Rectangle(m_scdLeft + m_scFontHeight, _
                          m_scdTop, _
                          m_treeParent.m_scPageWidth - (m_scdLeft + m_scFontHeight), _
                          m_scHeadHeight)
-    Return rect
   End Function
 
   Friend Function GetScsRectFace() As Rectangle
@@ -2110,9 +2092,8 @@ Friend Class CNode
   ''' </summary>
   Friend Function GetScsRectSubListLines_Visible(ByVal ptData As Point) As Rectangle
 
-    Dim rect As New Rectangle(0, m_scdTop + Me.m_scHeadHeight + ptData.Y, _
+    Return New Rectangle(0, m_scdTop + Me.m_scHeadHeight + ptData.Y, _
             m_treeParent.m_scTotalPageWidth, m_scSubListHeight)
-    Return rect
   End Function
 #End Region
 #End Region
@@ -2145,7 +2126,7 @@ Friend Class CNode
 
     If ri.m_scsClip.IntersectsWith(rectWholeNode) Then
       '///// visible info
-      Dim bNewState As EBackgroundStatus
+      Dim BackgroundStatus As EBackgroundStatus
       Dim bIsExpanded, bContentVisible As Boolean
       Dim brushBack, brushHandleFace, brushLabel As Brush
       Dim rectExpander As Rectangle
@@ -2172,7 +2153,7 @@ Friend Class CNode
       End If
 
       Dim scFontHeight As Integer
-      Dim iSelectState As ESelectedState
+      Dim SelectedState As ESelectedState
 
       '////// Check if my header line is selected
       Dim ContentSelectionPartA As CSelectionPart
@@ -2199,34 +2180,34 @@ Friend Class CNode
       '////// set up states based on content selected and not show expanded mode
       bIsExpanded = Me.IsExpanded
       scFontHeight = Me.m_scFontHeight
-      bNewState = ri.m_BackgroundStatus
+      BackgroundStatus = ri.m_BackgroundStatus
 
       '////// set up draw colors for face and line
-      iSelectState = ESelectedState.None
+      SelectedState = ESelectedState.None
       ' A whole-node selection, or a highlight inherited from an ancestor, highlights this header
       ' and its children. It shows as Selected only while the tree has focus and does not hide the
       ' selection.
       If (HeaderSelectionType = EHeaderSelectionType.WholeNode _
-      Or bNewState <> EBackgroundStatus.Empty _
+      Or BackgroundStatus <> EBackgroundStatus.Empty _
       ) Then
-        bNewState = EBackgroundStatus.Highlighted
+        BackgroundStatus = EBackgroundStatus.Highlighted
         riChild.m_BackgroundStatus = EBackgroundStatus.Filled
         If m_treeParent.Focused And Not (m_treeParent.HideSelection) Then
-          iSelectState = ESelectedState.Selected
+          SelectedState = ESelectedState.Selected
         Else
-          iSelectState = ESelectedState.SelectedOff
+          SelectedState = ESelectedState.SelectedOff
         End If
         riChild.m_BackgroundStatus = EBackgroundStatus.Highlighted
       End If
 
       '////// color and brush selections
-      brushBack = p_treeParent.p_brushBack(iSelectState)
-      brushHandleFace = p_treeParent(iSelectState)
+      brushBack = p_treeParent.p_brushBack(SelectedState)
+      brushHandleFace = p_treeParent(SelectedState)
 
-      penHandleFore = p_treeParent.p_penFore(iSelectState, ri.m_SubListOccupied)
-      penDarkFore = p_treeParent.p_penDarkFore(iSelectState)
-      penFore = p_treeParent.p_penFore(iSelectState, ri.m_SubListOccupied)
-      brushLabel = p_treeParent.p_brushLabel(iSelectState)
+      penHandleFore = p_treeParent.p_penFore(SelectedState, ri.m_SubListOccupied)
+      penDarkFore = p_treeParent.p_penDarkFore(SelectedState)
+      penFore = p_treeParent.p_penFore(SelectedState, ri.m_SubListOccupied)
+      brushLabel = p_treeParent.p_brushLabel(SelectedState)
 
       bContentVisible = ri.m_scsClip.IntersectsWith(rectNode)
 
@@ -2263,7 +2244,7 @@ Friend Class CNode
         ' The box is one pixel smaller than the expander, because DrawRectangle draws one pixel
         ' past its width and height.
         Dim rectBox As New Rectangle(rectExpander.X, rectExpander.Y, rectExpander.Width - 1, rectExpander.Height - 1)
-        If bNewState = EBackgroundStatus.Empty Then
+        If BackgroundStatus = EBackgroundStatus.Empty Then
           Dim brushExpander As New LinearGradientBrush(rectBox, Color.White, Color.LightBlue, LinearGradientMode.BackwardDiagonal)
           gIn.FillRectangle(brushExpander, rectBox)
           brushExpander.Dispose()
@@ -2296,14 +2277,14 @@ Friend Class CNode
         Dim bFirstRow As Boolean
         Dim scdBlockTop As Double
 
-        Dim CFaceRenderInfo As New CFaceRenderInfo
-        CFaceRenderInfo.m_graphics = ri.m_graphics
-        CFaceRenderInfo.m_iNetScale = ri.m_iNetScale
-        CFaceRenderInfo.m_BackgroundStatus = bNewState
-        CFaceRenderInfo.m_RenderDest = ri.m_RenderDest
+        Dim friFace As New CFaceRenderInfo
+        friFace.m_graphics = ri.m_graphics
+        friFace.m_iNetScale = ri.m_iNetScale
+        friFace.m_BackgroundStatus = BackgroundStatus
+        friFace.m_RenderDest = ri.m_RenderDest
 
-        CFaceRenderInfo.m_tree = Me.m_treeParent
-        CFaceRenderInfo.m_nodeRendering = Me
+        friFace.m_tree = Me.m_treeParent
+        friFace.m_nodeRendering = Me
 
         Dim ptBlock As Point
         Dim scLineHeight, ixForBlock As Integer
@@ -2316,8 +2297,8 @@ Friend Class CNode
         If HeaderSelectionType = EHeaderSelectionType.WholeContent Then
           ' The sentinels sit 100000 inside the Integer range. This leaves room to subtract block
           ' lengths below without overflowing, as long as the face is shorter than that.
-          CFaceRenderInfo.beSelectRelStart = Int32.MinValue + 100000
-          CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+          friFace.beSelectRelStart = Int32.MinValue + 100000
+          friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
         ElseIf ContentSelectionPartA IsNot Nothing Then
 
@@ -2326,19 +2307,19 @@ Friend Class CNode
           Select Case ContentSelectionPart
 
             Case ESelectionPart.ContentAll
-              CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+              friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
             Case ESelectionPart.ContentStart
-              CFaceRenderInfo.beSelectRelStart = ContentSelectionPartA.m_exactTop
-              CFaceRenderInfo.beSelectRelEnd = Int32.MaxValue - 100000
+              friFace.beSelectRelStart = ContentSelectionPartA.m_exactTop
+              friFace.beSelectRelEnd = Int32.MaxValue - 100000
 
             Case ESelectionPart.ContentEnd
-              CFaceRenderInfo.beSelectRelStart = Int32.MinValue + 100000
-              CFaceRenderInfo.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
+              friFace.beSelectRelStart = Int32.MinValue + 100000
+              friFace.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
 
             Case ESelectionPart.ContentBoth
-              CFaceRenderInfo.beSelectRelStart = ContentSelectionPartA.m_exactTop
-              CFaceRenderInfo.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
+              friFace.beSelectRelStart = ContentSelectionPartA.m_exactTop
+              friFace.beSelectRelEnd = ContentSelectionPartA.m_exactBottom
 
           End Select
         End If
@@ -2349,7 +2330,7 @@ Friend Class CNode
         ptBlock = RectFaceScs.Location
         bFirstRow = True
         scdBlockTop = ptBlock.Y
-        scLineHeight = modScale.GetFont(CFaceRenderInfo.m_iNetScale).m_scFontHeight
+        scLineHeight = modScale.GetFont(friFace.m_iNetScale).m_scFontHeight
         ixForBlock = 0
 
         '//draw flags
@@ -2361,14 +2342,14 @@ Friend Class CNode
           bFirstRow = False
           '////// is it1st on line
           If b.p_bIsFirstOnLine Then
-            If CFaceRenderInfo.beSelectRelStart < 0 _
-            AndAlso CFaceRenderInfo.beSelectRelEnd >= 0 Then
-              CFaceRenderInfo.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock.X - ixRowSelectBarOffset, ptBlock.Y, ixRowSelectBarOffset, scLineHeight))
+            If friFace.beSelectRelStart < 0 _
+            AndAlso friFace.beSelectRelEnd >= 0 Then
+              friFace.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock.X - ixRowSelectBarOffset, ptBlock.Y, ixRowSelectBarOffset, scLineHeight))
               ixForBlock = ptBlock.X
             End If
           End If
 
-          b.Render(CFaceRenderInfo, RectFaceScs, ptBlock)
+          b.Render(friFace, RectFaceScs, ptBlock)
 
           If b.p_bIsLastOnLine Then
             ptBlock.X = RectFaceScs.Location.X
@@ -2376,15 +2357,15 @@ Friend Class CNode
             ptBlock.Y = scdBlockTop
             If ixForBlock <> ptBlock.X Then
               If _
-                CFaceRenderInfo.beSelectRelStart <= b.p_exactLen _
-                AndAlso CFaceRenderInfo.beSelectRelEnd > b.p_exactLen _
+                friFace.beSelectRelStart <= b.p_exactLen _
+                AndAlso friFace.beSelectRelEnd > b.p_exactLen _
                  Then
-                CFaceRenderInfo.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock, New Size(ixRowSelectBarOffset, scLineHeight)))
+                friFace.m_graphics.FillRectangle(Brushes.Blue, New Rectangle(ptBlock, New Size(ixRowSelectBarOffset, scLineHeight)))
               End If
             End If
           End If
-          CFaceRenderInfo.beSelectRelStart -= b.p_exactLen
-          CFaceRenderInfo.beSelectRelEnd -= b.p_exactLen
+          friFace.beSelectRelStart -= b.p_exactLen
+          friFace.beSelectRelEnd -= b.p_exactLen
         Next
 
       End If
@@ -2492,14 +2473,14 @@ Friend Class CNode
     scdBlock.X = rectFace.Location.X
     scdBlock.Y = rectFace.Location.Y
     Dim dBlockTop As Double = rectFace.Location.Y
-    Dim b_bScdInLine As Boolean = False
+    Dim bScdInLine As Boolean = False
 
 
     For Each b In Me(0)
       If b.p_bIsFirstOnLine Then
         If Not bFirstBlockInNode Then
-          If b_bScdInLine Then
-            b_bScdInLine = False
+          If bScdInLine Then
+            bScdInLine = False
             Exit For
           Else
             scdBlock.X = rectFace.Location.X
@@ -2519,11 +2500,11 @@ Friend Class CNode
       '                                                   that is on the same line as us
       '     3 we are in the left block but not in the right line
       If b.p_bIsFirstOnLine Then
-        b_bScdInLine = scdPt.Y >= scdBlock.Y And scdPt.Y <= scdBlock.Y + iBlockHeight
+        bScdInLine = scdPt.Y >= scdBlock.Y And scdPt.Y <= scdBlock.Y + iBlockHeight
       End If
-      If b_bScdInLine Then
+      If bScdInLine Then
         If b.p_bIsFirstOnLine And scdPt.X <= rectFace.Location.X Then
-          b_bScdInLine = False
+          bScdInLine = False
           Exit For
         End If
         scdBlock.Width = b.p_scWidth
@@ -2533,7 +2514,7 @@ Friend Class CNode
           ActualBlockHit = EActualBlockHit.Yes
           be += b.GetBeFromScOffset(m_treeParent.m_graphicsAdhoc, _
                                             scdPt.X - scdBlock.X, m_treeParent.m_RenderDest)
-          b_bScdInLine = False
+          bScdInLine = False
           Exit For
         Else
           'Case 2

@@ -29,11 +29,11 @@ Namespace NodeView
             If notes.Count <> Count Then Stop : Return
             Dim noteEnum As Collections.IEnumerator = notes.GetEnumerator()
             ' Iterate
-            Dim IE As IEnumerator = Me.GetEnumerator()
+            Dim nodeEnum As IEnumerator = Me.GetEnumerator()
             Dim nodeThis As CNode
             Dim noteThis As Global.WaspPad.NoteTree.CNote
-            While IE.MoveNext()
-                nodeThis = DirectCast(IE.Current(), CNode)
+            While nodeEnum.MoveNext()
+                nodeThis = DirectCast(nodeEnum.Current(), CNode)
                 noteEnum.MoveNext()
                 noteThis = DirectCast(noteEnum.Current(), Global.WaspPad.NoteTree.CNote)
                 nodeThis.CheckIntegrity(noteThis)
@@ -207,17 +207,17 @@ Namespace NodeView
                     End If
                     iIndex += 1
                 Next ' note 
-                Dim zepfoNodesTooMany As Collections.ObjectModel.Collection(Of CNode) = New Collections.ObjectModel.Collection(Of CNode)()
+                Dim znodesTooMany As Collections.ObjectModel.Collection(Of CNode) = New Collections.ObjectModel.Collection(Of CNode)()
                 ' After the loop every note's node sits at the front, so equal counts mean there
                 ' are no extras. Extras are collected first because Remove edits m_ArrayList,
                 ' which cannot change while it is being enumerated.
                 If m_Parent.p_zNotes.Count <> m_ArrayList.Count Then
                     For Each node As CNode In m_ArrayList
-                        If Not m_Parent.p_zNotes.ContainsKey(node.p_sKey) Then zepfoNodesTooMany.Add(node)
+                        If Not m_Parent.p_zNotes.ContainsKey(node.p_sKey) Then znodesTooMany.Add(node)
                     Next
                 End If
                 ' Going through Remove tears each node down and raises the removal events.
-                For Each node As CNode In zepfoNodesTooMany
+                For Each node As CNode In znodesTooMany
                     Me.Remove(node)
                 Next 'next 
             Else
@@ -269,7 +269,7 @@ Namespace NodeView
         Public Function Render(ByVal ri As CRenderInfo) As Global.WaspPad.NodeView.ERowListRenderResult
             Dim lr As ERowListRenderResult = ERowListRenderResult.OK
             ' Scale
-            ri.m_iNetScale = Math.Max(Math.Min((ri.m_iNetScale + Me.p_iRelScale), 20), -10)
+            ri.m_iNetScale = Math.Max(Math.Min((ri.m_iNetScale + Me.p_iRelScale), k_iScaleMax), k_iScaleMin)
             Render = ERowListRenderResult.OK
             For Each Node As CNode In m_ArrayList
                 lr = Node.Render(ri)
@@ -293,7 +293,7 @@ Namespace NodeView
         ''' </summary>
         Public ReadOnly Property p_iNetRelScale() As Integer
             Get
-                Return Math.Max(Math.Min((m_Parent.p_iNetRelScale + Me.p_iRelScale), 20), -10)
+                Return Math.Max(Math.Min((m_Parent.p_iNetRelScale + Me.p_iRelScale), k_iScaleMax), k_iScaleMin)
             End Get
         End Property
         Public Function RptToDpt(ByVal rPt As PointF) As Point
@@ -302,9 +302,9 @@ Namespace NodeView
         Public Function DtoR(ByVal d As Integer) As Double
             Return modScale.DtoR(d, Me.p_iNetRelScale)
         End Function
-        Public Function GetScsRect(ByVal ptDataOffest As Point) As Rectangle
+        Public Function GetScsRect(ByVal ptDataOffset As Point) As Rectangle
             Dim rectShifted As Rectangle = New Rectangle(m_scdRect.Location, m_scdRect.Size)
-            rectShifted.Offset(ptDataOffest)
+            rectShifted.Offset(ptDataOffset)
             Return rectShifted
         End Function
         Public ReadOnly Property p_dRect() As Rectangle
@@ -465,7 +465,7 @@ Namespace NodeView
                 ' Out-of-range indexes return Nothing instead of throwing. EnsureEndPoint and
                 ' GetNodeFromDataPt depend on this.
                 If index < m_ArrayList.Count And index >= 0 Then
-                    Return DirectCast(m_ArrayList.Item(index), CNode)
+                    Return m_ArrayList.Item(index)
                 Else
                     Return Nothing
                 End If
@@ -510,10 +510,10 @@ Namespace NodeView
                 ' The old list is kept so each of its nodes can be invalidated after both
                 ' collections are empty. The parent is told only when something was actually
                 ' removed.
-                Dim AL_A As Generic.List(Of CNode) = m_ArrayList
+                Dim listOld As Generic.List(Of CNode) = m_ArrayList
                 m_Hashtable.Clear()
                 m_ArrayList = New Generic.List(Of CNode)
-                For Each node As CNode In AL_A
+                For Each node As CNode In listOld
                     node.p_bIsVallid = False
                 Next 'next 
                 m_Parent.Event_SubNodesCleared()

@@ -31,12 +31,12 @@ Friend Class CRecord_InsertChar
     Public Sub Redo(ByVal UpdateAndSel As ERecActions) _
                 Implements IRecord.Redo
 
-        Dim content As CNote = CType(m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt), CNote)
+        Dim note As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
 
-        If content IsNot Nothing Then
+        If note IsNot Nothing Then
             ' Undo deletes at this same index, so it relies on the note being unchanged since the
             ' insert.
-            content.InsertObject(m_charInsert, m_ceInsertAt)
+            note.InsertObject(m_charInsert, m_ceInsertAt)
             If (UpdateAndSel And ERecActions.Update) Then
                 Me.UpdateDisplay()
             End If
@@ -52,10 +52,10 @@ Friend Class CRecord_InsertChar
     End Sub 'Redo
     Public Sub Undo(ByVal UpdateAndSel As ERecActions) Implements IRecord.Undo
 
-        Dim content As CNote = CType(m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt), CNote)
-        If content IsNot Nothing Then
+        Dim note As CNote = m_treeEdit.m_NoteSource.FindNoteFromKey(m_keyNoteAt)
+        If note IsNot Nothing Then
 
-            content.DeleteObject(m_ceInsertAt)
+            note.DeleteObject(m_ceInsertAt)
             If (UpdateAndSel And ERecActions.UpdateAndSelect) Then
                 ' Either flag enters here, and each is tested on its own below, so Select alone
                 ' moves the caret as in Redo.
@@ -107,8 +107,8 @@ Friend Class CRecord_InsertChar
 
             ' For example, an insert at 5 gives 6 after redo and 5 after undo, before CeToBe is
             ' applied.
-            Dim ceAt As Integer = node.CeToBe(Me.m_ceInsertAt + iDeltaLocation)
-            m_treeEdit.SetCharacterEntryLocation(New CAt(node, ceAt), _
+            Dim beAt As Integer = node.CeToBe(Me.m_ceInsertAt + iDeltaLocation)
+            m_treeEdit.SetCharacterEntryLocation(New CAt(node, beAt), _
                                                    CTree.ESetPermanentX.Yes)
         End If
     End Sub

@@ -25,28 +25,28 @@ Friend Class CSelectionRecord_Nodes
         Me.m_zNodeSelectiongBits.Add(New CNodeSelectiongBit(indexSolo, indexSolo))
     End Sub 'New
     Public Sub New(ByVal keyParent As String, _
-                  ByVal zs As Collection(Of CNodeSelectiongBit))
+                  ByVal znsb As Collection(Of CNodeSelectiongBit))
 
         m_skeyParent = keyParent
-        Dim s As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
 
-        For Each s In zs
+        For Each nsb In znsb
             ' The record keeps what Copy returns, not the caller's bits.
-            Me.m_zNodeSelectiongBits.Add(s.Copy)
+            Me.m_zNodeSelectiongBits.Add(nsb.Copy)
         Next
     End Sub 'New
     Public Sub New(ByVal nodes As CRackOfNodes, _
-                   ByVal zs As Collection(Of CNodeSelectiongBit))
+                   ByVal znsb As Collection(Of CNodeSelectiongBit))
 
         Dim ndParent As CNode = nodes.p_nodeParent
         If ndParent IsNot Nothing Then
             m_skeyParent = ndParent.p_sKey
         End If
 
-        Dim s As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
 
-        For Each s In zs
-            Me.m_zNodeSelectiongBits.Add(s.Copy)
+        For Each nsb In znsb
+            Me.m_zNodeSelectiongBits.Add(nsb.Copy)
         Next
 
     End Sub 'New
@@ -58,17 +58,17 @@ Friend Class CSelectionRecord_Nodes
         Dim Nodes As CRackOfNodes = tree.Nodes
         If m_skeyParent <> "" Then
 
-            Dim p As CNote = tree.m_NoteSource.GetNoteFromKey(m_skeyParent)
-            If p IsNot Nothing Then
+            Dim noteParent As CNote = tree.m_NoteSource.GetNoteFromKey(m_skeyParent)
+            If noteParent IsNot Nothing Then
 
                 ' Expansion and any reformat happen before FindNodeFromKey, so the lookup sees the
                 ' expanded tree.
-                Dim fReformat As Boolean = p.ExpandToVisibility()
-                If p.p_bExpanded = False Then
-                    p.p_bExpanded = True
-                    fReformat = True
+                Dim bReformat As Boolean = noteParent.ExpandToVisibility()
+                If noteParent.p_bExpanded = False Then
+                    noteParent.p_bExpanded = True
+                    bReformat = True
                 End If
-                If fReformat Then
+                If bReformat Then
                     tree.Reformat()
                 End If
                 Dim nd As CNode = tree.FindNodeFromKey(m_skeyParent)

@@ -511,14 +511,14 @@ Friend Class CSelection
         Dim ngSib As NoteTree.CNoteGroup
         Dim index1 As Integer
         Dim index2 As Integer
-        Dim nsbT As CNodeSelectiongBit
-        Dim nsbB As CNodeSelectiongBit
+        Dim nsb As CNodeSelectiongBit
+        Dim nsbNext As CNodeSelectiongBit
         Dim nSib As CNode
         Dim iTopOfNext As Integer
 
         Select Case m_selectionType
             Case ESelectionType.Content
-                nSibOn = CType(m_epTop.GetNodeAt(tree), CNode)
+                nSibOn = m_epTop.GetNodeAt(tree)
 
                 'Create a noteGroup for the partial selection content in the sub feilds.
                 '  bu even if there is no sub cells, the selection memeber in the noteGroup
@@ -570,21 +570,21 @@ Friend Class CSelection
                 ' [1,2] and [5,6] in an 8-node rack, the first group is on 1..2 with 3..4 after,
                 ' and the second is on 5..6 with 7 after.
                 index2 = 1
-                For Each nsbT In m_zNodeSelectiongBits
+                For Each nsb In m_zNodeSelectiongBits
                     iTopOfNext = m_rnSelectParent.Count - 1
                     If m_zNodeSelectiongBits.Count > index2 Then
-                        nsbB = m_zNodeSelectiongBits.Item(index2)
-                        iTopOfNext = nsbB.m_indexTop - 1
+                        nsbNext = m_zNodeSelectiongBits.Item(index2)
+                        iTopOfNext = nsbNext.m_indexTop - 1
                     End If
 
                     ngSib = New NoteTree.CNoteGroup
-                    For index1 = nsbT.m_indexTop To nsbT.m_indexBottom
+                    For index1 = nsb.m_indexTop To nsb.m_indexBottom
                         nSib = m_rnSelectParent(index1)
                         If Not nSib Is Nothing Then
                             ngSib.m_znOn.Add(nSib.m_noteBoundTo)
                         End If
                     Next
-                    For index1 = nsbT.m_indexBottom + 1 To iTopOfNext
+                    For index1 = nsb.m_indexBottom + 1 To iTopOfNext
                         nSib = m_rnSelectParent(index1)
                         If Not nSib Is Nothing Then
                             ngSib.m_znAfter.Add(nSib.m_noteBoundTo)
@@ -705,14 +705,14 @@ Friend Class CRecacheInfo
                 ByVal g As System.Drawing.Graphics, _
                 ByVal iNetScale As Integer, _
                 ByVal iIndent As Integer, _
-                ByVal sctreeright As Integer, _
+                ByVal scdTreeRight As Integer, _
                 ByVal RenderDest As ERenderDest, _
                 ByVal msdStore As SubStreams.CMultiStream_Delaid, _
                 ByVal tempStore As management.CTempStore _
             )
         m_iNetScale = iNetScale
         m_iIndent = iIndent
-        m_scdTreeRight = sctreeright
+        m_scdTreeRight = scdTreeRight
         m_g = g
         m_RenderDest = RenderDest
         m_msdStore = msdStore
@@ -765,7 +765,7 @@ Friend Class CAddBlockArgs
         ' m_zBlocks and m_blockFirstOnCurrentLine still belong to that line.
         If blockNew.p_bIsFirstOnLine Then
             If m_zBlocks.Count > 0 Then _
-                        SetLastBlocInListAsLastBlockOnLine()
+                        SetLastBlockInListAsLastBlockOnLine()
             m_blockFirstOnCurrentLine = blockNew
         End If
         With blockNew
@@ -787,7 +787,7 @@ Friend Class CAddBlockArgs
     ''' height and counts the line. AddBlock only closes a line when the next one starts, so the
     ''' last line stays open until this is called.
     ''' </summary>
-    Public Sub SetLastBlocInListAsLastBlockOnLine()
+    Public Sub SetLastBlockInListAsLastBlockOnLine()
         If Not m_blockFirstOnCurrentLine Is Nothing Then _
                 m_blockFirstOnCurrentLine.p_scLineHeight = m_scLineHeight
 
@@ -801,7 +801,7 @@ Friend Class CAddBlockArgs
 
 
         m_iNumLines += 1
-    End Sub 'SetLastBlocInListAsLastBlockOnLine()
+    End Sub 'SetLastBlockInListAsLastBlockOnLine()
 
 End Class 'CAddBlockArgs
 
@@ -822,7 +822,7 @@ Friend Class CSelectionTraverse
     Friend m_endpointAtTop As CEndPoint
     Friend m_endpointAtBottom As CEndPoint
     Friend m_zNodeSelectiongBits As Collections.ObjectModel.Collection(Of CNodeSelectiongBit)
-    Friend m_nrSelectParent As CRackOfNodes
+    Friend m_rnSelectParent As CRackOfNodes
 
     ''' <summary>
     ''' Either endpoint may be Nothing, meaning the selection is unbounded on that side.
@@ -843,7 +843,7 @@ Friend Class CSelectionTraverse
             m_endpointAtBottom = selection.m_epBottom
         Else
             m_zNodeSelectiongBits = selection.m_zNodeSelectiongBits
-            m_nrSelectParent = selection.m_rnSelectParent
+            m_rnSelectParent = selection.m_rnSelectParent
         End If
     End Sub 'New
 
@@ -1027,11 +1027,11 @@ Friend Class CSelectionTraverse
                 ' The selection starts at or above this content and runs past the node, so the
                 ' children are wholly inside.
                 stSub = New CSelectionTraverse( _
-                                    CType(Nothing, CEndPoint), _
-                                    CType(Nothing, CEndPoint) _
+                                    Nothing, _
+                                    Nothing _
                                 )
             End If
-        ElseIf (m_nrSelectParent Is nodeAt.p_nodesParent) _
+        ElseIf (m_rnSelectParent Is nodeAt.p_nodesParent) _
                     And (Not m_zNodeSelectiongBits Is Nothing) _
                 Then
 
