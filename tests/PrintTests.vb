@@ -145,7 +145,7 @@ Public Class PrintTests
                    main.DoCommand_Val("File", CInt(ECmdsFile.PrintOption_PageSetup), Nothing)
                    Assert.True(main.GetPrintOptions().m_bOnlyVisibleNodes)
                    Assert.True(main.GetPrintOptions().m_bHideExpanders)
-                   Assert.True(main.m_PageSetings.Landscape)
+                   Assert.True(main.m_PageSettings.Landscape)
 
                    ' The next preview shows the kept choice; a change there cancelled is dropped.
                    Ui.Answer(Sub(f)
@@ -192,8 +192,8 @@ Public Class PrintTests
     Public Sub PrintGivesAPdfWithThePreviewsPagesAndSavesThePageSettings()
         Ui.Run(Sub()
                    Dim main As Main = StartWithLongDocument()
-                   main.m_PageSetings.Landscape = True
-                   main.m_PageSetings.Margins = New Margins(60, 70, 80, 90)
+                   main.m_PageSettings.Landscape = True
+                   main.m_PageSettings.Margins = New Margins(60, 70, 80, 90)
                    Dim zPreview = Preview(main, False, True)
                    Dim sPdf As String = Print(main, 1, True)
                    Dim zPdf = PdfRows(sPdf)
@@ -206,7 +206,7 @@ Public Class PrintTests
                    Next
                    Assert.Equal(s_zLines.Select(Function(s) s.Trim()), PdfTexts(sPdf).SelectMany(Function(s) s.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)).Select(Function(s) s.Trim()))
                    File.Delete(sPdf)
-                   Assert.Equal({"80", "60", "90", "70", "true", main.m_PageSetings.PaperSize.RawKind.ToString(), main.m_PageSetings.PaperSource.RawKind.ToString()},
+                   Assert.Equal({"80", "60", "90", "70", "true", main.m_PageSettings.PaperSize.RawKind.ToString(), main.m_PageSettings.PaperSource.RawKind.ToString()},
                                 {"Margin_Top", "Margin_Left", "Margin_Bottom", "Margin_Right", "Landscape", "PaperKind", "PaperSource"}.Select(Function(s) GetSetting("Promopad", "General", "Print_" & s)))
                End Sub)
     End Sub
@@ -223,7 +223,7 @@ Public Class PrintTests
                    File.Delete(sPdf)
                    Assert.True(zPreview.Count >= 2)
                    Assert.Equal(zPreview.Count, zPdf.Count)
-                   Dim scBottom As Integer = main.m_PageSetings.PaperSize.Height - main.m_PageSetings.Margins.Bottom
+                   Dim scBottom As Integer = main.m_PageSettings.PaperSize.Height - main.m_PageSettings.Margins.Bottom
                    Assert.All(zPreview.Concat(zPdf), Sub(z) Assert.InRange(z.Last().Bottom, 0, scBottom))
                    Assert.Equal(zWords, String.Join(" ", zTexts).Split({" "c, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries))
                End Sub)
@@ -249,15 +249,15 @@ Public Class PrintTests
                                              Next
                                              Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()
                                          End Sub)
-                   Dim margins As Margins = mainBefore.m_PageSetings.Margins
-                   Dim paper As PaperSize = mainBefore.m_PageSetings.PaperSize
+                   Dim margins As Margins = mainBefore.m_PageSettings.Margins
+                   Dim paper As PaperSize = mainBefore.m_PageSettings.PaperSize
                    mainBefore.Close()
 
                    Dim main As Main = Ui.StartMain()
-                   Assert.Equal(margins, main.m_PageSetings.Margins)
+                   Assert.Equal(margins, main.m_PageSettings.Margins)
                    ' The same paper in whole mm: Mono gives its A4 as 826 or 827 hundredths of an inch wide.
                    Dim Mm = Function(p As PaperSize) {Math.Round(p.Width * 0.254), Math.Round(p.Height * 0.254)}
-                   Assert.Equal(Mm(paper), Mm(main.m_PageSetings.PaperSize))
+                   Assert.Equal(Mm(paper), Mm(main.m_PageSettings.PaperSize))
                    PageSetup(main, Sub(fPage)
                                        Assert.Equal(zMm, zBoxes.Select(Function(s) Ui.FindControls(Of TextBox)(fPage).Single(Function(t) t.Name = s).Text))
                                        Ui.FindControls(Of Button)(fPage).Single(Function(b) b.Text = "OK").PerformClick()

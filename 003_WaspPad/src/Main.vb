@@ -48,15 +48,15 @@ Partial Friend Class Main
         ' Values go to the VB application registry area under "Promopad", section "General".
         ' Margins are in hundredths of an inch, as PageSettings reports them. RawKind keeps
         ' custom paper sizes and sources distinct.
-        SaveSetting("Promopad", "General", "Print_Margin_Top", Me.m_PageSetings.Margins.Top.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Left", Me.m_PageSetings.Margins.Left.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Bottom", Me.m_PageSetings.Margins.Bottom.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Right", Me.m_PageSetings.Margins.Right.ToString)
-        SaveSetting("Promopad", "General", "Print_PaperKind", Me.m_PageSetings.PaperSize.RawKind.ToString)
-        SaveSetting("Promopad", "General", "Print_PaperSource", Me.m_PageSetings.PaperSource.RawKind.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Top", Me.m_PageSettings.Margins.Top.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Left", Me.m_PageSettings.Margins.Left.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Bottom", Me.m_PageSettings.Margins.Bottom.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Right", Me.m_PageSettings.Margins.Right.ToString)
+        SaveSetting("Promopad", "General", "Print_PaperKind", Me.m_PageSettings.PaperSize.RawKind.ToString)
+        SaveSetting("Promopad", "General", "Print_PaperSource", Me.m_PageSettings.PaperSource.RawKind.ToString)
         ' Landscape is stored as "true", and portrait as an empty string.
         Dim sLandScape As String = ""
-        If Me.m_PageSetings.Landscape Then
+        If Me.m_PageSettings.Landscape Then
             sLandScape = "true"
         End If
         SaveSetting("Promopad", "General", "Print_Landscape", sLandScape)
@@ -69,19 +69,19 @@ Partial Friend Class Main
     Private Sub ReadPageSettingsFromRegistry()
         Dim sMarginTop As String = GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)
         If sMarginTop = "" Then Exit Sub
-        Me.m_PageSetings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
+        Me.m_PageSettings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Right)), _
             CInt(sMarginTop), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Bottom)))
         Dim sPaperKind As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind)
-        For Each size As Printing.PaperSize In Me.m_PageSetings.PrinterSettings.PaperSizes
-            If size.RawKind.ToString = sPaperKind AndAlso size.RawKind <> Printing.PaperKind.Custom Then Me.m_PageSetings.PaperSize = size
+        For Each size As Printing.PaperSize In Me.m_PageSettings.PrinterSettings.PaperSizes
+            If size.RawKind.ToString = sPaperKind AndAlso size.RawKind <> Printing.PaperKind.Custom Then Me.m_PageSettings.PaperSize = size
         Next
         Dim sPaperSource As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource)
-        For Each source As Printing.PaperSource In Me.m_PageSetings.PrinterSettings.PaperSources
-            If source.RawKind.ToString = sPaperSource AndAlso source.RawKind <> Printing.PaperSourceKind.Custom Then Me.m_PageSetings.PaperSource = source
+        For Each source As Printing.PaperSource In Me.m_PageSettings.PrinterSettings.PaperSources
+            If source.RawKind.ToString = sPaperSource AndAlso source.RawKind <> Printing.PaperSourceKind.Custom Then Me.m_PageSettings.PaperSource = source
         Next
-        Me.m_PageSetings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
+        Me.m_PageSettings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
     End Sub
 
     Public Function GetPrintOptions() As CPrintOptions
@@ -102,7 +102,7 @@ Partial Friend Class Main
             Dim preview As New PrintPreviewDialog
             print = New Printing.PrintDocument()
 
-            print.DefaultPageSettings = m_PageSetings
+            print.DefaultPageSettings = m_PageSettings
             Dim printer As New CPrinter(print, Me.c_tree, GetPrintOptions())
             preview.Document = print
             ' Printer errors can surface while the preview renders pages, so the dialog call
@@ -116,13 +116,13 @@ Partial Friend Class Main
     End Sub
     Private Function ShowPrinterSelection() As System.Windows.Forms.DialogResult
         ' Restricts the dialog to whole-document printing. Sharing the PrinterSettings
-        ' instance with m_PageSetings means the chosen printer is kept for later prints.
+        ' instance with m_PageSettings means the chosen printer is kept for later prints.
         Dim dlgSettings As New PrintDialog
         dlgSettings.AllowCurrentPage = False
         dlgSettings.AllowPrintToFile = False
         dlgSettings.AllowSelection = False
         dlgSettings.AllowSomePages = False
-        dlgSettings.PrinterSettings = m_PageSetings.PrinterSettings
+        dlgSettings.PrinterSettings = m_PageSettings.PrinterSettings
         Return dlgSettings.ShowDialog(Me)
     End Function
 
@@ -134,8 +134,8 @@ Partial Friend Class Main
                 ' setup.
                 SavePageAndPrintSettingsToRegistry()
                 Dim print As New Printing.PrintDocument
-                print.DefaultPageSettings = m_PageSetings
-                print.PrinterSettings = m_PageSetings.PrinterSettings
+                print.DefaultPageSettings = m_PageSettings
+                print.PrinterSettings = m_PageSettings.PrinterSettings
                 Dim cp As New CPrinter(print, Me.c_tree, GetPrintOptions())
                 Try
                     print.Print()
@@ -189,7 +189,7 @@ Partial Friend Class Main
         ' handed to the tree below.
         m_registry.SetAppName("WaspPad")
         m_CmdManager_Reposatory = New CCmdManager_Repository(c_toolbar)
-        m_PageSetings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
+        m_PageSettings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
         ReadPageSettingsFromRegistry()
 
         MainMenu1.Location = New System.Drawing.Point(0, 0)
@@ -1174,7 +1174,7 @@ Partial Friend Class Main
     Private m_iNumPreviousConnections As Integer = 0
     Private m_aPrevCons(10) As CPreviousConnection
     Private WithEvents m_RecordCenter As New CRecordCenter
-    Friend m_PageSetings As System.Drawing.Printing.PageSettings
+    Friend m_PageSettings As System.Drawing.Printing.PageSettings
     Friend pd As System.Drawing.Printing.PrintDocument
     Friend m_registry As New TRegAccess(Of ERegValues)
     Friend m_TempStore As CTempStore

@@ -21,8 +21,8 @@ Friend Class WPrintOptions
     Dim PGSetupDlg As New PageSetupDialog
     PGSetupDlg.EnableMetric = True
     ' PageSetupDialog edits this object in place, so the main form's settings change directly.
-    PGSetupDlg.PageSettings = m_main.m_PageSetings
-    PGSetupDlg.PrinterSettings = m_main.m_PageSetings.PrinterSettings
+    PGSetupDlg.PageSettings = m_main.m_PageSettings
+    PGSetupDlg.PrinterSettings = m_main.m_PageSettings.PrinterSettings
 
     Dim dr As DialogResult = PGSetupDlg.ShowDialog(Me.FindForm())
     ' Saved on page-setup OK, so changes persist even if this dialog is then cancelled.
