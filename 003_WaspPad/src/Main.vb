@@ -188,7 +188,7 @@ Partial Friend Class Main
         ' InitializeComponent runs first because c_timerAutoScroll, which it creates, is
         ' handed to the tree below.
         m_registry.SetAppName("WaspPad")
-        m_CmdManager_Reposatory = New CCmdManager_Repository(c_toolbar)
+        m_CmdManager_Repository = New CCmdManager_Repository(c_toolbar)
         m_PageSettings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
         ReadPageSettingsFromRegistry()
 
@@ -229,33 +229,33 @@ Partial Friend Class Main
 
         ' Managers have to be registered before InitToolStrip can fill menus from them.
         RegisterCmdManagers()
-        m_CmdManager_Reposatory.InitToolStrip(mnuFile.m_sId, mnuFile.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(mnuFile.m_sId, mnuFile.DropDown, Me)
         ' The Edit menu receives both the Records and Edit managers, so Undo and Redo appear
         ' beside Cut, Copy and Paste.
-        m_CmdManager_Reposatory.InitToolStrip("Records", mnuEdit.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Edit", mnuEdit.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("View", mnuView.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Insert", mnuInsert.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Selection", mnuNode.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip(mnuHelp.m_sId, mnuHelp.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Records", mnuEdit.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Edit", mnuEdit.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("View", mnuView.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Insert", mnuInsert.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Selection", mnuNode.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(mnuHelp.m_sId, mnuHelp.DropDown, Me)
         ' The tree's context menu shares the Edit and Selection commands with the main menus.
-        m_CmdManager_Reposatory.InitToolStrip("Edit", modToolStripManagement.g_contextmenustripTreeView, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Selection", modToolStripManagement.g_contextmenustripTreeView, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Significant", mnuSponsor.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip(k_sCmdMngrId_Debug, mnuDebug.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Edit", modToolStripManagement.g_contextmenustripTreeView, Me)
+        m_CmdManager_Repository.InitToolStrip("Selection", modToolStripManagement.g_contextmenustripTreeView, Me)
+        m_CmdManager_Repository.InitToolStrip("Significant", mnuSponsor.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(k_sCmdMngrId_Debug, mnuDebug.DropDown, Me)
 
         m_TempStore = New CTempStore(MakeUniqueTemporaryFolder())
         ' c_tree is built after the menus are filled, so it receives the complete command
         ' repository.
-        c_tree = New CTree(Nothing, m_RecordCenter, m_CmdManager_Reposatory, c_timerAutoScroll, m_registry, m_TempStore)
+        c_tree = New CTree(Nothing, m_RecordCenter, m_CmdManager_Repository, c_timerAutoScroll, m_registry, m_TempStore)
 
         ' Edit, Selection and Insert are not enabled here.
-        m_CmdManager_Reposatory.EnableCmdManager("File", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Records", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("View", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Help", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Significant", Me)
-        m_CmdManager_Reposatory.EnableCmdManager(k_sCmdMngrId_Debug, Me)
+        m_CmdManager_Repository.EnableCmdManager("File", Me)
+        m_CmdManager_Repository.EnableCmdManager("Records", Me)
+        m_CmdManager_Repository.EnableCmdManager("View", Me)
+        m_CmdManager_Repository.EnableCmdManager("Help", Me)
+        m_CmdManager_Repository.EnableCmdManager("Significant", Me)
+        m_CmdManager_Repository.EnableCmdManager(k_sCmdMngrId_Debug, Me)
         ' Help and sponsor items are always available, so all of them are enabled once.
         p_cmHelp.SetAllCmdEnableStates(True)
         p_cmSponsor.SetAllCmdEnableStates(True)
@@ -300,7 +300,7 @@ Partial Friend Class Main
         cmFile.AddSeparator("")
         cmFile.AddHelpMenuItem(modHelp.k_linkdescHelpLink_FileMenuItems, 18, "")
         cmFile.AddCommand("Quit", 17, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmFile, "Main")
+        m_CmdManager_Repository.RegisterCmdManager(cmFile, "Main")
 
         Dim cmEdit As New CCmdManager(Nothing, "Edit", "Edit", GetType(ECmdsEdit))
         cmEdit.AddSeparator("")
@@ -312,18 +312,18 @@ Partial Friend Class Main
         cmEdit.AddSeparator("")
         cmEdit.AddCommand("Find", 3, -1, ECmdType.Click, Keys.F4, "")
         cmEdit.AddCommand("FindNext", 4, -1, ECmdType.Click, Keys.F3, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmEdit, "EDIT")
+        m_CmdManager_Repository.RegisterCmdManager(cmEdit, "EDIT")
 
         Dim cmView As New CCmdManager(Nothing, "View", "View", GetType(ECmdsView))
         cmView.AddCommand("Allways On Top", 0, -1, ECmdType.Toggle, Keys.None, "")
         cmView.AddCommand("Zoom In", 1, -1, ECmdType.Toggle, Keys.Oemplus Or Keys.Control, "")
         cmView.AddCommand("Zoom Out", 2, -1, ECmdType.Toggle, Keys.OemMinus Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmView, "View")
+        m_CmdManager_Repository.RegisterCmdManager(cmView, "View")
 
         Dim cmRecords As New CCmdManager(Nothing, "Records", "Records", GetType(ECmdsEdit))
         cmRecords.AddCommand("Undo", 0, -1, ECmdType.Click, Keys.Z Or Keys.Control, "")
         cmRecords.AddCommand("Redo", 1, -1, ECmdType.Click, Keys.Y Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmRecords, "RECORDS")
+        m_CmdManager_Repository.RegisterCmdManager(cmRecords, "RECORDS")
 
         Dim cmSelection As New CCmdManager(Nothing, "Selection", "Selection", GetType(ECmdsFile))
         cmSelection.AddCommand("Delete Node", 2, -1, ECmdType.Click, Keys.None, "")
@@ -343,14 +343,14 @@ Partial Friend Class Main
         cmSelection.AddCommand("Focus On Node", 9, -1, ECmdType.Click, Keys.F Or Keys.Control, "")
         cmSelection.AddCommand("Unfocus", 10, -1, ECmdType.Click, Keys.F Or Keys.Shift Or Keys.Control, "")
         cmSelection.AddCommand("Add Column", 11, -1, ECmdType.Click, Keys.A Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmSelection, "SELECTION")
+        m_CmdManager_Repository.RegisterCmdManager(cmSelection, "SELECTION")
 
         Dim cmInsert As New CCmdManager(Nothing, "Insert", "Insert", GetType(ECmdsFile))
         cmInsert.AddCommand("Check box", 1, -1, ECmdType.Click, Keys.B Or Keys.Control, "")
         cmInsert.AddCommand("Web Link", 0, -1, ECmdType.Click, Keys.U Or Keys.Control, "")
         cmInsert.AddCommand("Picture", 2, -1, ECmdType.Click, Keys.P Or Keys.Control, "")
         cmInsert.AddCommand("Clip", 3, -1, ECmdType.Click, Keys.I Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmInsert, "INSERT")
+        m_CmdManager_Repository.RegisterCmdManager(cmInsert, "INSERT")
 
         Dim cmHelp As New CCmdManager(Nothing, "Help", "Help", GetType(ECmdsHelp))
         cmHelp.AddCommand("Contents", 0, -1, ECmdType.Click, Keys.None, "")
@@ -383,14 +383,14 @@ Partial Friend Class Main
         cmHelp(2) = modHelp.AreMenuHelpsWantedByUser()
         cmHelp.AddSeparator("")
         cmHelp.AddCommand("About WaspPad.", 50, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmHelp, "HELP")
+        m_CmdManager_Repository.RegisterCmdManager(cmHelp, "HELP")
 
         Dim cmSponsor As New CCmdManager(Nothing, "Significant", "Significant", GetType(ECmdsSponsor))
         cmSponsor.AddCommand("Bluefield Software - Home", 0, -1, ECmdType.Click, Keys.None, "")
         cmSponsor.AddCommand("Bluefield products page.", 1, -1, ECmdType.Click, Keys.None, "")
         cmSponsor.AddCommand("WaspPad", 2, -1, ECmdType.Click, Keys.None, "")
         cmSponsor.AddCommand("BrabeVik", 3, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmSponsor, "OneWasp")
+        m_CmdManager_Repository.RegisterCmdManager(cmSponsor, "OneWasp")
 
         Dim cmDebug As New CCmdManager(Nothing, k_sCmdMngrId_Debug, k_sCmdMngrId_Debug, GetType(ECmdsDebug))
         cmDebug.AddCommand("Reset registration", 0, -1, ECmdType.Click, Keys.None, "")
@@ -400,7 +400,7 @@ Partial Friend Class Main
         cmDebug.AddCommand("Clear news check date", 4, -1, ECmdType.Click, Keys.None, "")
         cmDebug.AddCommand("Open temp folder", 5, -1, ECmdType.Click, Keys.None, "")
         cmDebug.AddCommand("Open in old format", 6, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmDebug, "DEBUG")
+        m_CmdManager_Repository.RegisterCmdManager(cmDebug, "DEBUG")
     End Sub
 
     Friend Function GetGenericSettingRegistryKey() As RegistryKey
@@ -564,8 +564,8 @@ Partial Friend Class Main
     Protected Overrides Function ProcessDialogKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
         ' Dialog keys go through the same command repository first, so shortcuts such as
         ' Tab-based ones are handled before normal dialog navigation.
-        If Not Me.m_CmdManager_Reposatory Is Nothing Then
-            If m_CmdManager_Reposatory.ProcessCmdKeys(keyData) Then
+        If Not Me.m_CmdManager_Repository Is Nothing Then
+            If m_CmdManager_Repository.ProcessCmdKeys(keyData) Then
                 Return True
             End If
             Return False
@@ -577,8 +577,8 @@ Partial Friend Class Main
         ' Shortcut keys reach the command repository before the focused control sees them.
         ' Unhandled keys return False without calling the base class. With no repository, the
         ' function ends and returns the default False.
-        If Not Me.m_CmdManager_Reposatory Is Nothing Then
-            If m_CmdManager_Reposatory.ProcessCmdKeys(keyData) Then
+        If Not Me.m_CmdManager_Repository Is Nothing Then
+            If m_CmdManager_Repository.ProcessCmdKeys(keyData) Then
                 Return True
             End If
             Return False
@@ -591,28 +591,28 @@ Partial Friend Class Main
         DoCommand_Val(cmd.m_CmdManager.m_sID, cmd.m_idCmd, Nothing)
     End Sub
 
-    Private WithEvents m_CmdManager_Reposatory As CCmdManager_Repository
+    Private WithEvents m_CmdManager_Repository As CCmdManager_Repository
 
     Public ReadOnly Property p_cmRecordings() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Records")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Records")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmFile() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("File")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("File")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmSponsor() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Significant")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Significant")
             End If
             Return Nothing
         End Get
@@ -620,8 +620,8 @@ Partial Friend Class Main
 
     Public ReadOnly Property p_cmDebug() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Debug")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Debug")
             End If
             Return Nothing
         End Get
@@ -629,16 +629,16 @@ Partial Friend Class Main
 
     Public ReadOnly Property p_cmHelp() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Help")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Help")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmView() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("View")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("View")
             End If
             Return Nothing
         End Get
