@@ -458,7 +458,7 @@ Partial Friend Class Main
     ''' the list ends with a single False. GetPreviuos reads the same layout, so the two must
     ''' change together.
     ''' </summary>
-    Public Sub UpdatePreviouss(ByVal Previuos As CPreviousConnection)
+    Public Sub UpdatePrevious(ByVal Previuos As CPreviousConnection)
         Dim aPrevious(10) As CPreviousConnection
         Dim aByte() As Byte
         Dim bw As System.IO.BinaryWriter
@@ -896,9 +896,9 @@ Partial Friend Class Main
                     m_RecordCenter.ResetChangeFlag()
                     Me.Text = ShortenFilePath(sFilePath)
 
-                    UpdatePreviouss(New CPreviousConnection(sFilePath))
+                    UpdatePrevious(New CPreviousConnection(sFilePath))
                     ' Re-reading from the registry keeps m_aPrevCons in the same order and
-                    ' count that UpdatePreviouss stored.
+                    ' count that UpdatePrevious stored.
                     GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
                 Case Windows.Forms.DialogResult.Cancel
                     eResult = EResult.Cancel
@@ -1332,7 +1332,7 @@ Partial Friend Class Main
             End If
             m_registry.WriteSetting(ERegValues.LastLoadPath, sPath)
             m_sLoadedFileId = sFilePath
-            UpdatePreviouss(New CPreviousConnection(sFilePath))
+            UpdatePrevious(New CPreviousConnection(sFilePath))
             GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
             Return True
         End If
@@ -1466,7 +1466,7 @@ Partial Friend Class Main
             If Not aByte Is Nothing Then
                 Dim i As Integer = 0
                 Dim br As New System.IO.BinaryReader(New System.IO.MemoryStream(aByte))
-                ' Each True marker announces one more entry; the False that UpdatePreviouss
+                ' Each True marker announces one more entry; the False that UpdatePrevious
                 ' writes last ends the loop.
                 While br.ReadBoolean
                     aPrevious(i + 1) = CPreviousConnection.BrFactory(br)
