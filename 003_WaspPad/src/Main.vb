@@ -455,7 +455,7 @@ Partial Friend Class Main
 
     ''' <summary>
     ''' Stores the recent list as one binary registry value: each entry is preceded by True, and
-    ''' the list ends with a single False. GetPreviuos reads the same layout, so the two must
+    ''' the list ends with a single False. GetPrevious reads the same layout, so the two must
     ''' change together.
     ''' </summary>
     Public Sub UpdatePrevious(ByVal Previuos As CPreviousConnection)
@@ -463,7 +463,7 @@ Partial Friend Class Main
         Dim aByte() As Byte
         Dim bw As System.IO.BinaryWriter
         Dim iNum As Integer = 0
-        GetPreviuos(aPrevious, iNum)
+        GetPrevious(aPrevious, iNum)
         ReviewListOfPrevious(Previuos, aPrevious, iNum)
         Dim ms As New System.IO.MemoryStream()
         bw = New System.IO.BinaryWriter(ms)
@@ -533,7 +533,7 @@ Partial Friend Class Main
                 p_bDefaultFileMode = False
             End If
         End If
-        GetPreviuos(m_aPrevCons, m_iNumPreviousConnections)
+        GetPrevious(m_aPrevCons, m_iNumPreviousConnections)
         ReviewCmdEnabling()
     End Sub
 
@@ -899,7 +899,7 @@ Partial Friend Class Main
                     UpdatePrevious(New CPreviousConnection(sFilePath))
                     ' Re-reading from the registry keeps m_aPrevCons in the same order and
                     ' count that UpdatePrevious stored.
-                    GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
+                    GetPrevious(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
                 Case Windows.Forms.DialogResult.Cancel
                     eResult = EResult.Cancel
                     'Do nothing, return will initiate abort
@@ -1333,7 +1333,7 @@ Partial Friend Class Main
             m_registry.WriteSetting(ERegValues.LastLoadPath, sPath)
             m_sLoadedFileId = sFilePath
             UpdatePrevious(New CPreviousConnection(sFilePath))
-            GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
+            GetPrevious(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
             Return True
         End If
         Return False
@@ -1455,7 +1455,7 @@ Partial Friend Class Main
     '------------------------------------------------------------------------------------------------------------
 #Region "                show previuos"
     '------------------------------------------------------------------------------------------------------------
-    Sub GetPreviuos(ByVal aPrevious() As CPreviousConnection, ByRef iNum As Integer)
+    Sub GetPrevious(ByVal aPrevious() As CPreviousConnection, ByRef iNum As Integer)
         ' Fills aPrevious from index 1 with the stored entries and sets iNum to their count.
         ' When the registry value is absent, neither the array nor iNum is touched, so callers
         ' must supply their own starting values.
