@@ -458,13 +458,13 @@ Partial Friend Class Main
     ''' the list ends with a single False. GetPrevious reads the same layout, so the two must
     ''' change together.
     ''' </summary>
-    Public Sub UpdatePrevious(ByVal Previuos As CPreviousConnection)
+    Public Sub UpdatePrevious(ByVal previous As CPreviousConnection)
         Dim aPrevious(10) As CPreviousConnection
         Dim aByte() As Byte
         Dim bw As System.IO.BinaryWriter
         Dim iNum As Integer = 0
         GetPrevious(aPrevious, iNum)
-        ReviewListOfPrevious(Previuos, aPrevious, iNum)
+        ReviewListOfPrevious(previous, aPrevious, iNum)
         Dim ms As New System.IO.MemoryStream()
         bw = New System.IO.BinaryWriter(ms)
         Dim reg As RegistryKey
