@@ -30,7 +30,7 @@ Friend Class CPreviousConnection
     ''' <summary>
     ''' Shortened form of the path, used as its display signature.
     ''' </summary>
-    Public ReadOnly Property p_sSigniature() As String
+    Public ReadOnly Property p_sSignature() As String
         Get
             Return Main.ShortenFilePath(Me.m_sPath)
         End Get

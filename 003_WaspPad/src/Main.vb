@@ -426,7 +426,7 @@ Partial Friend Class Main
         Dim j As Integer
         For i = 1 To iNumPreviousConnections
             prev = aPrevious(i)
-            If prev.p_sSigniature = previous.p_sSigniature Then
+            If prev.p_sSignature = previous.p_sSignature Then
                 bFound = True
                 Exit For
             End If
@@ -704,7 +704,7 @@ Partial Friend Class Main
             ' rather than disabled.
             For i As Integer = 1 To 10
                 If i <= Me.m_iNumPreviousConnections Then
-                    cCm_FileMenu.p_cmd(i).m_text = Me.m_aPrevCons(i).p_sSigniature
+                    cCm_FileMenu.p_cmd(i).m_text = Me.m_aPrevCons(i).p_sSignature
                     cCm_FileMenu.SetCmdEnableState(i, True)
                 Else
                     cCm_FileMenu.SetCmdMenuItemVisibility(i, False)
