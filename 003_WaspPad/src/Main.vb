@@ -527,7 +527,7 @@ Partial Friend Class Main
             End If
             ' The system document loads only if its file exists; otherwise default-file mode
             ' is turned off for later sessions as well.
-            If IsDefaultFilePathVallid() And p_bDefaultFileMode Then
+            If IsDefaultFilePathValid() And p_bDefaultFileMode Then
                 TryToEnsureDefaultFileLoaded()
             Else
                 p_bDefaultFileMode = False
@@ -1225,7 +1225,7 @@ Partial Friend Class Main
         End Get
     End Property
 
-    Public Function IsDefaultFilePathVallid() As Boolean
+    Public Function IsDefaultFilePathValid() As Boolean
         If p_sDefaultFilePath <> "" Then
             Try
                 ' Only the file's existence is checked, not its content.
