@@ -1371,7 +1371,7 @@ Partial Friend Class Main
         'Try making a new standard document and shift the new one the working document
         If p_sDefaultFilePath() = "" Then
             If MsgBox("Do you want to specify one now?", MsgBoxStyle.YesNo, "No System Document specified.") = MsgBoxResult.Yes Then
-                Me.EditDefaultFildPath()
+                Me.EditDefaultFilePath()
             End If
         End If
         If Me.p_sDefaultFilePath() <> "" Then
@@ -1410,14 +1410,14 @@ Partial Friend Class Main
     '------------------------------------------------------------------------------------------------------------
 
     Public Sub Cmd_EditDefault()
-        Me.EditDefaultFildPath()
+        Me.EditDefaultFilePath()
         ' Only in default-file mode does a changed path take effect immediately.
         If Me.p_bDefaultFileMode Then
             Me.TryToEnsureDefaultFileLoaded()
         End If
     End Sub
 
-    Public Sub EditDefaultFildPath()
+    Public Sub EditDefaultFilePath()
         Dim sInitialValue As String
 
         sInitialValue = p_sDefaultFilePath()
