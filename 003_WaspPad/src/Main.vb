@@ -1623,7 +1623,7 @@ Partial Friend Class Main
             Case "Debug"
                 Select Case CmdId
                     Case 0
-                        Me.Cmd_Debug_ResetResistration()
+                        Me.Cmd_Debug_ResetRegistration()
                     Case 1
                         Cmd_Debug_ResetNewCheck()
                     Case 2
@@ -1690,7 +1690,7 @@ Partial Friend Class Main
         End Try
     End Sub
 
-    Public Sub Cmd_Debug_ResetResistration()
+    Public Sub Cmd_Debug_ResetRegistration()
         g_RegVerLibReg.WriteSetting(ERegVerLib.RegistrationDealtwith, False)
     End Sub
 
