@@ -1627,11 +1627,11 @@ Partial Friend Class Main
                     Case 1
                         Cmd_Debug_ResetNewCheck()
                     Case 2
-                        Me.Cmd_dubug_TestUninstall()
+                        Me.Cmd_Debug_TestUninstall()
                     Case 3
-                        Me.Cmd_dubug_TestStart()
+                        Me.Cmd_Debug_TestStart()
                     Case 4
-                        Me.Cmd_dubug_ClearNewsCheckDate()
+                        Me.Cmd_Debug_ClearNewsCheckDate()
                     Case 5
                         ' OpenUrl starts the shell on the folder path, which opens the folder.
                         OpenUrl(Me.m_TempStore.m_sFolder)
@@ -1677,7 +1677,7 @@ Partial Friend Class Main
     End Sub
 #Region "Commands for dealing with uninstall condition"
     '----------------------------------------------------------------------------------------------------------------
-    Public Sub Cmd_dubug_ClearNewsCheckDate()
+    Public Sub Cmd_Debug_ClearNewsCheckDate()
         RegVerLib.g_RegVerLibReg.WriteSetting(ERegVerLib.DateLastUpdated, #1/1/1900#)
     End Sub
 
@@ -1702,10 +1702,10 @@ Partial Friend Class Main
         g_RegVerLibReg.WriteSetting(ERegVerLib.NewstVersionKnown, "")
     End Sub
 
-    Public Sub Cmd_dubug_TestStart()
+    Public Sub Cmd_Debug_TestStart()
         m_FeedbakcInstrumentation.StartupInstrumentaion(Me, New WRegistration())
     End Sub
-    Public Sub Cmd_dubug_TestUninstall()
+    Public Sub Cmd_Debug_TestUninstall()
         Dim regVerLibUninstall As New CRejectionReasons_WaspPad
         DealWithTerminalQuestionaireOportunity(Me, regVerLibUninstall, 2, "WaspPad", "1.0.0")
     End Sub
