@@ -420,7 +420,7 @@ Public Class CommandsTests
                    Dim main As Main = Ui.StartMain()
                    Dim sVersion As String = Nothing
                    Ui.Answer(Sub(f)
-                                 sVersion = CType(f, WAbout).p_sVersionas
+                                 sVersion = CType(f, WAbout).p_sVersion
                                  Ui.FindControls(Of Button)(f).First(Function(b) b.Text = "Close").PerformClick()
                              End Sub)
                    Click(main, "Help", "About WaspPad.")

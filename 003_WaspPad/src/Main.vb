@@ -1717,7 +1717,7 @@ Partial Friend Class Main
     '----------------------------------------------------------------------------------------------------------------------
     Public Sub Cmd_About()
         Dim WinAbout1 As New WAbout()
-        WinAbout1.p_sVersionas = "Version 1.0.1"
+        WinAbout1.p_sVersion = "Version 1.0.1"
         WinAbout1.ShowDialog(Me)
     End Sub
 #End Region

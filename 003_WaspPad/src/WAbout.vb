@@ -5,7 +5,7 @@ Public Class WAbout
     ''' <summary>
     ''' The label has no designer text, so it reads empty until set.
     ''' </summary>
-    Public Property p_sVersionas() As String
+    Public Property p_sVersion() As String
         Get
             Return c_lbVersion.Text
         End Get
