@@ -37,11 +37,11 @@ Partial Friend Class CPrinter
         e.Graphics.SetClip(New Rectangle(e.MarginBounds.Left, e.MarginBounds.Top, e.MarginBounds.Width, scdBottom - scdTop - 1))
         m_tree.Draw(e.Graphics)
 
-        If Not p_bColate AndAlso m_iCopiesToGo > 1 Then
+        If Not p_bCollate AndAlso m_iCopiesToGo > 1 Then
             m_iCopiesToGo -= 1
             e.HasMorePages = True
         ElseIf ndNext IsNot Nothing Then
-            If Not p_bColate Then m_iCopiesToGo = p_iCopies
+            If Not p_bCollate Then m_iCopiesToGo = p_iCopies
             m_ndAt = ndNext
             m_iLineAt = iLineNext
             m_iPageAt += 1

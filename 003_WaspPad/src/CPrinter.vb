@@ -73,7 +73,7 @@ Partial Friend Class CPrinter
 
     End Sub
 
-    Public ReadOnly Property p_bColate() As Boolean
+    Public ReadOnly Property p_bCollate() As Boolean
         Get
             Return Me.m_PrintDocument.DefaultPageSettings.PrinterSettings.Collate
         End Get
