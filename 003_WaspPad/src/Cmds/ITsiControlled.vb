@@ -4,7 +4,7 @@ Namespace Cmds
 ''' </summary>
 Friend Interface ITsiControlled
     ReadOnly Property p_bIsVisible() As Boolean
-    ReadOnly Property p_bIsEnabeld() As Boolean
+    ReadOnly Property p_bIsEnabled() As Boolean
     ReadOnly Property p_sText() As String
     ReadOnly Property p_Shortcut() As Keys
 End Interface

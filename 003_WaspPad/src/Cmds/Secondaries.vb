@@ -68,7 +68,7 @@ Namespace Cmds
 		End Sub
 		
 		
-		Public Overridable ReadOnly Property p_bIsEnabeld() As Boolean Implements ITsiControlled.p_bIsEnabeld
+		Public Overridable ReadOnly Property p_bIsEnabled() As Boolean Implements ITsiControlled.p_bIsEnabled
 			Get
 				Return InherentlyEnabled
 			End Get
@@ -142,7 +142,7 @@ Namespace Cmds
 	Friend Class CTSMenuItem_SubMenu
 		Inherits CTSMenuItem
 		
-		Public Overrides ReadOnly Property p_bIsEnabeld() As Boolean
+		Public Overrides ReadOnly Property p_bIsEnabled() As Boolean
 			Get
                 Stop
 				Return False

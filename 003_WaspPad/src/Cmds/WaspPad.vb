@@ -590,7 +590,7 @@ Class CToolStripMenuItem
         Me.Setup(sText)
     End Sub
 
-    Public ReadOnly Property p_bIsEnabeld() As Boolean Implements ITsiControlled.p_bIsEnabeld
+    Public ReadOnly Property p_bIsEnabled() As Boolean Implements ITsiControlled.p_bIsEnabled
         Get
             ' Always False, so at opening this item is disabled.
             Return False

@@ -79,7 +79,7 @@ Module modToolStripManagement
                     Dim sbCtrl As ITsiControlled = tsiCrl
                     ' Text and shortcut are refreshed at each opening. AllwaysVisible overrides
                     ' visibility only, not the enabled state.
-                    tsiCrl.Enabled = sbCtrl.p_bIsEnabeld
+                    tsiCrl.Enabled = sbCtrl.p_bIsEnabled
                     tsiCrl.Text = sbCtrl.p_sText
                     If general.IsType(tsiCrl, GetType(CTSMenuItem_Cmd)) Then CType(tsiCrl, CTSMenuItem_Cmd).ShortcutKeys = sbCtrl.p_Shortcut
                     bItemIsVisible = (sbCtrl.p_bIsVisible Or CmdItemVibility = ECmdItemVibility.AllwaysVisible)
