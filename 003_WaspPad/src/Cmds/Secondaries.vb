@@ -9,7 +9,7 @@ Namespace Cmds
 	
 	''' <summary>
 	''' Menu item with an id and an empty policy. Subclasses decide visibility and enabling by
-	''' overriding InherentlyVisible and InherentlyEnabled, which OnRevieweVisibility applies.
+	''' overriding InherentlyVisible and InherentlyEnabled, which OnReviewVisibility applies.
 	''' </summary>
 	Friend Class CTSMenuItem
 		Inherits ToolStripMenuItem
@@ -62,7 +62,7 @@ Namespace Cmds
 		''' The base versions always return True, so only overrides make a review hide or disable
 		''' the item.
 		''' </summary>
-		Friend Overridable Sub OnRevieweVisibility()
+		Friend Overridable Sub OnReviewVisibility()
 			Me.Visible = InherentlyVisible
 			Me.Enabled = InherentlyEnabled
 		End Sub
@@ -244,7 +244,7 @@ Namespace Cmds
 		Private Sub m_CmdManager_Event_EnablingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_CmdManager.Event_EnablingChanged
 			Me.Enabled = (m_cmd.p_bEnabled Or m_cmd.p_bAllwaysEnabled)
 			Me.Checked = m_cmd.m_bToggled
-			OnRevieweVisibility()
+			OnReviewVisibility()
 		End Sub
 		
 		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -258,7 +258,7 @@ Namespace Cmds
 		''' here.
 		''' </summary>
 		Private Sub m_CmdManager_Event_MenuItemsNeedReview(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_CmdManager.Event_MenuItemsNeedReview
-			OnRevieweVisibility()
+			OnReviewVisibility()
 			Me.Text = m_cmd.m_text
 		End Sub
 	End Class
