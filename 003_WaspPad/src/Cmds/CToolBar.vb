@@ -44,7 +44,7 @@ Friend Class CToolBar : Inherits ToolBar
         cmdbtn.OnCmdIssued()
     End Sub
 
-    Sub SetCmdManamgerReposotory(ByVal CmdManager As CCmdManager) Implements IToolBar.SetCmdManamgerReposotory
+    Sub SetCmdManager(ByVal CmdManager As CCmdManager) Implements IToolBar.SetCmdManager
         m_CmdManager = CmdManager
     End Sub
 

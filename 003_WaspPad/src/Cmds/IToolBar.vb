@@ -5,7 +5,7 @@ Namespace Cmds
 Friend Interface IToolBar
     ReadOnly Property p_Control() As System.Windows.Forms.Control
     ReadOnly Property p_sID() As String
-    Sub SetCmdManamgerReposotory(ByVal CmdManager As CCmdManager)
+    Sub SetCmdManager(ByVal CmdManager As CCmdManager)
     ReadOnly Property p_buttons() As ToolBar.ToolBarButtonCollection
     ' For RegularToolBars
     Sub AddCommand(ByVal cmd As CCmd)
