@@ -306,7 +306,7 @@ Namespace Cmds
 			RaiseEvent Event_CmdIssued(Me, New EventArgs())
 		End Sub
 		
-		Friend Sub RegisterCmdManagerWithougToolBar(ByVal cm As CCmdManager)
+		Friend Sub RegisterCmdManagerWithoutToolBar(ByVal cm As CCmdManager)
 			cm.SetContainer(Me)
 			m_zCmdManagers.Add(cm, cm.m_sID)
 		End Sub

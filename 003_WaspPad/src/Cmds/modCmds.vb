@@ -56,7 +56,7 @@ Friend Module modCmds
         RaiseEvent Event_CmdIssued(Nothing, New EventArgs())
     End Sub
 
-    Friend Sub RegisterCmdManagerWithougToolBar(ByVal cm As CCmdManager)
+    Friend Sub RegisterCmdManagerWithoutToolBar(ByVal cm As CCmdManager)
         m_zCmdManagers.Add(cm, cm.m_sID)
     End Sub
     Friend Sub RegisterCmdManager(ByVal cm As CCmdManager, ByVal sGroup As String)
