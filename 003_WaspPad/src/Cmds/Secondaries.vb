@@ -335,7 +335,7 @@ Namespace Cmds
 		''' Only the current handler can disable the manager, so a handler that was replaced cannot
 		''' turn off its successor.
 		''' </summary>
-		Public Function DissableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
+		Public Function DisableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
 			Dim cm As CCmdManager = GetCmdManager(sID)
 			If cm IsNot Nothing AndAlso CmdHandler Is cm.p_CmdHandler Then
 				cm.p_CmdHandler = Nothing

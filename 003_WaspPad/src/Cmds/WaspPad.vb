@@ -125,7 +125,7 @@ Friend Class CCmdManager
             ' The commands are disabled before listeners are told, and the handler is cleared
             ' last, so during Event_EnablingChanged p_CmdHandler still refers to the old handler.
             Me.SetAllCmdEnableStates(False)
-            DissableCmdManager(Me.m_sID, CmdHandler)
+            DisableCmdManager(Me.m_sID, CmdHandler)
             Me.OnEnablingChanged(New System.EventArgs)
             ' With no handler, p_bEnabled reads False and Execute runs no command.
             Me.m_CmdHandler = Nothing

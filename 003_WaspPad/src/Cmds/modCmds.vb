@@ -69,7 +69,7 @@ Friend Module modCmds
     ''' <summary>
     ''' Only the handler that currently owns the manager can disable it. Always returns Nothing.
     ''' </summary>
-    Public Function DissableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
+    Public Function DisableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
         Dim cm As CCmdManager
 
         cm = GetCmdManager(sID)

@@ -413,9 +413,9 @@ Partial Friend Class CTree
 
     Protected Overrides Sub OnLostFocus(ByVal e As System.EventArgs)
         MyBase.OnLostFocus(e)
-        m_CmdManager_Repository.DissableCmdManager("Edit", Me)
-        m_CmdManager_Repository.DissableCmdManager("Insert", Me)
-        m_CmdManager_Repository.DissableCmdManager("Selection", Me)
+        m_CmdManager_Repository.DisableCmdManager("Edit", Me)
+        m_CmdManager_Repository.DisableCmdManager("Insert", Me)
+        m_CmdManager_Repository.DisableCmdManager("Selection", Me)
 
     End Sub
 
