@@ -118,7 +118,7 @@ Friend Class CCmdManager
     ''' use them, so the cmd manager is no longer enabled.
     ''' </summary>
     ''' <param name="CmdHandler">Handler doing the disable.</param>
-    Friend Function Dissable(ByVal CmdHandler As ICmdHandler) As Integer
+    Friend Function Disable(ByVal CmdHandler As ICmdHandler) As Integer
         ' Only the handler that currently owns the manager can disable it. A call from any other
         ' handler is ignored.
         If Me.p_CmdHandler Is CmdHandler Then
@@ -227,7 +227,7 @@ Friend Class CCmdManager
             Return Me.m_CmdHandler
         End Get
         Set(ByVal Value As ICmdHandler)
-            ' Unlike Enable and Dissable, this setter raises no event, so listeners are not told
+            ' Unlike Enable and Disable, this setter raises no event, so listeners are not told
             ' of the change.
             Me.m_CmdHandler = Value
         End Set
