@@ -471,7 +471,7 @@ Friend Class CCmdManager
     ''' Specifies if a command should appear or dissapear from the screen.
     ''' I.e. sets property p_MenuItemVisible.
     ''' </summary>
-    Friend Sub SetAllCmdMenuItemVisbility(ByVal bVisible As Boolean)
+    Friend Sub SetAllCmdMenuItemVisibility(ByVal bVisible As Boolean)
         For Each cmd As CCmd In Me.m_zCmds
             Me.SetCmdMenuItemVisibility(cmd.m_idCmd, bVisible)
         Next
