@@ -29,24 +29,24 @@ Friend Class WToolBarWindow : Inherits UserControl
     ''' <summary>
     ''' A counter, so suspend and resume calls can nest.
     ''' </summary>
-    Private m_iFormatingSuspended As Integer = 0
+    Private m_iFormattingSuspended As Integer = 0
 
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
         MyBase.OnSizeChanged(e)
     End Sub
 
     Friend Sub SuspendFormatting()
-        m_iFormatingSuspended += 1
+        m_iFormattingSuspended += 1
     End Sub
     Friend Sub ResumeFormatting()
-        m_iFormatingSuspended -= 1
+        m_iFormattingSuspended -= 1
         ' Visibility is applied only when the outermost resume brings the counter back to zero.
         ' Layout is not re-run here.
-        If m_iFormatingSuspended = 0 Then ReviewVisibility()
+        If m_iFormattingSuspended = 0 Then ReviewVisibility()
     End Sub
     Friend ReadOnly Property p_bIsFormatingSuspended() As Boolean
         Get
-            Return m_iFormatingSuspended > 0
+            Return m_iFormattingSuspended > 0
         End Get
     End Property
 
@@ -126,7 +126,7 @@ Friend Class WToolBarWindow : Inherits UserControl
         AddTbWithoutReformat(tb, sGroup)
     End Sub
     Private Sub ConditionalyReviewVisibility()
-        If m_iFormatingSuspended = 0 Then
+        If m_iFormattingSuspended = 0 Then
             ReviewVisibility()
         End If
     End Sub
