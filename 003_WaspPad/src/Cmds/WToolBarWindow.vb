@@ -44,7 +44,7 @@ Friend Class WToolBarWindow : Inherits UserControl
         ' Layout is not re-run here.
         If m_iFormattingSuspended = 0 Then ReviewVisibility()
     End Sub
-    Friend ReadOnly Property p_bIsFormatingSuspended() As Boolean
+    Friend ReadOnly Property p_bIsFormattingSuspended() As Boolean
         Get
             Return m_iFormattingSuspended > 0
         End Get
@@ -153,7 +153,7 @@ Friend Class WToolBarWindow : Inherits UserControl
         Dim tbLoc As CTBloc
 
         ' While suspended, nothing is moved. ResumeFormatting does not call this again.
-        If p_bIsFormatingSuspended Then Exit Sub
+        If p_bIsFormattingSuspended Then Exit Sub
         iLeft = 0
         iTop = 0
         i = 0
