@@ -106,7 +106,7 @@ Friend Class WToolBarWindow : Inherits UserControl
         If tbLoc IsNot Nothing Then
             If tbLoc.m_tb IsNot Nothing Then
                 tbLoc.m_bVisible = True
-                ConditionalyReviewVisibility()
+                ConditionallyReviewVisibility()
             End If
         End If
     End Sub
@@ -118,14 +118,14 @@ Friend Class WToolBarWindow : Inherits UserControl
         tbLoc = GetToolBarLoc(sID)
         If tbLoc IsNot Nothing Then
             tbLoc.m_bVisible = False
-            ConditionalyReviewVisibility()
+            ConditionallyReviewVisibility()
         End If
     End Sub
 
     Friend Sub RegisterToolBar(ByVal tb As IToolBar, ByVal sGroup As String)
         AddTbWithoutReformat(tb, sGroup)
     End Sub
-    Private Sub ConditionalyReviewVisibility()
+    Private Sub ConditionallyReviewVisibility()
         If m_iFormattingSuspended = 0 Then
             ReviewVisibility()
         End If
