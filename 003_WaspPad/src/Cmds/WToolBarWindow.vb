@@ -149,14 +149,14 @@ Friend Class WToolBarWindow : Inherits UserControl
         Dim iLeft As Integer
         Dim iTop As Integer
         Dim iHeight As Integer
-        Dim i As Integer
+        Dim iBottom As Integer
         Dim tbLoc As CTBloc
 
         ' While suspended, nothing is moved. ResumeFormatting does not call this again.
         If p_bIsFormattingSuspended Then Exit Sub
         iLeft = 0
         iTop = 0
-        i = 0
+        iBottom = 0
         iHeight = 0
 
         ' Ungrouped toolbars flow left to right and wrap to a new row, which starts below the
@@ -177,7 +177,7 @@ Friend Class WToolBarWindow : Inherits UserControl
                 ctl.Left = iLeft
                 ctl.Top = iTop
                 ' Tracks the bottom of the last placed item; it becomes this control's Height.
-                i = iTop + iHeight
+                iBottom = iTop + iHeight
                 iLeft += ctl.Width
                 If iLeft > Me.Width Then
                     iLeft = 0
@@ -198,7 +198,7 @@ Friend Class WToolBarWindow : Inherits UserControl
             iHeight = Math.Max(iHeight, group.m_iHeight)
             group.m_iLeft = iLeft
             group.m_iTop = iTop
-            i = iTop + iHeight
+            iBottom = iTop + iHeight
             iLeft += group.m_iWidth
             If iLeft > Me.Width Then
                 iLeft = 0
@@ -216,7 +216,7 @@ Friend Class WToolBarWindow : Inherits UserControl
             End If
         Next
 
-        Me.Height = i
+        Me.Height = iBottom
     End Sub
 End Class
 End Namespace
