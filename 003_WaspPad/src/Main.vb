@@ -1005,17 +1005,17 @@ Partial Friend Class Main
         ' Keeps only the last folder and the file name. Example: "C:\Docs\Notes\a.ntp" becomes
         ' "...\Notes\a.ntp". "C:\a.ntp" and names without a backslash come back unchanged.
         Dim sShortened As String
-        Dim lastneg As Integer
+        Dim idxBackslash As Integer
         sShortened = sFilePath
-        lastneg = sFilePath.LastIndexOf("\"c)
-        If lastneg >= 0 Then
-            Dim sSub As String = sFilePath.Substring(0, lastneg)
-            lastneg = sSub.LastIndexOf("\"c)
+        idxBackslash = sFilePath.LastIndexOf("\"c)
+        If idxBackslash >= 0 Then
+            Dim sSub As String = sFilePath.Substring(0, idxBackslash)
+            idxBackslash = sSub.LastIndexOf("\"c)
         End If
         'Take out all folders up to last
-        If lastneg >= 0 Then
+        If idxBackslash >= 0 Then
             'Hide all folder structure except for the last one
-            sShortened = "..." & sFilePath.Substring(lastneg)
+            sShortened = "..." & sFilePath.Substring(idxBackslash)
         End If
         Return sShortened
     End Function
