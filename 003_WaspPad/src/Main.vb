@@ -758,8 +758,8 @@ Partial Friend Class Main
         ' extension is text. With no dot at all, the TreatNoneAs value decides. The dot search
         ' covers the whole path, so a dot in a folder name such as "C:\v1.2\notes" counts as
         ' an extension and yields Text.
-        Dim idxPeroid As Integer = sFilePath.LastIndexOf("."c)
-        If idxPeroid < 0 Then
+        Dim idxPeriod As Integer = sFilePath.LastIndexOf("."c)
+        If idxPeriod < 0 Then
             'Either qualify the extension or accept as is based on sFilePath
             If TreatNoneAs = ETreatNoneAs.NodeFile Then
                 ' sFilePath is passed ByVal, so the added extension never reaches the caller;
