@@ -688,12 +688,12 @@ Partial Friend Class Main
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[New]), True)
             ' Save and Abandon need a disk-backed document with changes; an Unsaved document
             ' has to go through Save As.
-            Dim bEdittedAndLoaded As Boolean = Not (Me.m_NoteBook Is Nothing) And _
+            Dim bEditedAndLoaded As Boolean = Not (Me.m_NoteBook Is Nothing) And _
             (Me.m_RecordCenter.p_bChanged) And _
             Me.p_bLoadedWithDocFromDisk
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Save), bEdittedAndLoaded)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Save), bEditedAndLoaded)
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.SaveAs), Not (Me.m_NoteBook Is Nothing))
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.AbandonChanges), bEdittedAndLoaded)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.AbandonChanges), bEditedAndLoaded)
             ' Close is withheld for the system document and when nothing is loaded.
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Close), (Me.p_LoadStatus = EMainLoadStatus.Unsaved) Or (Me.p_LoadStatus = EMainLoadStatus.NameDocument))
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[Open]), True)
