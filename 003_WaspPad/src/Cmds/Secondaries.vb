@@ -193,7 +193,7 @@ Namespace Cmds
 		''' visible.
 		''' </summary>
 		Friend Overrides Function InherentlyVisible() As Boolean
-			Return m_cmd.m_bMenuItemVisible Or m_bAllwaysVisible
+			Return m_cmd.p_bMenuItemVisible Or m_bAllwaysVisible
 		End Function
 		
 		

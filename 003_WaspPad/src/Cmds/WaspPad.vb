@@ -462,7 +462,7 @@ Friend Class CCmdManager
         Dim cmd As CCmd = Me.p_cmd(idCmd)
         If Not cmd Is Nothing Then
             ' Unlike SetCmdMenuItemVisibility, the enabled flag is left as it is.
-            cmd.m_bMenuItemVisible = False
+            cmd.p_bMenuItemVisible = False
             Me.OnEnablingChanged(New System.EventArgs)
         End If
     End Sub
@@ -484,7 +484,7 @@ Friend Class CCmdManager
     Friend Sub SetCmdMenuItemVisibility(ByVal idCmd As Integer, ByVal bVisible As Boolean)
         Dim cmd As CCmd = Me.p_cmd(idCmd)
         If Not cmd Is Nothing Then
-            cmd.m_bMenuItemVisible = bVisible
+            cmd.p_bMenuItemVisible = bVisible
             ' Hiding also disables the command, but showing it does not enable it again.
             If Not bVisible Then cmd.p_bEnabled = False
             Me.OnEnablingChanged(New System.EventArgs)
@@ -499,7 +499,7 @@ Friend Class CCmdManager
         If Not cmd Is Nothing Then
             ' Either state sets the item visible, so this undoes HideCmdMenuItem and
             ' SetCmdMenuItemVisibility(False).
-            cmd.m_bMenuItemVisible = True
+            cmd.p_bMenuItemVisible = True
             cmd.p_bEnabled = bEnabled
             Me.OnEnablingChanged(New System.EventArgs)
         End If
@@ -672,12 +672,12 @@ Class CCmd_Help
         Me.m_ldHelp = ldHelp
     End Sub
 
-    Public Overrides Property m_bMenuItemVisible() As Boolean
+    Public Overrides Property p_bMenuItemVisible() As Boolean
         Get
-            Return MyBase.m_bMenuItemVisible
+            Return MyBase.p_bMenuItemVisible
         End Get
         Set(ByVal Value As Boolean)
-            MyBase.m_bMenuItemVisible = Value
+            MyBase.p_bMenuItemVisible = Value
         End Set
     End Property
 
@@ -749,7 +749,7 @@ Friend Class CCmd
     ''' <summary>
     ''' True when the menu item should be visible.
     ''' </summary>
-    Protected p_bMenuItemVisible As Boolean = True
+    Protected m_bMenuItemVisible As Boolean = True
 
     ''' <summary>
     ''' Used to assign a command to a file explorer node in the main form.
@@ -844,12 +844,12 @@ Friend Class CCmd
         Return False
     End Function
 
-    Public Overridable Property m_bMenuItemVisible() As Boolean
+    Public Overridable Property p_bMenuItemVisible() As Boolean
         Get
-            Return Me.p_bMenuItemVisible
+            Return Me.m_bMenuItemVisible
         End Get
         Set(ByVal Value As Boolean)
-            Me.p_bMenuItemVisible = Value
+            Me.m_bMenuItemVisible = Value
         End Set
     End Property
 
