@@ -496,8 +496,8 @@ Partial Friend Class Main
         ' Startup instrumentation runs on the first activation only, when the form is already
         ' on screen, and it starts the session timer that OnClosing reads.
         If Not m_bStartupAdminCompleted Then
-            m_FeedbakcInstrumentation = New CFeedbackInstrumentation(2, 1, "1.0.0")
-            m_FeedbakcInstrumentation.StartupInstrumentaion(Me, New WRegistration())
+            m_FeedbackInstrumentation = New CFeedbackInstrumentation(2, 1, "1.0.0")
+            m_FeedbackInstrumentation.StartupInstrumentaion(Me, New WRegistration())
             m_bStartupAdminCompleted = True
         End If
     End Sub
@@ -540,7 +540,7 @@ Partial Friend Class Main
     Private m_bPrintOption_ShowOnlyVisibleNodes As Boolean = False
     Private m_bPrintOption_ShowExpanders As Boolean = False
 
-    Private m_FeedbakcInstrumentation As CFeedbackInstrumentation
+    Private m_FeedbackInstrumentation As CFeedbackInstrumentation
     ''' <summary>When true application has been activate at least once. 
     ''' False at least until startup administration has been taken care of.</summary>
     ''' <remarks></remarks>
@@ -1518,7 +1518,7 @@ Partial Friend Class Main
             g_RegVerLibReg.IncrementSetting(ERegVerLib.NumDocsCreated, m_iNumDocsCreated)
             ' m_timeStarted is set by the startup instrumentation in OnActivated, which has to
             ' have run before this point.
-            g_RegVerLibReg.IncrementSetting(ERegVerLib.TotalSessionTime, CInt(Now.Subtract(m_FeedbakcInstrumentation.m_timeStarted).TotalSeconds))
+            g_RegVerLibReg.IncrementSetting(ERegVerLib.TotalSessionTime, CInt(Now.Subtract(m_FeedbackInstrumentation.m_timeStarted).TotalSeconds))
             g_RegVerLibReg.IncrementSetting(ERegVerLib.NumRun, 1)
         End If
     End Sub
@@ -1703,7 +1703,7 @@ Partial Friend Class Main
     End Sub
 
     Public Sub Cmd_Debug_TestStart()
-        m_FeedbakcInstrumentation.StartupInstrumentaion(Me, New WRegistration())
+        m_FeedbackInstrumentation.StartupInstrumentaion(Me, New WRegistration())
     End Sub
     Public Sub Cmd_Debug_TestUninstall()
         Dim regVerLibUninstall As New CRejectionReasons_WaspPad
