@@ -155,15 +155,15 @@ Partial Friend Class Main
 
 #End Region '------------------------------------------------------------------------------------------------------------
 
-    Public Sub AddStandardSublists(ByVal n1 As CNote)
-        ' Builds a sample tree under n1: A, then B with three children taken from aNames(1) to
+    Public Sub AddStandardSublists(ByVal nParent As CNote)
+        ' Builds a sample tree under nParent: A, then B with three children taken from aNames(1) to
         ' aNames(3), then C.
         Dim nFirst As New CNote(m_NoteBook)
         nFirst(0).Add(New CContent_Text("AAAAAA"))
-        n1.Notes.Add(nFirst)
+        nParent.Notes.Add(nFirst)
         Dim nSecond As New CNote(m_NoteBook)
         nSecond(0).Add(New CContent_Text("BBBBBB"))
-        n1.Notes.Add(nSecond)
+        nParent.Notes.Add(nSecond)
         Dim aNames(10) As String
         aNames(0) = "MMMMMM"
         aNames(1) = "NNNNNN"
@@ -180,7 +180,7 @@ Partial Friend Class Main
         Next
         nThird = New CNote(m_NoteBook)
         nThird(0).Add(New CContent_Text("CCCCCC"))
-        n1.Notes.Add(nThird)
+        nParent.Notes.Add(nThird)
     End Sub
 
     Public Sub New()
