@@ -1347,13 +1347,13 @@ Partial Friend Class Main
 #Region "            New document files"
     '------------------------------------------------------------------------------------------------------------
     Public Function MakeNewMinimumNotebook(Optional ByVal notebook As CNoteBook = Nothing) As CNoteBook
-        Dim nfe As CNote
+        Dim nEmpty As CNote
         If notebook Is Nothing Then notebook = New CNoteBook()
-        nfe = New CNote(notebook)
+        nEmpty = New CNote(notebook)
         ' The single note with empty text makes the notebook non-empty, which SetNoteBook
         ' requires before it will bind.
-        nfe(0).Add(New CContent_Text(""))
-        notebook.Notes.Add(nfe)
+        nEmpty(0).Add(New CContent_Text(""))
+        notebook.Notes.Add(nEmpty)
         Return notebook
     End Function
 
