@@ -1622,20 +1622,20 @@ Partial Friend Class Main
 #Region "Egg Commands for investigation"
             Case "Debug"
                 Select Case CmdId
-                    Case 0
+                    Case CInt(ECmdsDebug.ResetRegistration)
                         Me.Cmd_Debug_ResetRegistration()
-                    Case 1
+                    Case CInt(ECmdsDebug.ResetNewCheck)
                         Cmd_Debug_ResetNewCheck()
-                    Case 2
+                    Case CInt(ECmdsDebug.TestUninstall)
                         Me.Cmd_Debug_TestUninstall()
-                    Case 3
+                    Case CInt(ECmdsDebug.TestStart)
                         Me.Cmd_Debug_TestStart()
-                    Case 4
+                    Case CInt(ECmdsDebug.ClearNewsCheckDate)
                         Me.Cmd_Debug_ClearNewsCheckDate()
-                    Case 5
+                    Case CInt(ECmdsDebug.OpenTempFolder)
                         ' OpenUrl starts the shell on the folder path, which opens the folder.
                         OpenUrl(Me.m_TempStore.m_sFolder)
-                    Case 6
+                    Case CInt(ECmdsDebug.OpenInOldFormat)
                         Me.Cmd_Debug_OpenInOldFormat()
 
                 End Select
