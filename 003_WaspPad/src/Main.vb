@@ -380,7 +380,7 @@ Partial Friend Class Main
         cmHelp.AddSeparator("")
         cmHelp.AddCommand("Show help items on every menu.", 2, -1, ECmdType.Toggle, Keys.None, "")
         ' The toggle starts from the stored user preference.
-        cmHelp(2) = modHelp.AreMenuHelpsWantedByUser()
+        cmHelp(CInt(ECmdsHelp.MenuHelps)) = modHelp.AreMenuHelpsWantedByUser()
         cmHelp.AddSeparator("")
         cmHelp.AddCommand("About WaspPad.", 50, -1, ECmdType.Click, Keys.None, "")
         m_CmdManager_Repository.RegisterCmdManager(cmHelp, "HELP")
@@ -1526,7 +1526,7 @@ Partial Friend Class Main
     Public Sub Cmd_AllwaysOnTop()
         g_FeatureFlags = g_FeatureFlags Or FWaspPadFeatureFlags.AllwaysOnTop
         ' TopMost follows the checked state of the View toggle.
-        Me.TopMost = Me.p_cmView(0)
+        Me.TopMost = Me.p_cmView(CInt(ECmdsView.AllwaysOnTop))
     End Sub
     Public Sub Cmd_Zoom(ByVal iDelta As Integer)
         c_tree.Cmd_Zoom(iDelta)
@@ -1534,8 +1534,8 @@ Partial Friend Class Main
 
     Private Sub Cmd_Help_MenuHelps()
         ' Stores the toggle's current checked state as the user's preference.
-        Me.p_cmHelp(2) = Me.p_cmHelp(2)
-        MenuHelpsWantedByUser(Me.p_cmHelp(2))
+        Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps)) = Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps))
+        MenuHelpsWantedByUser(Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps)))
     End Sub
 
     Public Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object) Implements ICmdHandler.DoCommand_Val
