@@ -405,8 +405,7 @@ Partial Friend Class Main
 
     Friend Function GetGenericSettingRegistryKey() As RegistryKey
         ' CreateSubKey opens the key under the current user, or creates it; callers close it.
-        Dim regUser As RegistryKey = Registry.CurrentUser
-        Return regUser.CreateSubKey("PromopadGenericSettings")
+        Return Registry.CurrentUser.CreateSubKey("PromopadGenericSettings")
     End Function
 
     ''' <summary>
@@ -921,8 +920,7 @@ Partial Friend Class Main
             ' The user settles unsaved changes first; the current document is replaced only when
             ' the recent file loads.
             If EnsureSavedtoUsersSatisfaction() Then
-                Dim fp As String = prevcon.m_sPath
-                LoadFileAsDocument(fp)
+                LoadFileAsDocument(prevcon.m_sPath)
             End If
         End If
     End Sub
@@ -1313,8 +1311,7 @@ Partial Friend Class Main
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
         Dlg.Filter = k_sNfeTxtAll_Filter
-        Dim eDlgResult As DialogResult = Dlg.ShowDialog(Me)
-        If eDlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             If Me.EnsureSavedtoUsersSatisfaction() Then
                 LoadFileAsDocument(Dlg.FileName)
             End If
@@ -1359,8 +1356,7 @@ Partial Friend Class Main
 
     Public Sub Cmd_HelpAsNodeFile()
         If Me.UnloadWithUserConsultation() Then
-            Dim bOk As Boolean = LoadFile(Application.StartupPath() & "\Help\Help.ntp", "WaspPad Help")
-            If bOk Then
+            If LoadFile(Application.StartupPath() & "\Help\Help.ntp", "WaspPad Help") Then
                 ' An empty id makes the help file count as Unsaved. Save therefore stays
                 ' disabled, and the user can only write it elsewhere with Save As.
                 m_sLoadedFileId = ""
@@ -1389,8 +1385,7 @@ Partial Friend Class Main
     End Sub
 
     Public Sub SetNewFile()
-        Dim notebook As CNoteBook = MakeNewMinimumNotebook()
-        SetNoteBook(notebook, k_sWindowTitle_Unsaved)
+        SetNoteBook(MakeNewMinimumNotebook(), k_sWindowTitle_Unsaved)
         m_sLoadedFileId = ""
     End Sub
 
@@ -1432,15 +1427,13 @@ Partial Friend Class Main
         Dlg.CheckFileExists = False
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
-        Dim DlgResult As DialogResult = Dlg.ShowDialog(Me)
-        If DlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             Dim bOk As Boolean = True
             Dim sFilePath As String = Dlg.FileName
             If Not (My.Computer.FileSystem.FileExists(sFilePath)) Then
                 bOk = False
                 If (MsgBox("Do you want to create it?", MsgBoxStyle.YesNo, "'" & ShortenFilePath(sFilePath) & "' does not exist.") = MsgBoxResult.Yes) Then
-                    Dim notebook As CNoteBook = Me.MakeNewMinimumNotebook()
-                    bOk = SaveNoteBookToFile(notebook, sFilePath, EVolume.Load)
+                    bOk = SaveNoteBookToFile(Me.MakeNewMinimumNotebook(), sFilePath, EVolume.Load)
                 End If
             End If
             If bOk Then
