@@ -24,9 +24,8 @@ Friend Class WPrintOptions
     PGSetupDlg.PageSettings = m_main.m_PageSettings
     PGSetupDlg.PrinterSettings = m_main.m_PageSettings.PrinterSettings
 
-    Dim dr As DialogResult = PGSetupDlg.ShowDialog(Me.FindForm())
     ' Saved on page-setup OK, so changes persist even if this dialog is then cancelled.
-    If dr = Windows.Forms.DialogResult.OK Then
+    If PGSetupDlg.ShowDialog(Me.FindForm()) = Windows.Forms.DialogResult.OK Then
       If Not m_main Is Nothing Then
         m_main.SavePageAndPrintSettingsToRegistry()
       End If

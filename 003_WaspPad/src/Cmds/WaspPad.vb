@@ -320,8 +320,7 @@ Friend Class CCmdManager
 
     Private Shared Sub EnsureMenuEndsWithASeparator(ByVal ts As ToolStrip)
         If ts.Items.Count > 0 Then
-            Dim tsi As ToolStripItem = ts.Items(ts.Items.Count - 1)
-            If Not IsSeparator(tsi) Then AddSeparatorToMenu(ts)
+            If Not IsSeparator(ts.Items(ts.Items.Count - 1)) Then AddSeparatorToMenu(ts)
         End If
     End Sub
 
@@ -329,8 +328,7 @@ Friend Class CCmdManager
     ''' Adds a seaparator to a standalone tool strip
     ''' </summary>
     Friend Shared Sub AddSeparatorToMenu(ByVal ts As ToolStrip)
-        Dim tssep As New ToolStripSeparator
-        ts.Items.Add(tssep)
+        ts.Items.Add(New ToolStripSeparator)
     End Sub
 
     Private Shared Function EnsureSubMenu(ByVal m As ToolStrip, ByVal sSubMenu As String) As CTSMenuItem

@@ -24,10 +24,7 @@ Friend Module modHelp
     ''' Any stored value, not just "No", means help is unwanted.
     ''' </summary>
     Friend Function AreMenuHelpsWantedByUser() As Boolean
-        Dim sRead As String
-
-        sRead = GetSetting("Promopad", "Help", "WantedInMenus", "")
-        Return sRead = ""
+        Return GetSetting("Promopad", "Help", "WantedInMenus", "") = ""
     End Function
 
 
