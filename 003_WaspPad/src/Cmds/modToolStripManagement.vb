@@ -56,7 +56,7 @@ Module modToolStripManagement
         For Each tsiCrl As ToolStripItem In ts.Items
             If general.IsType(tsiCrl, GetType(ToolStripSeparator)) Then
                 'If it is a separator then visible only if allready not the first item, or last item.
-                bItemIsVisible = CBool(bFirstItem = False)
+                bItemIsVisible = (bFirstItem = False)
                 bFirstItem = True
             Else
                 bItemIsVisible = False
