@@ -41,7 +41,7 @@ Friend Module modMian
     'Registry ROOT
     Public Const k_sRegAppname As String = "Promopad"
     'Registry sections
-    Public Const g_sRegSec_General As String = "General"
+    Public Const k_sRegSec_General As String = "General"
     ''' <summary>
     ''' Registry section and key names are stored; renaming one loses values already saved under the
     ''' old name.
