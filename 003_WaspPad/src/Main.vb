@@ -1483,7 +1483,7 @@ Partial Friend Class Main
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        MakeTempFileName()
+        EnsureTempFolderAndFindBackups()
         If m_NoteBook Is Nothing Then Cmd_New()
 
 
@@ -1785,7 +1785,7 @@ Partial Friend Class Main
         Return Nothing
     End Function
 
-    Public Function MakeTempFileName() As Boolean
+    Public Function EnsureTempFolderAndFindBackups() As Boolean
         ' Makes sure the shared temp folder exists, then gathers readable backup files found
         ' there.
         Dim sTempFolder As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\" & "WaspPad"
