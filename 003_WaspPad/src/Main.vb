@@ -592,7 +592,7 @@ Partial Friend Class Main
 
     Private WithEvents m_CmdManager_Repository As CCmdManager_Repository
 
-    Public ReadOnly Property p_cmRecordings() As CCmdManager
+    Public ReadOnly Property p_cmRecords() As CCmdManager
         Get
             If Not Me.m_CmdManager_Repository Is Nothing Then
                 Return m_CmdManager_Repository.GetCmdManager("Records")
@@ -718,7 +718,7 @@ Partial Friend Class Main
         End If
 
 
-        Dim cCm_Records As CCmdManager = Me.p_cmRecordings
+        Dim cCm_Records As CCmdManager = Me.p_cmRecords
         If Not cCm_Records Is Nothing Then
             cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Undo), m_RecordCenter.p_bUndoAvailable)
             cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Redo), m_RecordCenter.p_bRedoAvailable)
