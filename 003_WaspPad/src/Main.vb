@@ -872,8 +872,7 @@ Partial Friend Class Main
             dlg.DefaultExt = "ntp"
             dlg.ValidateNames = True
             dlg.Filter = k_sNfeTxtAll_Filter
-            Dim ResultDlg As DialogResult = dlg.ShowDialog(Me)
-            Select Case ResultDlg
+            Select Case dlg.ShowDialog(Me)
                 Case Windows.Forms.DialogResult.OK
                     Dim sFilePath As String = dlg.FileName
 
@@ -1259,7 +1258,6 @@ Partial Friend Class Main
     Public Sub Cmd_Debug_OpenInOldFormat()
         'Open a file from within a dialog box
         Dim fileO As System.IO.FileStream
-        Dim DlgResult As DialogResult
         Dim sInitial As String = Me.m_registry.ReadSetting_str(ERegValues.LastLoadPath, "")
         If sInitial = "" Then
             'Revert to my documents if necissary
@@ -1273,8 +1271,7 @@ Partial Friend Class Main
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
         Dlg.Filter = k_sNfeTxtAll_Filter
-        DlgResult = Dlg.ShowDialog(Me)
-        If DlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             ' Reads the file as one flat binary stream, without the multistream wrapper and
             ' without a temp store.
             fileO = New System.IO.FileStream(Dlg.FileName, FileMode.Open, FileAccess.Read)
