@@ -53,35 +53,35 @@ Module modToolStripManagement
         ' first following separator, which the trailing check below then hides.
         bFirstItem = True
 
-        For Each tsiCrl As ToolStripItem In ts.Items
-            If general.IsType(tsiCrl, GetType(ToolStripSeparator)) Then
+        For Each tsi As ToolStripItem In ts.Items
+            If general.IsType(tsi, GetType(ToolStripSeparator)) Then
                 'If it is a separator then visible only if allready not the first item, or last item.
                 bItemIsVisible = (bFirstItem = False)
                 bFirstItem = True
             Else
                 bItemIsVisible = False
                 Dim bIsOk As Boolean
-                If general.IsType(tsiCrl, GetType(CTSMenuItem_SubMenu)) Then
-                    Dim tsmSub As CTSMenuItem_SubMenu = tsiCrl
+                If general.IsType(tsi, GetType(CTSMenuItem_SubMenu)) Then
+                    Dim tsmSub As CTSMenuItem_SubMenu = tsi
                     ' A submenu is always enabled and visible only if something inside it is
                     ' visible.
-                    tsiCrl.Enabled = True
+                    tsi.Enabled = True
                     bItemIsVisible = ProcessToolStrip(tsmSub.DropDown, CmdItemVibility)
                     If bItemIsVisible Then bAnyItemVisible = True
-                ElseIf general.IsType(tsiCrl, GetType(CTSMenuItem_Help)) Then
+                ElseIf general.IsType(tsi, GetType(CTSMenuItem_Help)) Then
                     ' bResult stays True throughout, so help items follow
                     ' modHelp.AreMenuHelpsWantedByUser alone. A visible help item does not count
                     ' toward the result.
                     bIsOk = bResult And modHelp.AreMenuHelpsWantedByUser()
-                    tsiCrl.Enabled = bIsOk
+                    tsi.Enabled = bIsOk
                     bItemIsVisible = bIsOk
-                ElseIf general.IsInteface(tsiCrl, GetType(ITsiControlled)) Then
-                    Dim sbCtrl As ITsiControlled = tsiCrl
+                ElseIf general.IsInteface(tsi, GetType(ITsiControlled)) Then
+                    Dim sbCtrl As ITsiControlled = tsi
                     ' Text and shortcut are refreshed at each opening. AllwaysVisible overrides
                     ' visibility only, not the enabled state.
-                    tsiCrl.Enabled = sbCtrl.p_bIsEnabled
-                    tsiCrl.Text = sbCtrl.p_sText
-                    If general.IsType(tsiCrl, GetType(CTSMenuItem_Cmd)) Then CType(tsiCrl, CTSMenuItem_Cmd).ShortcutKeys = sbCtrl.p_Shortcut
+                    tsi.Enabled = sbCtrl.p_bIsEnabled
+                    tsi.Text = sbCtrl.p_sText
+                    If general.IsType(tsi, GetType(CTSMenuItem_Cmd)) Then CType(tsi, CTSMenuItem_Cmd).ShortcutKeys = sbCtrl.p_Shortcut
                     bItemIsVisible = (sbCtrl.p_bIsVisible Or CmdItemVibility = ECmdItemVibility.AllwaysVisible)
                     If bItemIsVisible Then bAnyItemVisible = True
                 Else
@@ -94,8 +94,8 @@ Module modToolStripManagement
 
             ' Every item's Visible is set on each opening, so no state carries over from an
             ' earlier opening.
-            tsiCrl.Visible = bItemIsVisible
-            If bItemIsVisible Then tsiLastVisible = tsiCrl
+            tsi.Visible = bItemIsVisible
+            If bItemIsVisible Then tsiLastVisible = tsi
         Next
 
         'Deal with last item in case it's separator
