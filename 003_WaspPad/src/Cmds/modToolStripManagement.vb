@@ -76,13 +76,13 @@ Module modToolStripManagement
                     tsi.Enabled = bIsOk
                     bItemIsVisible = bIsOk
                 ElseIf general.IsInteface(tsi, GetType(ITsiControlled)) Then
-                    Dim sbCtrl As ITsiControlled = tsi
+                    Dim tsiControlled As ITsiControlled = tsi
                     ' Text and shortcut are refreshed at each opening. AllwaysVisible overrides
                     ' visibility only, not the enabled state.
-                    tsi.Enabled = sbCtrl.p_bIsEnabled
-                    tsi.Text = sbCtrl.p_sText
-                    If general.IsType(tsi, GetType(CTSMenuItem_Cmd)) Then CType(tsi, CTSMenuItem_Cmd).ShortcutKeys = sbCtrl.p_Shortcut
-                    bItemIsVisible = (sbCtrl.p_bIsVisible Or CmdItemVibility = ECmdItemVibility.AllwaysVisible)
+                    tsi.Enabled = tsiControlled.p_bIsEnabled
+                    tsi.Text = tsiControlled.p_sText
+                    If general.IsType(tsi, GetType(CTSMenuItem_Cmd)) Then CType(tsi, CTSMenuItem_Cmd).ShortcutKeys = tsiControlled.p_Shortcut
+                    bItemIsVisible = (tsiControlled.p_bIsVisible Or CmdItemVibility = ECmdItemVibility.AllwaysVisible)
                     If bItemIsVisible Then bAnyItemVisible = True
                 Else
                     ' Items of any other type stay hidden.
