@@ -48,15 +48,15 @@ Partial Friend Class Main
         ' Values go to the VB application registry area under "Promopad", section "General".
         ' Margins are in hundredths of an inch, as PageSettings reports them. RawKind keeps
         ' custom paper sizes and sources distinct.
-        SaveSetting("Promopad", "General", "Print_Margin_Top", Me.m_PageSetings.Margins.Top.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Left", Me.m_PageSetings.Margins.Left.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Bottom", Me.m_PageSetings.Margins.Bottom.ToString)
-        SaveSetting("Promopad", "General", "Print_Margin_Right", Me.m_PageSetings.Margins.Right.ToString)
-        SaveSetting("Promopad", "General", "Print_PaperKind", Me.m_PageSetings.PaperSize.RawKind.ToString)
-        SaveSetting("Promopad", "General", "Print_PaperSource", Me.m_PageSetings.PaperSource.RawKind.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Top", Me.m_PageSettings.Margins.Top.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Left", Me.m_PageSettings.Margins.Left.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Bottom", Me.m_PageSettings.Margins.Bottom.ToString)
+        SaveSetting("Promopad", "General", "Print_Margin_Right", Me.m_PageSettings.Margins.Right.ToString)
+        SaveSetting("Promopad", "General", "Print_PaperKind", Me.m_PageSettings.PaperSize.RawKind.ToString)
+        SaveSetting("Promopad", "General", "Print_PaperSource", Me.m_PageSettings.PaperSource.RawKind.ToString)
         ' Landscape is stored as "true", and portrait as an empty string.
         Dim sLandScape As String = ""
-        If Me.m_PageSetings.Landscape Then
+        If Me.m_PageSettings.Landscape Then
             sLandScape = "true"
         End If
         SaveSetting("Promopad", "General", "Print_Landscape", sLandScape)
@@ -69,19 +69,19 @@ Partial Friend Class Main
     Private Sub ReadPageSettingsFromRegistry()
         Dim sMarginTop As String = GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Top)
         If sMarginTop = "" Then Exit Sub
-        Me.m_PageSetings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
+        Me.m_PageSettings.Margins = New Printing.Margins(CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Left)), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Right)), _
             CInt(sMarginTop), _
             CInt(GetSetting("Promopad", "General", k_sRegKey_Print_Margin_Bottom)))
         Dim sPaperKind As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperKind)
-        For Each size As Printing.PaperSize In Me.m_PageSetings.PrinterSettings.PaperSizes
-            If size.RawKind.ToString = sPaperKind AndAlso size.RawKind <> Printing.PaperKind.Custom Then Me.m_PageSetings.PaperSize = size
+        For Each size As Printing.PaperSize In Me.m_PageSettings.PrinterSettings.PaperSizes
+            If size.RawKind.ToString = sPaperKind AndAlso size.RawKind <> Printing.PaperKind.Custom Then Me.m_PageSettings.PaperSize = size
         Next
         Dim sPaperSource As String = GetSetting("Promopad", "General", k_sRegKey_Print_PaperSource)
-        For Each source As Printing.PaperSource In Me.m_PageSetings.PrinterSettings.PaperSources
-            If source.RawKind.ToString = sPaperSource AndAlso source.RawKind <> Printing.PaperSourceKind.Custom Then Me.m_PageSetings.PaperSource = source
+        For Each source As Printing.PaperSource In Me.m_PageSettings.PrinterSettings.PaperSources
+            If source.RawKind.ToString = sPaperSource AndAlso source.RawKind <> Printing.PaperSourceKind.Custom Then Me.m_PageSettings.PaperSource = source
         Next
-        Me.m_PageSetings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
+        Me.m_PageSettings.Landscape = GetSetting("Promopad", "General", k_sRegKey_Print_Landscape) = "true"
     End Sub
 
     Public Function GetPrintOptions() As CPrintOptions
@@ -102,7 +102,7 @@ Partial Friend Class Main
             Dim preview As New PrintPreviewDialog
             print = New Printing.PrintDocument()
 
-            print.DefaultPageSettings = m_PageSetings
+            print.DefaultPageSettings = m_PageSettings
             Dim printer As New CPrinter(print, Me.c_tree, GetPrintOptions())
             preview.Document = print
             ' Printer errors can surface while the preview renders pages, so the dialog call
@@ -116,13 +116,13 @@ Partial Friend Class Main
     End Sub
     Private Function ShowPrinterSelection() As System.Windows.Forms.DialogResult
         ' Restricts the dialog to whole-document printing. Sharing the PrinterSettings
-        ' instance with m_PageSetings means the chosen printer is kept for later prints.
+        ' instance with m_PageSettings means the chosen printer is kept for later prints.
         Dim dlgSettings As New PrintDialog
         dlgSettings.AllowCurrentPage = False
         dlgSettings.AllowPrintToFile = False
         dlgSettings.AllowSelection = False
         dlgSettings.AllowSomePages = False
-        dlgSettings.PrinterSettings = m_PageSetings.PrinterSettings
+        dlgSettings.PrinterSettings = m_PageSettings.PrinterSettings
         Return dlgSettings.ShowDialog(Me)
     End Function
 
@@ -134,8 +134,8 @@ Partial Friend Class Main
                 ' setup.
                 SavePageAndPrintSettingsToRegistry()
                 Dim print As New Printing.PrintDocument
-                print.DefaultPageSettings = m_PageSetings
-                print.PrinterSettings = m_PageSetings.PrinterSettings
+                print.DefaultPageSettings = m_PageSettings
+                print.PrinterSettings = m_PageSettings.PrinterSettings
                 Dim cp As New CPrinter(print, Me.c_tree, GetPrintOptions())
                 Try
                     print.Print()
@@ -155,15 +155,15 @@ Partial Friend Class Main
 
 #End Region '------------------------------------------------------------------------------------------------------------
 
-    Public Sub AddStandardSublists(ByVal n1 As CNote)
-        ' Builds a sample tree under n1: A, then B with three children taken from aNames(1) to
+    Public Sub AddStandardSublists(ByVal nParent As CNote)
+        ' Builds a sample tree under nParent: A, then B with three children taken from aNames(1) to
         ' aNames(3), then C.
         Dim nFirst As New CNote(m_NoteBook)
         nFirst(0).Add(New CContent_Text("AAAAAA"))
-        n1.Notes.Add(nFirst)
+        nParent.Notes.Add(nFirst)
         Dim nSecond As New CNote(m_NoteBook)
         nSecond(0).Add(New CContent_Text("BBBBBB"))
-        n1.Notes.Add(nSecond)
+        nParent.Notes.Add(nSecond)
         Dim aNames(10) As String
         aNames(0) = "MMMMMM"
         aNames(1) = "NNNNNN"
@@ -180,7 +180,7 @@ Partial Friend Class Main
         Next
         nThird = New CNote(m_NoteBook)
         nThird(0).Add(New CContent_Text("CCCCCC"))
-        n1.Notes.Add(nThird)
+        nParent.Notes.Add(nThird)
     End Sub
 
     Public Sub New()
@@ -188,8 +188,8 @@ Partial Friend Class Main
         ' InitializeComponent runs first because c_timerAutoScroll, which it creates, is
         ' handed to the tree below.
         m_registry.SetAppName("WaspPad")
-        m_CmdManager_Reposatory = New CCmdManager_Repository(c_toolbar)
-        m_PageSetings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
+        m_CmdManager_Repository = New CCmdManager_Repository(c_toolbar)
+        m_PageSettings = New System.Drawing.Printing.PageSettings(New System.Drawing.Printing.PrinterSettings())
         ReadPageSettingsFromRegistry()
 
         MainMenu1.Location = New System.Drawing.Point(0, 0)
@@ -229,33 +229,33 @@ Partial Friend Class Main
 
         ' Managers have to be registered before InitToolStrip can fill menus from them.
         RegisterCmdManagers()
-        m_CmdManager_Reposatory.InitToolStrip(mnuFile.m_sId, mnuFile.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(mnuFile.m_sId, mnuFile.DropDown, Me)
         ' The Edit menu receives both the Records and Edit managers, so Undo and Redo appear
         ' beside Cut, Copy and Paste.
-        m_CmdManager_Reposatory.InitToolStrip("Records", mnuEdit.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Edit", mnuEdit.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("View", mnuView.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Insert", mnuInsert.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Selection", mnuNode.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip(mnuHelp.m_sId, mnuHelp.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Records", mnuEdit.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Edit", mnuEdit.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("View", mnuView.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Insert", mnuInsert.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Selection", mnuNode.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(mnuHelp.m_sId, mnuHelp.DropDown, Me)
         ' The tree's context menu shares the Edit and Selection commands with the main menus.
-        m_CmdManager_Reposatory.InitToolStrip("Edit", modToolStripManagement.g_contextmenustripTreeView, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Selection", modToolStripManagement.g_contextmenustripTreeView, Me)
-        m_CmdManager_Reposatory.InitToolStrip("Significant", mnuSponsor.DropDown, Me)
-        m_CmdManager_Reposatory.InitToolStrip(k_sCmdMngrId_Debug, mnuDebug.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip("Edit", modToolStripManagement.g_contextmenustripTreeView, Me)
+        m_CmdManager_Repository.InitToolStrip("Selection", modToolStripManagement.g_contextmenustripTreeView, Me)
+        m_CmdManager_Repository.InitToolStrip("Significant", mnuSponsor.DropDown, Me)
+        m_CmdManager_Repository.InitToolStrip(k_sCmdMngrId_Debug, mnuDebug.DropDown, Me)
 
         m_TempStore = New CTempStore(MakeUniqueTemporaryFolder())
         ' c_tree is built after the menus are filled, so it receives the complete command
         ' repository.
-        c_tree = New CTree(Nothing, m_RecordCenter, m_CmdManager_Reposatory, c_timerAutoScroll, m_registry, m_TempStore)
+        c_tree = New CTree(Nothing, m_RecordCenter, m_CmdManager_Repository, c_timerAutoScroll, m_registry, m_TempStore)
 
         ' Edit, Selection and Insert are not enabled here.
-        m_CmdManager_Reposatory.EnableCmdManager("File", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Records", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("View", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Help", Me)
-        m_CmdManager_Reposatory.EnableCmdManager("Significant", Me)
-        m_CmdManager_Reposatory.EnableCmdManager(k_sCmdMngrId_Debug, Me)
+        m_CmdManager_Repository.EnableCmdManager("File", Me)
+        m_CmdManager_Repository.EnableCmdManager("Records", Me)
+        m_CmdManager_Repository.EnableCmdManager("View", Me)
+        m_CmdManager_Repository.EnableCmdManager("Help", Me)
+        m_CmdManager_Repository.EnableCmdManager("Significant", Me)
+        m_CmdManager_Repository.EnableCmdManager(k_sCmdMngrId_Debug, Me)
         ' Help and sponsor items are always available, so all of them are enabled once.
         p_cmHelp.SetAllCmdEnableStates(True)
         p_cmSponsor.SetAllCmdEnableStates(True)
@@ -273,88 +273,88 @@ Partial Friend Class Main
         Dim cmFile As New CCmdManager(Nothing, "File", "File", GetType(ECmdsFile))
         ' The numbers are the command ids that DoCommand_Val receives, not menu positions; the
         ' order of the AddCommand calls sets the menu order.
-        cmFile.AddCommand("New", 11, -1, ECmdType.Click, Keys.N Or Keys.Control, "")
-        cmFile.AddCommand("Open...", 12, -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("New", CInt(ECmdsFile.[New]), -1, ECmdType.Click, Keys.N Or Keys.Control, "")
+        cmFile.AddCommand("Open...", CInt(ECmdsFile.[Open]), -1, ECmdType.Click, Keys.None, "")
         cmFile.AddSeparator("")
-        cmFile.AddCommand("Close", 13, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("Save", 14, -1, ECmdType.Click, Keys.S Or Keys.Control, "")
-        cmFile.AddCommand("SaveAs...", 15, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("Abandon Changes", 16, -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Close", CInt(ECmdsFile.Close), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Save", CInt(ECmdsFile.Save), -1, ECmdType.Click, Keys.S Or Keys.Control, "")
+        cmFile.AddCommand("SaveAs...", CInt(ECmdsFile.SaveAs), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Abandon Changes", CInt(ECmdsFile.AbandonChanges), -1, ECmdType.Click, Keys.None, "")
         cmFile.AddSeparator("")
-        cmFile.AddCommand("Page setup...", 19, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("Print.", 21, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("Print preview...", 20, -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Page setup...", CInt(ECmdsFile.PrintOption_PageSetup), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Print.", CInt(ECmdsFile.Print), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("Print preview...", CInt(ECmdsFile.PrintPreview), -1, ECmdType.Click, Keys.None, "")
         cmFile.AddSeparator("")
         ' Blank items 1 to 10 are the recent-file slots; ReviewCmdEnabling supplies their
         ' text.
-        cmFile.AddCommand("", 1, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 2, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 3, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 4, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 5, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 6, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 7, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 8, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 9, -1, ECmdType.Click, Keys.None, "")
-        cmFile.AddCommand("", 10, -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_1), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_2), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_3), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_4), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_5), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_6), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_7), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_8), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_9), -1, ECmdType.Click, Keys.None, "")
+        cmFile.AddCommand("", CInt(ECmdsFile.PrevCon_10), -1, ECmdType.Click, Keys.None, "")
         cmFile.AddSeparator("")
-        cmFile.AddHelpMenuItem(modHelp.k_linkdescHelpLink_FileMenuItems, 18, "")
-        cmFile.AddCommand("Quit", 17, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmFile, "Main")
+        cmFile.AddHelpMenuItem(modHelp.k_linkdescHelpLink_FileMenuItems, CInt(ECmdsFile.Help), "")
+        cmFile.AddCommand("Quit", CInt(ECmdsFile.Quit), -1, ECmdType.Click, Keys.None, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmFile, "Main")
 
         Dim cmEdit As New CCmdManager(Nothing, "Edit", "Edit", GetType(ECmdsEdit))
         cmEdit.AddSeparator("")
-        cmEdit.AddCommand("Cut", 0, -1, ECmdType.Click, Keys.X Or Keys.Control, "")
-        cmEdit.AddCommand("Copy", 1, -1, ECmdType.Click, Keys.C Or Keys.Control, "")
-        cmEdit.AddCommand("Paste", 2, -1, ECmdType.Click, Keys.V Or Keys.Control, "")
+        cmEdit.AddCommand("Cut", CInt(ECmdsEdit.Cut), -1, ECmdType.Click, Keys.X Or Keys.Control, "")
+        cmEdit.AddCommand("Copy", CInt(ECmdsEdit.Copy), -1, ECmdType.Click, Keys.C Or Keys.Control, "")
+        cmEdit.AddCommand("Paste", CInt(ECmdsEdit.Paste), -1, ECmdType.Click, Keys.V Or Keys.Control, "")
         cmEdit.AddSeparator("")
-        cmEdit.AddCommand("Properties", 5, -1, ECmdType.Click, Keys.None, "")
+        cmEdit.AddCommand("Properties", CInt(ECmdsEdit.Properties), -1, ECmdType.Click, Keys.None, "")
         cmEdit.AddSeparator("")
-        cmEdit.AddCommand("Find", 3, -1, ECmdType.Click, Keys.F4, "")
-        cmEdit.AddCommand("FindNext", 4, -1, ECmdType.Click, Keys.F3, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmEdit, "EDIT")
+        cmEdit.AddCommand("Find", CInt(ECmdsEdit.Find), -1, ECmdType.Click, Keys.F4, "")
+        cmEdit.AddCommand("FindNext", CInt(ECmdsEdit.FindNext), -1, ECmdType.Click, Keys.F3, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmEdit, "EDIT")
 
         Dim cmView As New CCmdManager(Nothing, "View", "View", GetType(ECmdsView))
-        cmView.AddCommand("Allways On Top", 0, -1, ECmdType.Toggle, Keys.None, "")
-        cmView.AddCommand("Zoom In", 1, -1, ECmdType.Toggle, Keys.Oemplus Or Keys.Control, "")
-        cmView.AddCommand("Zoom Out", 2, -1, ECmdType.Toggle, Keys.OemMinus Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmView, "View")
+        cmView.AddCommand("Allways On Top", CInt(ECmdsView.AllwaysOnTop), -1, ECmdType.Toggle, Keys.None, "")
+        cmView.AddCommand("Zoom In", CInt(ECmdsView.ZoomIn), -1, ECmdType.Toggle, Keys.Oemplus Or Keys.Control, "")
+        cmView.AddCommand("Zoom Out", CInt(ECmdsView.ZoomOut), -1, ECmdType.Toggle, Keys.OemMinus Or Keys.Control, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmView, "View")
 
         Dim cmRecords As New CCmdManager(Nothing, "Records", "Records", GetType(ECmdsEdit))
-        cmRecords.AddCommand("Undo", 0, -1, ECmdType.Click, Keys.Z Or Keys.Control, "")
-        cmRecords.AddCommand("Redo", 1, -1, ECmdType.Click, Keys.Y Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmRecords, "RECORDS")
+        cmRecords.AddCommand("Undo", CInt(ECmdsRecords.Undo), -1, ECmdType.Click, Keys.Z Or Keys.Control, "")
+        cmRecords.AddCommand("Redo", CInt(ECmdsRecords.Redo), -1, ECmdType.Click, Keys.Y Or Keys.Control, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmRecords, "RECORDS")
 
         Dim cmSelection As New CCmdManager(Nothing, "Selection", "Selection", GetType(ECmdsFile))
-        cmSelection.AddCommand("Delete Node", 2, -1, ECmdType.Click, Keys.None, "")
+        cmSelection.AddCommand("Delete Node", CInt(ECmdsSelection.DeleteNodes), -1, ECmdType.Click, Keys.None, "")
         cmSelection.AddSeparator("")
-        cmSelection.AddCommand("Indent Node - tab", 0, -1, ECmdType.Click, Keys.None, "")
-        cmSelection.AddCommand("Outdent Node  - shift tab", 1, -1, ECmdType.Click, Keys.None, "")
+        cmSelection.AddCommand("Indent Node - tab", CInt(ECmdsSelection.Indent), -1, ECmdType.Click, Keys.None, "")
+        cmSelection.AddCommand("Outdent Node  - shift tab", CInt(ECmdsSelection.Outdent), -1, ECmdType.Click, Keys.None, "")
         cmSelection.AddSeparator("")
-        cmSelection.AddCommand("Move Node Up", 5, -1, ECmdType.Click, Keys.Up Or Keys.Control, "")
-        cmSelection.AddCommand("Move Node Down", 6, -1, ECmdType.Click, Keys.Down Or Keys.Control, "")
+        cmSelection.AddCommand("Move Node Up", CInt(ECmdsSelection.MoveNodeUp), -1, ECmdType.Click, Keys.Up Or Keys.Control, "")
+        cmSelection.AddCommand("Move Node Down", CInt(ECmdsSelection.MoveNodeDown), -1, ECmdType.Click, Keys.Down Or Keys.Control, "")
         cmSelection.AddSeparator("")
-        cmSelection.AddCommand("Shrink Font", 4, -1, ECmdType.Click, Keys.OemMinus Or Keys.Alt, "")
-        cmSelection.AddCommand("Enlarge Font", 3, -1, ECmdType.Click, Keys.Oemplus Or Keys.Alt, "")
+        cmSelection.AddCommand("Shrink Font", CInt(ECmdsSelection.ShrinkList), -1, ECmdType.Click, Keys.OemMinus Or Keys.Alt, "")
+        cmSelection.AddCommand("Enlarge Font", CInt(ECmdsSelection.EnlargeList), -1, ECmdType.Click, Keys.Oemplus Or Keys.Alt, "")
         cmSelection.AddSeparator("")
-        cmSelection.AddCommand("Sort List - up", 7, -1, ECmdType.Click, Keys.None, "")
-        cmSelection.AddCommand("Sort List - down", 8, -1, ECmdType.Click, Keys.None, "")
+        cmSelection.AddCommand("Sort List - up", CInt(ECmdsSelection.SortSublistUp), -1, ECmdType.Click, Keys.None, "")
+        cmSelection.AddCommand("Sort List - down", CInt(ECmdsSelection.SortSublistDown), -1, ECmdType.Click, Keys.None, "")
         cmSelection.AddSeparator("")
-        cmSelection.AddCommand("Focus On Node", 9, -1, ECmdType.Click, Keys.F Or Keys.Control, "")
-        cmSelection.AddCommand("Unfocus", 10, -1, ECmdType.Click, Keys.F Or Keys.Shift Or Keys.Control, "")
-        cmSelection.AddCommand("Add Column", 11, -1, ECmdType.Click, Keys.A Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmSelection, "SELECTION")
+        cmSelection.AddCommand("Focus On Node", CInt(ECmdsSelection.Focus), -1, ECmdType.Click, Keys.F Or Keys.Control, "")
+        cmSelection.AddCommand("Unfocus", CInt(ECmdsSelection.FocusOnRoot), -1, ECmdType.Click, Keys.F Or Keys.Shift Or Keys.Control, "")
+        cmSelection.AddCommand("Add Column", CInt(ECmdsSelection.AddColumn), -1, ECmdType.Click, Keys.A Or Keys.Control, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmSelection, "SELECTION")
 
         Dim cmInsert As New CCmdManager(Nothing, "Insert", "Insert", GetType(ECmdsFile))
-        cmInsert.AddCommand("Check box", 1, -1, ECmdType.Click, Keys.B Or Keys.Control, "")
-        cmInsert.AddCommand("Web Link", 0, -1, ECmdType.Click, Keys.U Or Keys.Control, "")
-        cmInsert.AddCommand("Picture", 2, -1, ECmdType.Click, Keys.P Or Keys.Control, "")
-        cmInsert.AddCommand("Clip", 3, -1, ECmdType.Click, Keys.I Or Keys.Control, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmInsert, "INSERT")
+        cmInsert.AddCommand("Check box", CInt(ECmdsInsert.Chckbox), -1, ECmdType.Click, Keys.B Or Keys.Control, "")
+        cmInsert.AddCommand("Web Link", CInt(ECmdsInsert.URL), -1, ECmdType.Click, Keys.U Or Keys.Control, "")
+        cmInsert.AddCommand("Picture", CInt(ECmdsInsert.Picture), -1, ECmdType.Click, Keys.P Or Keys.Control, "")
+        cmInsert.AddCommand("Clip", CInt(ECmdsInsert.Clip), -1, ECmdType.Click, Keys.I Or Keys.Control, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmInsert, "INSERT")
 
         Dim cmHelp As New CCmdManager(Nothing, "Help", "Help", GetType(ECmdsHelp))
-        cmHelp.AddCommand("Contents", 0, -1, ECmdType.Click, Keys.None, "")
-        cmHelp.AddCommand("Index", 1, -1, ECmdType.Click, Keys.None, "")
+        cmHelp.AddCommand("Contents", CInt(ECmdsHelp.Contents), -1, ECmdType.Click, Keys.None, "")
+        cmHelp.AddCommand("Index", CInt(ECmdsHelp.Index), -1, ECmdType.Click, Keys.None, "")
         Dim i As Integer
         Dim sIntroduction As String = "Introduction to"
         cmHelp.AddSeparator("")
@@ -373,40 +373,39 @@ Partial Friend Class Main
             If Not sr Is Nothing Then
                 sTitle = sr.ReadLine()
                 sr.Close()
-                cmHelp.AddCommand(sTitle, 100 + i, -1, ECmdType.Click, Keys.None, "One Minute Tutorials")
+                cmHelp.AddCommand(sTitle, CInt(ECmdsHelp.Tutorial) + i, -1, ECmdType.Click, Keys.None, "One Minute Tutorials")
             End If
             i += 1
         Next
         cmHelp.AddSeparator("")
-        cmHelp.AddCommand("Show help items on every menu.", 2, -1, ECmdType.Toggle, Keys.None, "")
+        cmHelp.AddCommand("Show help items on every menu.", CInt(ECmdsHelp.MenuHelps), -1, ECmdType.Toggle, Keys.None, "")
         ' The toggle starts from the stored user preference.
-        cmHelp(2) = modHelp.AreMenuHelpsWantedByUser()
+        cmHelp(CInt(ECmdsHelp.MenuHelps)) = modHelp.AreMenuHelpsWantedByUser()
         cmHelp.AddSeparator("")
-        cmHelp.AddCommand("About WaspPad.", 50, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmHelp, "HELP")
+        cmHelp.AddCommand("About WaspPad.", CInt(ECmdsHelp.AboutWasppad), -1, ECmdType.Click, Keys.None, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmHelp, "HELP")
 
         Dim cmSponsor As New CCmdManager(Nothing, "Significant", "Significant", GetType(ECmdsSponsor))
-        cmSponsor.AddCommand("Bluefield Software - Home", 0, -1, ECmdType.Click, Keys.None, "")
-        cmSponsor.AddCommand("Bluefield products page.", 1, -1, ECmdType.Click, Keys.None, "")
-        cmSponsor.AddCommand("WaspPad", 2, -1, ECmdType.Click, Keys.None, "")
-        cmSponsor.AddCommand("BrabeVik", 3, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmSponsor, "OneWasp")
+        cmSponsor.AddCommand("Bluefield Software - Home", CInt(ECmdsSponsor.SponsorHome), -1, ECmdType.Click, Keys.None, "")
+        cmSponsor.AddCommand("Bluefield products page.", CInt(ECmdsSponsor.SponsorsProductsPage), -1, ECmdType.Click, Keys.None, "")
+        cmSponsor.AddCommand("WaspPad", CInt(ECmdsSponsor.WaspPadHomePage), -1, ECmdType.Click, Keys.None, "")
+        cmSponsor.AddCommand("BrabeVik", CInt(ECmdsSponsor.LordadorHomePage), -1, ECmdType.Click, Keys.None, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmSponsor, "OneWasp")
 
         Dim cmDebug As New CCmdManager(Nothing, k_sCmdMngrId_Debug, k_sCmdMngrId_Debug, GetType(ECmdsDebug))
-        cmDebug.AddCommand("Reset registration", 0, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Reset new check", 1, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Test uninstall", 2, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Test start", 3, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Clear news check date", 4, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Open temp folder", 5, -1, ECmdType.Click, Keys.None, "")
-        cmDebug.AddCommand("Open in old format", 6, -1, ECmdType.Click, Keys.None, "")
-        m_CmdManager_Reposatory.RegisterCmdManager(cmDebug, "DEBUG")
+        cmDebug.AddCommand("Reset registration", CInt(ECmdsDebug.ResetRegistration), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Reset new check", CInt(ECmdsDebug.ResetNewCheck), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Test uninstall", CInt(ECmdsDebug.TestUninstall), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Test start", CInt(ECmdsDebug.TestStart), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Clear news check date", CInt(ECmdsDebug.ClearNewsCheckDate), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Open temp folder", CInt(ECmdsDebug.OpenTempFolder), -1, ECmdType.Click, Keys.None, "")
+        cmDebug.AddCommand("Open in old format", CInt(ECmdsDebug.OpenInOldFormat), -1, ECmdType.Click, Keys.None, "")
+        m_CmdManager_Repository.RegisterCmdManager(cmDebug, "DEBUG")
     End Sub
 
     Friend Function GetGenericSettingRegistryKey() As RegistryKey
         ' CreateSubKey opens the key under the current user, or creates it; callers close it.
-        Dim regUser As RegistryKey = Registry.CurrentUser
-        Return regUser.CreateSubKey("PromopadGenericSettings")
+        Return Registry.CurrentUser.CreateSubKey("PromopadGenericSettings")
     End Function
 
     ''' <summary>
@@ -426,7 +425,7 @@ Partial Friend Class Main
         Dim j As Integer
         For i = 1 To iNumPreviousConnections
             prev = aPrevious(i)
-            If prev.p_sSigniature = previous.p_sSigniature Then
+            If prev.p_sSignature = previous.p_sSignature Then
                 bFound = True
                 Exit For
             End If
@@ -455,16 +454,16 @@ Partial Friend Class Main
 
     ''' <summary>
     ''' Stores the recent list as one binary registry value: each entry is preceded by True, and
-    ''' the list ends with a single False. GetPreviuos reads the same layout, so the two must
+    ''' the list ends with a single False. GetPrevious reads the same layout, so the two must
     ''' change together.
     ''' </summary>
-    Public Sub UpdatePreviouss(ByVal Previuos As CPreviousConnection)
+    Public Sub UpdatePrevious(ByVal previous As CPreviousConnection)
         Dim aPrevious(10) As CPreviousConnection
         Dim aByte() As Byte
         Dim bw As System.IO.BinaryWriter
         Dim iNum As Integer = 0
-        GetPreviuos(aPrevious, iNum)
-        ReviewListOfPrevious(Previuos, aPrevious, iNum)
+        GetPrevious(aPrevious, iNum)
+        ReviewListOfPrevious(previous, aPrevious, iNum)
         Dim ms As New System.IO.MemoryStream()
         bw = New System.IO.BinaryWriter(ms)
         Dim reg As RegistryKey
@@ -496,8 +495,8 @@ Partial Friend Class Main
         ' Startup instrumentation runs on the first activation only, when the form is already
         ' on screen, and it starts the session timer that OnClosing reads.
         If Not m_bStartupAdminCompleted Then
-            m_FeedbakcInstrumentation = New CFeedbackInstrumentation(2, 1, "1.0.0")
-            m_FeedbakcInstrumentation.StartupInstrumentaion(Me, New WRegistration())
+            m_FeedbackInstrumentation = New CFeedbackInstrumentation(2, 1, "1.0.0")
+            m_FeedbackInstrumentation.StartupInstrumentaion(Me, New WRegistration())
             m_bStartupAdminCompleted = True
         End If
     End Sub
@@ -527,20 +526,20 @@ Partial Friend Class Main
             End If
             ' The system document loads only if its file exists; otherwise default-file mode
             ' is turned off for later sessions as well.
-            If IsDefaultFilePathVallid() And p_bDefaultFileMode Then
+            If IsDefaultFilePathValid() And p_bDefaultFileMode Then
                 TryToEnsureDefaultFileLoaded()
             Else
                 p_bDefaultFileMode = False
             End If
         End If
-        GetPreviuos(m_aPrevCons, m_iNumPreviousConnections)
+        GetPrevious(m_aPrevCons, m_iNumPreviousConnections)
         ReviewCmdEnabling()
     End Sub
 
     Private m_bPrintOption_ShowOnlyVisibleNodes As Boolean = False
     Private m_bPrintOption_ShowExpanders As Boolean = False
 
-    Private m_FeedbakcInstrumentation As CFeedbackInstrumentation
+    Private m_FeedbackInstrumentation As CFeedbackInstrumentation
     ''' <summary>When true application has been activate at least once. 
     ''' False at least until startup administration has been taken care of.</summary>
     ''' <remarks></remarks>
@@ -564,8 +563,8 @@ Partial Friend Class Main
     Protected Overrides Function ProcessDialogKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
         ' Dialog keys go through the same command repository first, so shortcuts such as
         ' Tab-based ones are handled before normal dialog navigation.
-        If Not Me.m_CmdManager_Reposatory Is Nothing Then
-            If m_CmdManager_Reposatory.ProcessCmdKeys(keyData) Then
+        If Not Me.m_CmdManager_Repository Is Nothing Then
+            If m_CmdManager_Repository.ProcessCmdKeys(keyData) Then
                 Return True
             End If
             Return False
@@ -577,8 +576,8 @@ Partial Friend Class Main
         ' Shortcut keys reach the command repository before the focused control sees them.
         ' Unhandled keys return False without calling the base class. With no repository, the
         ' function ends and returns the default False.
-        If Not Me.m_CmdManager_Reposatory Is Nothing Then
-            If m_CmdManager_Reposatory.ProcessCmdKeys(keyData) Then
+        If Not Me.m_CmdManager_Repository Is Nothing Then
+            If m_CmdManager_Repository.ProcessCmdKeys(keyData) Then
                 Return True
             End If
             Return False
@@ -591,28 +590,28 @@ Partial Friend Class Main
         DoCommand_Val(cmd.m_CmdManager.m_sID, cmd.m_idCmd, Nothing)
     End Sub
 
-    Private WithEvents m_CmdManager_Reposatory As CCmdManager_Repository
+    Private WithEvents m_CmdManager_Repository As CCmdManager_Repository
 
-    Public ReadOnly Property p_cmRecordings() As CCmdManager
+    Public ReadOnly Property p_cmRecords() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Records")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Records")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmFile() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("File")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("File")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmSponsor() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Significant")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Significant")
             End If
             Return Nothing
         End Get
@@ -620,8 +619,8 @@ Partial Friend Class Main
 
     Public ReadOnly Property p_cmDebug() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Debug")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Debug")
             End If
             Return Nothing
         End Get
@@ -629,16 +628,16 @@ Partial Friend Class Main
 
     Public ReadOnly Property p_cmHelp() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("Help")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("Help")
             End If
             Return Nothing
         End Get
     End Property
     Public ReadOnly Property p_cmView() As CCmdManager
         Get
-            If Not Me.m_CmdManager_Reposatory Is Nothing Then
-                Return m_CmdManager_Reposatory.GetCmdManager("View")
+            If Not Me.m_CmdManager_Repository Is Nothing Then
+                Return m_CmdManager_Repository.GetCmdManager("View")
             End If
             Return Nothing
         End Get
@@ -688,12 +687,12 @@ Partial Friend Class Main
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[New]), True)
             ' Save and Abandon need a disk-backed document with changes; an Unsaved document
             ' has to go through Save As.
-            Dim bEdittedAndLoaded As Boolean = Not (Me.m_NoteBook Is Nothing) And _
+            Dim bEditedAndLoaded As Boolean = Not (Me.m_NoteBook Is Nothing) And _
             (Me.m_RecordCenter.p_bChanged) And _
             Me.p_bLoadedWithDocFromDisk
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Save), bEdittedAndLoaded)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Save), bEditedAndLoaded)
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.SaveAs), Not (Me.m_NoteBook Is Nothing))
-            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.AbandonChanges), bEdittedAndLoaded)
+            cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.AbandonChanges), bEditedAndLoaded)
             ' Close is withheld for the system document and when nothing is loaded.
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.Close), (Me.p_LoadStatus = EMainLoadStatus.Unsaved) Or (Me.p_LoadStatus = EMainLoadStatus.NameDocument))
             cCm_FileMenu.SetCmdEnableState(CInt(ECmdsFile.[Open]), True)
@@ -704,7 +703,7 @@ Partial Friend Class Main
             ' rather than disabled.
             For i As Integer = 1 To 10
                 If i <= Me.m_iNumPreviousConnections Then
-                    cCm_FileMenu.p_cmd(i).m_text = Me.m_aPrevCons(i).p_sSigniature
+                    cCm_FileMenu.p_cmd(i).m_text = Me.m_aPrevCons(i).p_sSignature
                     cCm_FileMenu.SetCmdEnableState(i, True)
                 Else
                     cCm_FileMenu.SetCmdMenuItemVisibility(i, False)
@@ -719,7 +718,7 @@ Partial Friend Class Main
         End If
 
 
-        Dim cCm_Records As CCmdManager = Me.p_cmRecordings
+        Dim cCm_Records As CCmdManager = Me.p_cmRecords
         If Not cCm_Records Is Nothing Then
             cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Undo), m_RecordCenter.p_bUndoAvailable)
             cCm_Records.SetCmdEnableState(CInt(ECmdsRecords.Redo), m_RecordCenter.p_bRedoAvailable)
@@ -758,8 +757,8 @@ Partial Friend Class Main
         ' extension is text. With no dot at all, the TreatNoneAs value decides. The dot search
         ' covers the whole path, so a dot in a folder name such as "C:\v1.2\notes" counts as
         ' an extension and yields Text.
-        Dim idxPeroid As Integer = sFilePath.LastIndexOf("."c)
-        If idxPeroid < 0 Then
+        Dim idxPeriod As Integer = sFilePath.LastIndexOf("."c)
+        If idxPeriod < 0 Then
             'Either qualify the extension or accept as is based on sFilePath
             If TreatNoneAs = ETreatNoneAs.NodeFile Then
                 ' sFilePath is passed ByVal, so the added extension never reaches the caller;
@@ -873,8 +872,7 @@ Partial Friend Class Main
             dlg.DefaultExt = "ntp"
             dlg.ValidateNames = True
             dlg.Filter = k_sNfeTxtAll_Filter
-            Dim ResultDlg As DialogResult = dlg.ShowDialog(Me)
-            Select Case ResultDlg
+            Select Case dlg.ShowDialog(Me)
                 Case Windows.Forms.DialogResult.OK
                     Dim sFilePath As String = dlg.FileName
 
@@ -896,10 +894,10 @@ Partial Friend Class Main
                     m_RecordCenter.ResetChangeFlag()
                     Me.Text = ShortenFilePath(sFilePath)
 
-                    UpdatePreviouss(New CPreviousConnection(sFilePath))
+                    UpdatePrevious(New CPreviousConnection(sFilePath))
                     ' Re-reading from the registry keeps m_aPrevCons in the same order and
-                    ' count that UpdatePreviouss stored.
-                    GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
+                    ' count that UpdatePrevious stored.
+                    GetPrevious(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
                 Case Windows.Forms.DialogResult.Cancel
                     eResult = EResult.Cancel
                     'Do nothing, return will initiate abort
@@ -921,8 +919,7 @@ Partial Friend Class Main
             ' The user settles unsaved changes first; the current document is replaced only when
             ' the recent file loads.
             If EnsureSavedtoUsersSatisfaction() Then
-                Dim fp As String = prevcon.m_sPath
-                LoadFileAsDocument(fp)
+                LoadFileAsDocument(prevcon.m_sPath)
             End If
         End If
     End Sub
@@ -1005,17 +1002,17 @@ Partial Friend Class Main
         ' Keeps only the last folder and the file name. Example: "C:\Docs\Notes\a.ntp" becomes
         ' "...\Notes\a.ntp". "C:\a.ntp" and names without a backslash come back unchanged.
         Dim sShortened As String
-        Dim lastneg As Integer
+        Dim idxBackslash As Integer
         sShortened = sFilePath
-        lastneg = sFilePath.LastIndexOf("\"c)
-        If lastneg >= 0 Then
-            Dim sSub As String = sFilePath.Substring(0, lastneg)
-            lastneg = sSub.LastIndexOf("\"c)
+        idxBackslash = sFilePath.LastIndexOf("\"c)
+        If idxBackslash >= 0 Then
+            Dim sSub As String = sFilePath.Substring(0, idxBackslash)
+            idxBackslash = sSub.LastIndexOf("\"c)
         End If
         'Take out all folders up to last
-        If lastneg >= 0 Then
+        If idxBackslash >= 0 Then
             'Hide all folder structure except for the last one
-            sShortened = "..." & sFilePath.Substring(lastneg)
+            sShortened = "..." & sFilePath.Substring(idxBackslash)
         End If
         Return sShortened
     End Function
@@ -1174,7 +1171,7 @@ Partial Friend Class Main
     Private m_iNumPreviousConnections As Integer = 0
     Private m_aPrevCons(10) As CPreviousConnection
     Private WithEvents m_RecordCenter As New CRecordCenter
-    Friend m_PageSetings As System.Drawing.Printing.PageSettings
+    Friend m_PageSettings As System.Drawing.Printing.PageSettings
     Friend pd As System.Drawing.Printing.PrintDocument
     Friend m_registry As New TRegAccess(Of ERegValues)
     Friend m_TempStore As CTempStore
@@ -1225,7 +1222,7 @@ Partial Friend Class Main
         End Get
     End Property
 
-    Public Function IsDefaultFilePathVallid() As Boolean
+    Public Function IsDefaultFilePathValid() As Boolean
         If p_sDefaultFilePath <> "" Then
             Try
                 ' Only the file's existence is checked, not its content.
@@ -1261,7 +1258,6 @@ Partial Friend Class Main
     Public Sub Cmd_Debug_OpenInOldFormat()
         'Open a file from within a dialog box
         Dim fileO As System.IO.FileStream
-        Dim DlgResult As DialogResult
         Dim sInitial As String = Me.m_registry.ReadSetting_str(ERegValues.LastLoadPath, "")
         If sInitial = "" Then
             'Revert to my documents if necissary
@@ -1275,8 +1271,7 @@ Partial Friend Class Main
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
         Dlg.Filter = k_sNfeTxtAll_Filter
-        DlgResult = Dlg.ShowDialog(Me)
-        If DlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             ' Reads the file as one flat binary stream, without the multistream wrapper and
             ' without a temp store.
             fileO = New System.IO.FileStream(Dlg.FileName, FileMode.Open, FileAccess.Read)
@@ -1313,8 +1308,7 @@ Partial Friend Class Main
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
         Dlg.Filter = k_sNfeTxtAll_Filter
-        Dim eDlgResult As DialogResult = Dlg.ShowDialog(Me)
-        If eDlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             If Me.EnsureSavedtoUsersSatisfaction() Then
                 LoadFileAsDocument(Dlg.FileName)
             End If
@@ -1332,8 +1326,8 @@ Partial Friend Class Main
             End If
             m_registry.WriteSetting(ERegValues.LastLoadPath, sPath)
             m_sLoadedFileId = sFilePath
-            UpdatePreviouss(New CPreviousConnection(sFilePath))
-            GetPreviuos(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
+            UpdatePrevious(New CPreviousConnection(sFilePath))
+            GetPrevious(Me.m_aPrevCons, Me.m_iNumPreviousConnections)
             Return True
         End If
         Return False
@@ -1347,20 +1341,19 @@ Partial Friend Class Main
 #Region "            New document files"
     '------------------------------------------------------------------------------------------------------------
     Public Function MakeNewMinimumNotebook(Optional ByVal notebook As CNoteBook = Nothing) As CNoteBook
-        Dim nfe As CNote
+        Dim nEmpty As CNote
         If notebook Is Nothing Then notebook = New CNoteBook()
-        nfe = New CNote(notebook)
+        nEmpty = New CNote(notebook)
         ' The single note with empty text makes the notebook non-empty, which SetNoteBook
         ' requires before it will bind.
-        nfe(0).Add(New CContent_Text(""))
-        notebook.Notes.Add(nfe)
+        nEmpty(0).Add(New CContent_Text(""))
+        notebook.Notes.Add(nEmpty)
         Return notebook
     End Function
 
     Public Sub Cmd_HelpAsNodeFile()
         If Me.UnloadWithUserConsultation() Then
-            Dim bOk As Boolean = LoadFile(Application.StartupPath() & "\Help\Help.ntp", "WaspPad Help")
-            If bOk Then
+            If LoadFile(Application.StartupPath() & "\Help\Help.ntp", "WaspPad Help") Then
                 ' An empty id makes the help file count as Unsaved. Save therefore stays
                 ' disabled, and the user can only write it elsewhere with Save As.
                 m_sLoadedFileId = ""
@@ -1371,7 +1364,7 @@ Partial Friend Class Main
         'Try making a new standard document and shift the new one the working document
         If p_sDefaultFilePath() = "" Then
             If MsgBox("Do you want to specify one now?", MsgBoxStyle.YesNo, "No System Document specified.") = MsgBoxResult.Yes Then
-                Me.EditDefaultFildPath()
+                Me.EditDefaultFilePath()
             End If
         End If
         If Me.p_sDefaultFilePath() <> "" Then
@@ -1389,8 +1382,7 @@ Partial Friend Class Main
     End Sub
 
     Public Sub SetNewFile()
-        Dim notebook As CNoteBook = MakeNewMinimumNotebook()
-        SetNoteBook(notebook, k_sWindowTitle_Unsaved)
+        SetNoteBook(MakeNewMinimumNotebook(), k_sWindowTitle_Unsaved)
         m_sLoadedFileId = ""
     End Sub
 
@@ -1410,14 +1402,14 @@ Partial Friend Class Main
     '------------------------------------------------------------------------------------------------------------
 
     Public Sub Cmd_EditDefault()
-        Me.EditDefaultFildPath()
+        Me.EditDefaultFilePath()
         ' Only in default-file mode does a changed path take effect immediately.
         If Me.p_bDefaultFileMode Then
             Me.TryToEnsureDefaultFileLoaded()
         End If
     End Sub
 
-    Public Sub EditDefaultFildPath()
+    Public Sub EditDefaultFilePath()
         Dim sInitialValue As String
 
         sInitialValue = p_sDefaultFilePath()
@@ -1432,15 +1424,13 @@ Partial Friend Class Main
         Dlg.CheckFileExists = False
         Dlg.DefaultExt = "ntp"
         Dlg.ValidateNames = True
-        Dim DlgResult As DialogResult = Dlg.ShowDialog(Me)
-        If DlgResult = Windows.Forms.DialogResult.OK Then
+        If Dlg.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             Dim bOk As Boolean = True
             Dim sFilePath As String = Dlg.FileName
             If Not (My.Computer.FileSystem.FileExists(sFilePath)) Then
                 bOk = False
                 If (MsgBox("Do you want to create it?", MsgBoxStyle.YesNo, "'" & ShortenFilePath(sFilePath) & "' does not exist.") = MsgBoxResult.Yes) Then
-                    Dim notebook As CNoteBook = Me.MakeNewMinimumNotebook()
-                    bOk = SaveNoteBookToFile(notebook, sFilePath, EVolume.Load)
+                    bOk = SaveNoteBookToFile(Me.MakeNewMinimumNotebook(), sFilePath, EVolume.Load)
                 End If
             End If
             If bOk Then
@@ -1455,7 +1445,7 @@ Partial Friend Class Main
     '------------------------------------------------------------------------------------------------------------
 #Region "                show previuos"
     '------------------------------------------------------------------------------------------------------------
-    Sub GetPreviuos(ByVal aPrevious() As CPreviousConnection, ByRef iNum As Integer)
+    Sub GetPrevious(ByVal aPrevious() As CPreviousConnection, ByRef iNum As Integer)
         ' Fills aPrevious from index 1 with the stored entries and sets iNum to their count.
         ' When the registry value is absent, neither the array nor iNum is touched, so callers
         ' must supply their own starting values.
@@ -1466,7 +1456,7 @@ Partial Friend Class Main
             If Not aByte Is Nothing Then
                 Dim i As Integer = 0
                 Dim br As New System.IO.BinaryReader(New System.IO.MemoryStream(aByte))
-                ' Each True marker announces one more entry; the False that UpdatePreviouss
+                ' Each True marker announces one more entry; the False that UpdatePrevious
                 ' writes last ends the loop.
                 While br.ReadBoolean
                     aPrevious(i + 1) = CPreviousConnection.BrFactory(br)
@@ -1490,7 +1480,7 @@ Partial Friend Class Main
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        MakeTempFileName()
+        EnsureTempFolderAndFindBackups()
         If m_NoteBook Is Nothing Then Cmd_New()
 
 
@@ -1518,7 +1508,7 @@ Partial Friend Class Main
             g_RegVerLibReg.IncrementSetting(ERegVerLib.NumDocsCreated, m_iNumDocsCreated)
             ' m_timeStarted is set by the startup instrumentation in OnActivated, which has to
             ' have run before this point.
-            g_RegVerLibReg.IncrementSetting(ERegVerLib.TotalSessionTime, CInt(Now.Subtract(m_FeedbakcInstrumentation.m_timeStarted).TotalSeconds))
+            g_RegVerLibReg.IncrementSetting(ERegVerLib.TotalSessionTime, CInt(Now.Subtract(m_FeedbackInstrumentation.m_timeStarted).TotalSeconds))
             g_RegVerLibReg.IncrementSetting(ERegVerLib.NumRun, 1)
         End If
     End Sub
@@ -1526,7 +1516,7 @@ Partial Friend Class Main
     Public Sub Cmd_AllwaysOnTop()
         g_FeatureFlags = g_FeatureFlags Or FWaspPadFeatureFlags.AllwaysOnTop
         ' TopMost follows the checked state of the View toggle.
-        Me.TopMost = Me.p_cmView(0)
+        Me.TopMost = Me.p_cmView(CInt(ECmdsView.AllwaysOnTop))
     End Sub
     Public Sub Cmd_Zoom(ByVal iDelta As Integer)
         c_tree.Cmd_Zoom(iDelta)
@@ -1534,8 +1524,8 @@ Partial Friend Class Main
 
     Private Sub Cmd_Help_MenuHelps()
         ' Stores the toggle's current checked state as the user's preference.
-        Me.p_cmHelp(2) = Me.p_cmHelp(2)
-        MenuHelpsWantedByUser(Me.p_cmHelp(2))
+        Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps)) = Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps))
+        MenuHelpsWantedByUser(Me.p_cmHelp(CInt(ECmdsHelp.MenuHelps)))
     End Sub
 
     Public Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object) Implements ICmdHandler.DoCommand_Val
@@ -1622,20 +1612,20 @@ Partial Friend Class Main
 #Region "Egg Commands for investigation"
             Case "Debug"
                 Select Case CmdId
-                    Case 0
-                        Me.Cmd_Debug_ResetResistration()
-                    Case 1
+                    Case CInt(ECmdsDebug.ResetRegistration)
+                        Me.Cmd_Debug_ResetRegistration()
+                    Case CInt(ECmdsDebug.ResetNewCheck)
                         Cmd_Debug_ResetNewCheck()
-                    Case 2
-                        Me.Cmd_dubug_TestUninstall()
-                    Case 3
-                        Me.Cmd_dubug_TestStart()
-                    Case 4
-                        Me.Cmd_dubug_ClearNewsCheckDate()
-                    Case 5
+                    Case CInt(ECmdsDebug.TestUninstall)
+                        Me.Cmd_Debug_TestUninstall()
+                    Case CInt(ECmdsDebug.TestStart)
+                        Me.Cmd_Debug_TestStart()
+                    Case CInt(ECmdsDebug.ClearNewsCheckDate)
+                        Me.Cmd_Debug_ClearNewsCheckDate()
+                    Case CInt(ECmdsDebug.OpenTempFolder)
                         ' OpenUrl starts the shell on the folder path, which opens the folder.
                         OpenUrl(Me.m_TempStore.m_sFolder)
-                    Case 6
+                    Case CInt(ECmdsDebug.OpenInOldFormat)
                         Me.Cmd_Debug_OpenInOldFormat()
 
                 End Select
@@ -1677,7 +1667,7 @@ Partial Friend Class Main
     End Sub
 #Region "Commands for dealing with uninstall condition"
     '----------------------------------------------------------------------------------------------------------------
-    Public Sub Cmd_dubug_ClearNewsCheckDate()
+    Public Sub Cmd_Debug_ClearNewsCheckDate()
         RegVerLib.g_RegVerLibReg.WriteSetting(ERegVerLib.DateLastUpdated, #1/1/1900#)
     End Sub
 
@@ -1690,7 +1680,7 @@ Partial Friend Class Main
         End Try
     End Sub
 
-    Public Sub Cmd_Debug_ResetResistration()
+    Public Sub Cmd_Debug_ResetRegistration()
         g_RegVerLibReg.WriteSetting(ERegVerLib.RegistrationDealtwith, False)
     End Sub
 
@@ -1702,10 +1692,10 @@ Partial Friend Class Main
         g_RegVerLibReg.WriteSetting(ERegVerLib.NewstVersionKnown, "")
     End Sub
 
-    Public Sub Cmd_dubug_TestStart()
-        m_FeedbakcInstrumentation.StartupInstrumentaion(Me, New WRegistration())
+    Public Sub Cmd_Debug_TestStart()
+        m_FeedbackInstrumentation.StartupInstrumentaion(Me, New WRegistration())
     End Sub
-    Public Sub Cmd_dubug_TestUninstall()
+    Public Sub Cmd_Debug_TestUninstall()
         Dim regVerLibUninstall As New CRejectionReasons_WaspPad
         DealWithTerminalQuestionaireOportunity(Me, regVerLibUninstall, 2, "WaspPad", "1.0.0")
     End Sub
@@ -1717,7 +1707,7 @@ Partial Friend Class Main
     '----------------------------------------------------------------------------------------------------------------------
     Public Sub Cmd_About()
         Dim WinAbout1 As New WAbout()
-        WinAbout1.p_sVersionas = "Version 1.0.1"
+        WinAbout1.p_sVersion = "Version 1.0.1"
         WinAbout1.ShowDialog(Me)
     End Sub
 #End Region
@@ -1792,7 +1782,7 @@ Partial Friend Class Main
         Return Nothing
     End Function
 
-    Public Function MakeTempFileName() As Boolean
+    Public Function EnsureTempFolderAndFindBackups() As Boolean
         ' Makes sure the shared temp folder exists, then gathers readable backup files found
         ' there.
         Dim sTempFolder As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\" & "WaspPad"

@@ -9,7 +9,7 @@ Namespace Cmds
 	
 	''' <summary>
 	''' Menu item with an id and an empty policy. Subclasses decide visibility and enabling by
-	''' overriding InherentlyVisible and InherentlyEnabled, which OnRevieweVisibility applies.
+	''' overriding InherentlyVisible and InherentlyEnabled, which OnReviewVisibility applies.
 	''' </summary>
 	Friend Class CTSMenuItem
 		Inherits ToolStripMenuItem
@@ -62,13 +62,13 @@ Namespace Cmds
 		''' The base versions always return True, so only overrides make a review hide or disable
 		''' the item.
 		''' </summary>
-		Friend Overridable Sub OnRevieweVisibility()
+		Friend Overridable Sub OnReviewVisibility()
 			Me.Visible = InherentlyVisible
 			Me.Enabled = InherentlyEnabled
 		End Sub
 		
 		
-		Public Overridable ReadOnly Property p_bIsEnabeld() As Boolean Implements ITsiControlled.p_bIsEnabeld
+		Public Overridable ReadOnly Property p_bIsEnabled() As Boolean Implements ITsiControlled.p_bIsEnabled
 			Get
 				Return InherentlyEnabled
 			End Get
@@ -142,7 +142,7 @@ Namespace Cmds
 	Friend Class CTSMenuItem_SubMenu
 		Inherits CTSMenuItem
 		
-		Public Overrides ReadOnly Property p_bIsEnabeld() As Boolean
+		Public Overrides ReadOnly Property p_bIsEnabled() As Boolean
 			Get
                 Stop
 				Return False
@@ -193,7 +193,7 @@ Namespace Cmds
 		''' visible.
 		''' </summary>
 		Friend Overrides Function InherentlyVisible() As Boolean
-			Return m_cmd.m_bMenuItemVisible Or m_bAllwaysVisible
+			Return m_cmd.p_bMenuItemVisible Or m_bAllwaysVisible
 		End Function
 		
 		
@@ -244,7 +244,7 @@ Namespace Cmds
 		Private Sub m_CmdManager_Event_EnablingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_CmdManager.Event_EnablingChanged
 			Me.Enabled = (m_cmd.p_bEnabled Or m_cmd.p_bAllwaysEnabled)
 			Me.Checked = m_cmd.m_bToggled
-			OnRevieweVisibility()
+			OnReviewVisibility()
 		End Sub
 		
 		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -258,7 +258,7 @@ Namespace Cmds
 		''' here.
 		''' </summary>
 		Private Sub m_CmdManager_Event_MenuItemsNeedReview(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_CmdManager.Event_MenuItemsNeedReview
-			OnRevieweVisibility()
+			OnReviewVisibility()
 			Me.Text = m_cmd.m_text
 		End Sub
 	End Class
@@ -306,7 +306,7 @@ Namespace Cmds
 			RaiseEvent Event_CmdIssued(Me, New EventArgs())
 		End Sub
 		
-		Friend Sub RegisterCmdManagerWithougToolBar(ByVal cm As CCmdManager)
+		Friend Sub RegisterCmdManagerWithoutToolBar(ByVal cm As CCmdManager)
 			cm.SetContainer(Me)
 			m_zCmdManagers.Add(cm, cm.m_sID)
 		End Sub
@@ -335,7 +335,7 @@ Namespace Cmds
 		''' Only the current handler can disable the manager, so a handler that was replaced cannot
 		''' turn off its successor.
 		''' </summary>
-		Public Function DissableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
+		Public Function DisableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
 			Dim cm As CCmdManager = GetCmdManager(sID)
 			If cm IsNot Nothing AndAlso CmdHandler Is cm.p_CmdHandler Then
 				cm.p_CmdHandler = Nothing

@@ -29,24 +29,24 @@ Friend Class WToolBarWindow : Inherits UserControl
     ''' <summary>
     ''' A counter, so suspend and resume calls can nest.
     ''' </summary>
-    Private m_iFormatingSuspended As Integer = 0
+    Private m_iFormattingSuspended As Integer = 0
 
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
         MyBase.OnSizeChanged(e)
     End Sub
 
     Friend Sub SuspendFormatting()
-        m_iFormatingSuspended += 1
+        m_iFormattingSuspended += 1
     End Sub
     Friend Sub ResumeFormatting()
-        m_iFormatingSuspended -= 1
+        m_iFormattingSuspended -= 1
         ' Visibility is applied only when the outermost resume brings the counter back to zero.
         ' Layout is not re-run here.
-        If m_iFormatingSuspended = 0 Then ReviewVisibility()
+        If m_iFormattingSuspended = 0 Then ReviewVisibility()
     End Sub
-    Friend ReadOnly Property p_bIsFormatingSuspended() As Boolean
+    Friend ReadOnly Property p_bIsFormattingSuspended() As Boolean
         Get
-            Return m_iFormatingSuspended > 0
+            Return m_iFormattingSuspended > 0
         End Get
     End Property
 
@@ -106,7 +106,7 @@ Friend Class WToolBarWindow : Inherits UserControl
         If tbLoc IsNot Nothing Then
             If tbLoc.m_tb IsNot Nothing Then
                 tbLoc.m_bVisible = True
-                ConditionalyReviewVisibility()
+                ConditionallyReviewVisibility()
             End If
         End If
     End Sub
@@ -118,15 +118,15 @@ Friend Class WToolBarWindow : Inherits UserControl
         tbLoc = GetToolBarLoc(sID)
         If tbLoc IsNot Nothing Then
             tbLoc.m_bVisible = False
-            ConditionalyReviewVisibility()
+            ConditionallyReviewVisibility()
         End If
     End Sub
 
     Friend Sub RegisterToolBar(ByVal tb As IToolBar, ByVal sGroup As String)
         AddTbWithoutReformat(tb, sGroup)
     End Sub
-    Private Sub ConditionalyReviewVisibility()
-        If m_iFormatingSuspended = 0 Then
+    Private Sub ConditionallyReviewVisibility()
+        If m_iFormattingSuspended = 0 Then
             ReviewVisibility()
         End If
     End Sub
@@ -149,14 +149,14 @@ Friend Class WToolBarWindow : Inherits UserControl
         Dim iLeft As Integer
         Dim iTop As Integer
         Dim iHeight As Integer
-        Dim i As Integer
+        Dim iBottom As Integer
         Dim tbLoc As CTBloc
 
         ' While suspended, nothing is moved. ResumeFormatting does not call this again.
-        If p_bIsFormatingSuspended Then Exit Sub
+        If p_bIsFormattingSuspended Then Exit Sub
         iLeft = 0
         iTop = 0
-        i = 0
+        iBottom = 0
         iHeight = 0
 
         ' Ungrouped toolbars flow left to right and wrap to a new row, which starts below the
@@ -177,7 +177,7 @@ Friend Class WToolBarWindow : Inherits UserControl
                 ctl.Left = iLeft
                 ctl.Top = iTop
                 ' Tracks the bottom of the last placed item; it becomes this control's Height.
-                i = iTop + iHeight
+                iBottom = iTop + iHeight
                 iLeft += ctl.Width
                 If iLeft > Me.Width Then
                     iLeft = 0
@@ -198,7 +198,7 @@ Friend Class WToolBarWindow : Inherits UserControl
             iHeight = Math.Max(iHeight, group.m_iHeight)
             group.m_iLeft = iLeft
             group.m_iTop = iTop
-            i = iTop + iHeight
+            iBottom = iTop + iHeight
             iLeft += group.m_iWidth
             If iLeft > Me.Width Then
                 iLeft = 0
@@ -216,7 +216,7 @@ Friend Class WToolBarWindow : Inherits UserControl
             End If
         Next
 
-        Me.Height = i
+        Me.Height = iBottom
     End Sub
 End Class
 End Namespace

@@ -118,14 +118,14 @@ Friend Class CCmdManager
     ''' use them, so the cmd manager is no longer enabled.
     ''' </summary>
     ''' <param name="CmdHandler">Handler doing the disable.</param>
-    Friend Function Dissable(ByVal CmdHandler As ICmdHandler) As Integer
+    Friend Function Disable(ByVal CmdHandler As ICmdHandler) As Integer
         ' Only the handler that currently owns the manager can disable it. A call from any other
         ' handler is ignored.
         If Me.p_CmdHandler Is CmdHandler Then
             ' The commands are disabled before listeners are told, and the handler is cleared
             ' last, so during Event_EnablingChanged p_CmdHandler still refers to the old handler.
             Me.SetAllCmdEnableStates(False)
-            DissableCmdManager(Me.m_sID, CmdHandler)
+            DisableCmdManager(Me.m_sID, CmdHandler)
             Me.OnEnablingChanged(New System.EventArgs)
             ' With no handler, p_bEnabled reads False and Execute runs no command.
             Me.m_CmdHandler = Nothing
@@ -227,7 +227,7 @@ Friend Class CCmdManager
             Return Me.m_CmdHandler
         End Get
         Set(ByVal Value As ICmdHandler)
-            ' Unlike Enable and Dissable, this setter raises no event, so listeners are not told
+            ' Unlike Enable and Disable, this setter raises no event, so listeners are not told
             ' of the change.
             Me.m_CmdHandler = Value
         End Set
@@ -320,8 +320,7 @@ Friend Class CCmdManager
 
     Private Shared Sub EnsureMenuEndsWithASeparator(ByVal ts As ToolStrip)
         If ts.Items.Count > 0 Then
-            Dim tsi As ToolStripItem = ts.Items(ts.Items.Count - 1)
-            If Not IsSeparator(tsi) Then AddSeparatorToMenu(ts)
+            If Not IsSeparator(ts.Items(ts.Items.Count - 1)) Then AddSeparatorToMenu(ts)
         End If
     End Sub
 
@@ -329,8 +328,7 @@ Friend Class CCmdManager
     ''' Adds a seaparator to a standalone tool strip
     ''' </summary>
     Friend Shared Sub AddSeparatorToMenu(ByVal ts As ToolStrip)
-        Dim tssep As New ToolStripSeparator
-        ts.Items.Add(tssep)
+        ts.Items.Add(New ToolStripSeparator)
     End Sub
 
     Private Shared Function EnsureSubMenu(ByVal m As ToolStrip, ByVal sSubMenu As String) As CTSMenuItem
@@ -462,7 +460,7 @@ Friend Class CCmdManager
         Dim cmd As CCmd = Me.p_cmd(idCmd)
         If Not cmd Is Nothing Then
             ' Unlike SetCmdMenuItemVisibility, the enabled flag is left as it is.
-            cmd.m_bMenuItemVisible = False
+            cmd.p_bMenuItemVisible = False
             Me.OnEnablingChanged(New System.EventArgs)
         End If
     End Sub
@@ -471,7 +469,7 @@ Friend Class CCmdManager
     ''' Specifies if a command should appear or dissapear from the screen.
     ''' I.e. sets property p_MenuItemVisible.
     ''' </summary>
-    Friend Sub SetAllCmdMenuItemVisbility(ByVal bVisible As Boolean)
+    Friend Sub SetAllCmdMenuItemVisibility(ByVal bVisible As Boolean)
         For Each cmd As CCmd In Me.m_zCmds
             Me.SetCmdMenuItemVisibility(cmd.m_idCmd, bVisible)
         Next
@@ -484,7 +482,7 @@ Friend Class CCmdManager
     Friend Sub SetCmdMenuItemVisibility(ByVal idCmd As Integer, ByVal bVisible As Boolean)
         Dim cmd As CCmd = Me.p_cmd(idCmd)
         If Not cmd Is Nothing Then
-            cmd.m_bMenuItemVisible = bVisible
+            cmd.p_bMenuItemVisible = bVisible
             ' Hiding also disables the command, but showing it does not enable it again.
             If Not bVisible Then cmd.p_bEnabled = False
             Me.OnEnablingChanged(New System.EventArgs)
@@ -499,7 +497,7 @@ Friend Class CCmdManager
         If Not cmd Is Nothing Then
             ' Either state sets the item visible, so this undoes HideCmdMenuItem and
             ' SetCmdMenuItemVisibility(False).
-            cmd.m_bMenuItemVisible = True
+            cmd.p_bMenuItemVisible = True
             cmd.p_bEnabled = bEnabled
             Me.OnEnablingChanged(New System.EventArgs)
         End If
@@ -590,7 +588,7 @@ Class CToolStripMenuItem
         Me.Setup(sText)
     End Sub
 
-    Public ReadOnly Property p_bIsEnabeld() As Boolean Implements ITsiControlled.p_bIsEnabeld
+    Public ReadOnly Property p_bIsEnabled() As Boolean Implements ITsiControlled.p_bIsEnabled
         Get
             ' Always False, so at opening this item is disabled.
             Return False
@@ -672,12 +670,12 @@ Class CCmd_Help
         Me.m_ldHelp = ldHelp
     End Sub
 
-    Public Overrides Property m_bMenuItemVisible() As Boolean
+    Public Overrides Property p_bMenuItemVisible() As Boolean
         Get
-            Return MyBase.m_bMenuItemVisible
+            Return MyBase.p_bMenuItemVisible
         End Get
         Set(ByVal Value As Boolean)
-            MyBase.m_bMenuItemVisible = Value
+            MyBase.p_bMenuItemVisible = Value
         End Set
     End Property
 
@@ -749,7 +747,7 @@ Friend Class CCmd
     ''' <summary>
     ''' True when the menu item should be visible.
     ''' </summary>
-    Protected p_bMenuItemVisible As Boolean = True
+    Protected m_bMenuItemVisible As Boolean = True
 
     ''' <summary>
     ''' Used to assign a command to a file explorer node in the main form.
@@ -844,12 +842,12 @@ Friend Class CCmd
         Return False
     End Function
 
-    Public Overridable Property m_bMenuItemVisible() As Boolean
+    Public Overridable Property p_bMenuItemVisible() As Boolean
         Get
-            Return Me.p_bMenuItemVisible
+            Return Me.m_bMenuItemVisible
         End Get
         Set(ByVal Value As Boolean)
-            Me.p_bMenuItemVisible = Value
+            Me.m_bMenuItemVisible = Value
         End Set
     End Property
 

@@ -56,7 +56,7 @@ Friend Module modCmds
         RaiseEvent Event_CmdIssued(Nothing, New EventArgs())
     End Sub
 
-    Friend Sub RegisterCmdManagerWithougToolBar(ByVal cm As CCmdManager)
+    Friend Sub RegisterCmdManagerWithoutToolBar(ByVal cm As CCmdManager)
         m_zCmdManagers.Add(cm, cm.m_sID)
     End Sub
     Friend Sub RegisterCmdManager(ByVal cm As CCmdManager, ByVal sGroup As String)
@@ -69,7 +69,7 @@ Friend Module modCmds
     ''' <summary>
     ''' Only the handler that currently owns the manager can disable it. Always returns Nothing.
     ''' </summary>
-    Public Function DissableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
+    Public Function DisableCmdManager(ByVal sID As String, ByVal CmdHandler As ICmdHandler) As CCmdManager
         Dim cm As CCmdManager
 
         cm = GetCmdManager(sID)
